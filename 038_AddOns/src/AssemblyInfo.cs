@@ -1,0 +1,3 @@
+using System.Reflection;
+
+[assembly: AssemblyVersion("13.0.54.0")]

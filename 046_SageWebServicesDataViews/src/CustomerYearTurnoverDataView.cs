@@ -1,0 +1,121 @@
+using System;
+using System.Collections.Generic;
+using Sage.Common.Data;
+using Sage.Common.DataAccess;
+using Sage.ObjectStore;
+using Sage.Web.Services.DataViews.ObjectStoreViews;
+
+namespace Sage.Web.Services.DataViews
+{
+	/// <summary>
+	/// Read-only view of customer turnover for each financial year, filtered by customer account.
+	/// </summary>
+	public class CustomerYearTurnoverDataView : DataView
+	{
+		#region Fields
+		public const string DATAVIEWNAME = "CustomerYearTurnoverDataView";
+        private static string _xmlFileName = "Sage.Web.Services.DataViews.CustomerYearTurnoverDataView.FieldList.xml";
+        private static string _customisationFileName = "Sage.Web.Services.DataViews.CustomerYearTurnoverDataView.Customisations.xml"; 
+
+        private ERPCollection<CustomerYearTurnoverView> _dataObject;
+		#endregion
+
+        /// <summary>
+        /// The start date, period reference and year description come from the joined financial
+        /// year; the other values come from the customer year value table.
+        /// </summary>
+        private static string[] _fields = {
+                                          "SLCustomerAccountID",
+                                          "StartDate",
+                                          "PeriodReference",
+                                          "YearDescription",
+                                          "InvoiceValueToDate",
+                                          "CreditNoteValueToDate",
+                                          "CashValueToDate",
+                                          "ProfitValueToDate",
+                                          "InvoiceValueToDateInBase",
+                                          "CredNoteValueToDateInBase",
+                                          "CashValueToDateInBase",
+                                          "ProfitValueToDateInBase",
+                                          "ExchangeRateGainOrLoss",
+                                          "FinanceChargesApplied",
+                                          };
+
+        /// <summary>
+        /// This entry is in lower case while the field is spelled SLCustomerAccountID, so it only
+        /// matches if the base dictionary compares keys without regard to case.
+        /// </summary>
+        private static string[] _excludePrefix = new[] 
+        {
+             "slcustomeraccountid"
+        };
+
+        public CustomerYearTurnoverDataView()
+        {
+            // The left join keeps a year value row even when its financial year is missing, and
+            // the year fields are then empty.
+            List<Join> joins = new List<Join>()
+                                   {
+                                       new Join("SLCustomerYearValue", "SYSFinancialYear", "SYSFinancialYearID",
+                                                "SYSFinancialYearID") { Type=JoinType.Left }
+                                   };
+
+			_dataObject = new ERPCollection<CustomerYearTurnoverView>(joins);
+		}
+
+		#region View Overrides
+		public override string Name
+		{
+			get { return DATAVIEWNAME;}
+		}
+
+        public override string ForeignID
+        {
+            get { return "SLCustomerAccountID"; }
+        }
+
+		protected override ViewCollection DataObject
+		{
+			get { return _dataObject; }
+		}
+
+        protected override string[] Fields
+        {
+            get { return _fields; }
+        }
+
+        protected override string XMLFileName
+        {
+            get { return _xmlFileName; }
+        }
+
+        public override string ExternalPrefix
+        {
+            get { return "S200slato_"; } // Added underscore for Ticket#2016011410000100
+        }
+
+        /// <summary>
+        /// Dictionary.Add throws if the base already holds this name under its own key comparison.
+        /// </summary>
+        public override Dictionary<string, object> ExcludePrefix
+        {
+            get
+            {
+                var excludeList = base.ExcludePrefix;
+
+                foreach (string name in _excludePrefix)
+                {
+                    excludeList.Add(name, null);
+                }
+
+                return excludeList;
+            }
+        }
+
+        public override string CustomisationFileName
+        {
+            get { return _customisationFileName; }
+        }
+		#endregion
+	}
+}

@@ -1,0 +1,14 @@
+using System.Runtime.InteropServices;
+using FensaTec.Wrapper;
+
+namespace FensaTec.Wrapper
+{
+	[System.Runtime.InteropServices.ComVisible(true)]
+	[System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIUnknown)]
+	public interface ICrmGridColCheckBox : ICrmGridCol
+	{
+		bool ReadOnly { get; set; }
+
+		string OnClickScript { get; set; }
+	}
+}
