@@ -32,11 +32,6 @@ namespace PatchHelp
                 try
                 {
                     w3svcDE = new DirectoryEntry(w3svcPath);
-                }
-                catch (Exception ex)
-                {
-                    Console.WriteLine("Update failed. Cannot find " + w3svcPath, ex);
-                }
 
                 foreach (DirectoryEntry siteDE in w3svcDE.Children)
                 {
@@ -62,6 +57,12 @@ namespace PatchHelp
                         break;
                     }
 
+                }
+                }
+                catch (Exception ex)
+                {
+                    // The entry binds to the metabase only when its children are first read.
+                    Console.WriteLine("Update failed. Cannot find " + w3svcPath + ": {0}", ex.Message);
                 }
 
                 if (!string.IsNullOrEmpty(sagePath))
