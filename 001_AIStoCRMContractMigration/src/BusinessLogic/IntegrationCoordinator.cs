@@ -288,6 +288,13 @@ namespace AIStoCRMContractMigration.BusinessLogic
                     return result;
                 }
 
+                result = VerifyIntegrationAccountTableContainsData(oSqlConnection);
+
+                if (!result.Succeeded)
+                {
+                    return result;
+                }
+
                 result = VerifyIntegrationACompanyAssoc6000TableExists(oSqlConnection);
 
                 if (!result.Succeeded)

@@ -12,7 +12,7 @@ namespace AIStoCRMContractMigration.DataAccess
         /// <param name="oSqlConnection">The o SQL connection.</param>
         /// <param name="resourceName">The o resource.</param>
         /// <returns>The output.</returns>
-        public Result ExecuteScalarFromSQLInEmbeddedResource(SqlConnection oSqlConnection, string resourceName)
+        public virtual Result ExecuteScalarFromSQLInEmbeddedResource(SqlConnection oSqlConnection, string resourceName)
         {
             object outputValue = null;
             string strSQL = string.Empty;
@@ -153,7 +153,7 @@ namespace AIStoCRMContractMigration.DataAccess
         /// <summary>Opens a SQL connection.</summary>
         /// <param name="oSqlConnection">The oSQL connection.</param>
         /// <returns>The output.</returns>
-        public Result OpenDatabaseConnection(SqlConnection oSqlConnection)
+        public virtual Result OpenDatabaseConnection(SqlConnection oSqlConnection)
         {
             Result result = new Result();
             try

@@ -1,0 +1,2 @@
+-- Counts the Accounts the CRM integration holds.
+SELECT COUNT(*) FROM Account
