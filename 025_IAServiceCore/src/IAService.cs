@@ -409,9 +409,9 @@ namespace IAServiceCore
 						return null;
 					}
 				}
-				// No separator is added, so the LocalLogFile value must end with a backslash. Day
-				// and month are not zero-padded: day 5 of month 3 gives IALog_5_3_<year>.txt.
-				return dir + logFile1;
+				// The file goes in the folder created above. Day and month are not zero-padded:
+				// day 5 of month 3 gives IALog_5_3_<year>.txt.
+				return Path.Combine(dir, logFile1);
 			}
 			catch
 			{

@@ -139,7 +139,7 @@ namespace DrameVo {
 		
 		public static void MDXSchema(string _mdx,bool aHit) {
 			LogEvent e = new LogEvent();
-			e.T = aHit?GalteTixType.MDXSchemaHit:GalteTixType.MDXSchemaMiss;
+			e.T = aHit?GalteTixType.MDXSchemaHit:GalteTixType.MDXSchema;
 			e.Source = _thisSource;
 			e.Host = Dns.GetHostName();
 			e.Message = _mdx;
