@@ -38,7 +38,31 @@ namespace Sage.Web.Services.CardProcessing.Common
 		/// <summary>
 		/// Abort a pending deferred transaction
 		/// </summary>
-		Abort = 7
+		Abort = 7,
+		/// <summary>
+		/// Card details check without a payment
+		/// </summary>
+		Validation = 8,
+		/// <summary>
+		/// Repeat of an earlier payment, as the accounting card log names it
+		/// </summary>
+		RepeatPayment = 9,
+		/// <summary>
+		/// Cancels a payment
+		/// </summary>
+		PaymentCancel = 10,
+		/// <summary>
+		/// Cancels a refund
+		/// </summary>
+		RefundCancel = 11,
+		/// <summary>
+		/// Voids a transaction
+		/// </summary>
+		VoidTransaction = 12,
+		/// <summary>
+		/// Cancels a void
+		/// </summary>
+		VoidTransactionCancel = 13
 	};
 
 	/// <summary>
@@ -47,33 +71,52 @@ namespace Sage.Web.Services.CardProcessing.Common
 	public enum CardTransactionStatusEnum : int
 	{
 		/// <summary>
-		/// OK
+		/// OK: the request is valid and not yet sent, or the gateway authorised it. The
+		/// processors and the coordinator read it as NotProcessed, Success or Successful.
 		/// </summary>
 		OK = 0,
+		NotProcessed = OK,
+		Success = OK,
+		Successful = OK,
 		/// <summary>
 		/// Malformed
 		/// </summary>
 		MALFORMED = 1,
+		RejectedWrongFormat = MALFORMED,
 		/// <summary>
 		/// Invalid
 		/// </summary>
 		INVALID = 2,
+		Failed = INVALID,
 		/// <summary>
 		/// NotAuthed
 		/// </summary>
 		NOTAUTHED = 3,
+		CardAuthorisationFailed = NOTAUTHED,
 		/// <summary>
 		/// Rejected
 		/// </summary>
 		REJECTED = 4,
+		RejectedAVSCV2Check = REJECTED,
 		/// <summary>
 		/// Error
 		/// </summary>
 		ERROR = 5,
+		RejectedSystemError = ERROR,
 		/// <summary>
 		/// ServiceError
 		/// </summary>
-		SERVICEERROR = 6
+		SERVICEERROR = 6,
+		UnexpectedError = SERVICEERROR,
+		/// <summary>
+		/// The gateway or its configuration could not be reached
+		/// </summary>
+		ConnectionFailed = 7,
+		GatewayError = ConnectionFailed,
+		/// <summary>
+		/// The gateway referred the payment
+		/// </summary>
+		Referred = 8
 	};
 	
 }

@@ -879,8 +879,8 @@ namespace Sage.Web.Services.CardProcessing.Protx
             string[] strLines;
             string sValue = string.Empty;
 
-            // The reply is read as one "Name=Value" pair per line, split on Environment.NewLine.
-            strLines = sResponseString.Split(new string[] { Environment.NewLine }, StringSplitOptions.None);
+            // The reply is read as one "Name=Value" pair per line; lines may end in CR LF or LF.
+            strLines = sResponseString.Split(new char[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries);
 
             // Find the field they want and strip the field name off the front.
             foreach (string sItem in strLines)

@@ -3,7 +3,6 @@ using Sage.ObjectStore;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.DataViews.ObjectStoreViews;
 using System.ComponentModel;
-using Sage.Web.Services.Framework.ObjectStore;
 
 namespace Sage.Web.Services.DataViews
 {

@@ -85,7 +85,7 @@ namespace Sage.Web.Services.DataViews
             // If the current year is missing, no lower bound is applied, and if no following year
             // is set up, no upper bound is applied, so the view can then return periods from other
             // years.
-            foreach (var year in years)
+            foreach (SYSFinancialYearView year in years)
             {
                 if (year.YearRelativeToCurrentYear == 0)
                 {
@@ -101,7 +101,7 @@ namespace Sage.Web.Services.DataViews
             {
                 FilterBy lower = new FilterBy();
                 lower.Name = "StartDate";
-                lower.Operator = FilterOperator.GreaterOrEqual;
+                lower.Operator = FilterOperator.GreaterThanOrEqual;
                 // The date is passed as a short date string in the server's current culture, so
                 // the filter parsing further down must read it in the same culture.
                 lower.Value = lowerDate.Value.ToShortDateString();

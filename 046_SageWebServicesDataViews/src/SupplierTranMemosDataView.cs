@@ -4,7 +4,6 @@ using Sage.ObjectStore;
 using Sage.Web.Services.Framework;
 using System.ComponentModel;
 using Sage.Web.Services.DataViews.ObjectStoreViews;
-using Sage.Web.Services.Framework.ObjectStore;
 
 namespace Sage.Web.Services.DataViews
 {

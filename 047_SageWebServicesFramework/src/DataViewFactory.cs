@@ -128,9 +128,8 @@ namespace Sage.Web.Services.Framework
 
                         if (null != nameAttribute && null != initiatorAttribute)
                         {
-                            // Assembly name plus .dll under the application's bin folder;
-                            // BaseDirectory is expected to end with a separator.
-                            string assemblyPath = AppDomain.CurrentDomain.BaseDirectory + "bin\\" + nameAttribute.Value + ".dll";
+                            // Assembly name plus .dll under the application's bin folder.
+                            string assemblyPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "bin", nameAttribute.Value + ".dll");
                             string className = initiatorAttribute.Value;
 
                             System.Reflection.Assembly asm = System.Reflection.Assembly.LoadFile(assemblyPath);
@@ -150,7 +149,7 @@ namespace Sage.Web.Services.Framework
 
                 // Optional extension views; when the file is missing only the embedded set is
                 // registered.
-                string rtdvViewsFilePath = Sage.Accounting.Application.RootPath + "\\" + _configRTDVFolderName + "\\" + _configFileName;
+                string rtdvViewsFilePath = Path.Combine(Sage.Accounting.Application.RootPath, _configRTDVFolderName, _configFileName);
                 if ( File.Exists(rtdvViewsFilePath) )
                 {
                     configuration = new XmlDocument();
@@ -167,7 +166,7 @@ namespace Sage.Web.Services.Framework
 
                             if (null != nameAttribute && null != initiatorAttribute)
                             {
-                                string assemblyPath = AppDomain.CurrentDomain.BaseDirectory + "bin\\" + nameAttribute.Value + ".dll";
+                                string assemblyPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "bin", nameAttribute.Value + ".dll");
                                 string className = initiatorAttribute.Value;
 
                                 System.Reflection.Assembly asm = System.Reflection.Assembly.LoadFile(assemblyPath);

@@ -23,6 +23,26 @@ namespace Sage.Web.Services.Framework
         /// <summary>
         /// Used to denote that an object has been deleted from the ERP system.
         /// </summary>
-        SDeleted
+        SDeleted,
+
+        /// <summary>
+        /// No action performed 
+        /// </summary>
+        None,
+
+        /// <summary>
+        /// The item has been created.
+        /// </summary>
+        Created,
+
+        /// <summary>
+        /// The item has been updated.
+        /// </summary>
+        Updated,
+
+        /// <summary>
+        /// The item has been deleted.
+        /// </summary>
+        Deleted
     } 
 }

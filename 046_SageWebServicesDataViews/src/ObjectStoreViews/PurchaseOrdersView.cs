@@ -4,7 +4,6 @@ using Sage.Common.DataAccess;
 using Sage.Common.Data;
 using Sage.ObjectStore;
 using Sage.ObjectStore.Builder;
-using Sage.Common.Syndication;
 using Sage.Web.Services.DataViews;
 using Sage.Web.Services.Framework;
 

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.Xml.Serialization;
 using Sage.Common.DataAccess;
-using Sage.Common.Syndication;
 using Sage.ObjectStore;
 using Sage.ObjectStore.Builder;
 using Sage.Web.Services.Framework;
