@@ -166,11 +166,23 @@ namespace ValmeVex.AdomdProxy
 
             ADODB.Recordset oRecordset = (ADODB.Recordset)this.ADODBConnection.GetType().InvokeMember("OpenSchema", System.Reflection.BindingFlags.InvokeMethod, null, this.ADODBConnection, new object[] { eSchemaEnum, oRestrictions });
 
-            OleDbDataAdapter oDataAdapter = new OleDbDataAdapter();
-            // AddWithKey also copies key information from the recordset into the table schema.
-            oDataAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey;
-            // The recordset rows are loaded into a single table named "rowsetTable".
-            oDataAdapter.Fill(oDataSet, oRecordset, "rowsetTable");
+            // The recordset rows are loaded into a single table named "rowsetTable". They are
+            // copied field by field: the OLE DB adapter's Fill from an ADO recordset is not
+            // implemented under Mono.
+            DataTable oTable = oDataSet.Tables.Add("rowsetTable");
+            foreach (ADODB.Field oField in oRecordset.Fields)
+            {
+                oTable.Columns.Add(oField.Name, typeof(object));
+            }
+            for (; !oRecordset.EOF; oRecordset.MoveNext())
+            {
+                DataRow oRow = oTable.NewRow();
+                foreach (ADODB.Field oField in oRecordset.Fields)
+                {
+                    oRow[oField.Name] = oField.Value;
+                }
+                oTable.Rows.Add(oRow);
+            }
 
             oRecordset = null;
 

@@ -156,7 +156,7 @@ namespace ValmeVex.AdomdProxy
         }
 
         /// <summary>
-        /// Stays 0 until a subclass fills it, so 0 alone does not show that the level is empty.
+        /// The level's member count (its cardinality), filled by each back end's proxy.
         /// </summary>
         public Int64 MemberCount
         {

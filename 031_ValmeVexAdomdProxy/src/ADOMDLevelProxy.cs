@@ -249,6 +249,8 @@ namespace ValmeVex.AdomdProxy
             // The numeric LEVEL_TYPE is cast straight to the ADOMD.NET enum, so both must use the
             // same numbering.
             this.LevelType = (Microsoft.AnalysisServices.AdomdClient.LevelTypeEnum)Convert.ToInt32(this.ADODBFields["LEVEL_TYPE"].Value);
+
+            this.MemberCount = Convert.ToInt64(this.ADODBFields["LEVEL_CARDINALITY"].Value);
         }
         #endregion Internal Methods
     }

@@ -87,6 +87,7 @@ namespace ValmeVex.AdomdProxy
             this.Caption = this.ADOMDClientLevel.Caption;
             this.LevelNumber = this.ADOMDClientLevel.LevelNumber;
             this.LevelType = this.ADOMDClientLevel.LevelType;
+            this.MemberCount = this.ADOMDClientLevel.MemberCount;
         }
 
         #endregion

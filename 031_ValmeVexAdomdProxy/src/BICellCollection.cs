@@ -1,3 +1,5 @@
+using ValmeVex.Utility;
+
 namespace ValmeVex.AdomdProxy
 {
     /// <summary>
@@ -56,6 +58,37 @@ namespace ValmeVex.AdomdProxy
         }
 
         #endregion
+
+        /// <summary>
+        /// Returns the cell at an ordinal, the first axis varying fastest.
+        /// </summary>
+        public BICell this[int index]
+        {
+            get { return GetCell(index); }
+        }
+
+        /// <summary>
+        /// Returns the cell at a column position and a row position.
+        /// </summary>
+        public BICell this[int iColumn, int iRow]
+        {
+            get { return GetCell(iColumn, iRow); }
+        }
+
+        private BICell GetCell(params int[] oIndexes)
+        {
+            object oCell = null;
+            if (AdomdTypeEnum.ADOMDDBV8 == AdomdType)
+            {
+                oCell = ((ADOMD.Cellset)_oADOMDCellCollectionObject)[System.Array.ConvertAll(oIndexes, i => (object)i)];
+            }
+            else if (AdomdTypeEnum.ADODBV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
+            {
+                Microsoft.AnalysisServices.AdomdClient.CellCollection oCells = (Microsoft.AnalysisServices.AdomdClient.CellCollection)_oADOMDCellCollectionObject;
+                oCell = oIndexes.Length == 1 ? oCells[oIndexes[0]] : oCells[oIndexes[0], oIndexes[1]];
+            }
+            return new BICell(oCell, _oParentBICellSet);
+        }
 
         /// <summary>
         /// Returns the number of cell in the collection.

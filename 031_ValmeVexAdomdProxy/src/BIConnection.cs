@@ -109,16 +109,17 @@ namespace ValmeVex.AdomdProxy
 			ADOMDConnectionBaseObject.CleanUp(bEndSession);
 		}
 
-		public System.Data.DataSet GetSchemaDataSet(Guid oSchema, object[] oRestrictions)
+		public System.Data.DataSet GetSchemaDataSet(Guid oSchema, params object[] oRestrictions)
 		{
 			return ADOMDConnectionBaseObject.GetSchemaDataSet(oSchema, oRestrictions);
 		}
 
 		/// <summary>
-		/// Does nothing on every back end.
+		/// Asks the back end to reload its cached metadata; only the ADOMD.NET back end keeps any.
 		/// </summary>
 		public void RefreshMetadata()
 		{
+			ADOMDConnectionBaseObject.RefreshMetadata();
 		}
 
 		public void ChangeDatabase(string strDatabase)

@@ -178,6 +178,8 @@ namespace ValmeVex.AdomdProxy
             else if (AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
                 || AdomdTypeEnum.Mondrian == this.AdomdType)
             {
+                // The base returns -1 (unknown); counting starts from zero.
+                iCount = 0;
                 foreach (Microsoft.AnalysisServices.AdomdClient.CubeDef oCube in ((AdomdConnection)this._oBIConnection.ADOMDConnectionObject).Cubes)
                 {
                     // Only regular cubes are loaded; dimension cubes are skipped.

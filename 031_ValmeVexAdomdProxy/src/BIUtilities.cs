@@ -64,12 +64,13 @@ namespace ValmeVex.AdomdProxy
             get
             {
                 string strProvider = string.Empty;
-                // Major version 9 maps to MSOLAP.3 and 10 maps to MSOLAP.4; any other version
-                // returns an empty string.
+                // Major version 9 maps to MSOLAP.3 and 10 or later (the 19.x client) maps to
+                // MSOLAP.4; any older version returns an empty string.
                 switch (MSAdomdClientVersion.Major)
                 {
                     case 9: strProvider = "MSOLAP.3"; break;
                     case 10: strProvider = "MSOLAP.4"; break;
+                    default: if (MSAdomdClientVersion.Major > 10) strProvider = "MSOLAP.4"; break;
                 }
                 return strProvider;
             }
@@ -138,7 +139,12 @@ namespace ValmeVex.AdomdProxy
         /// Member order sets the numeric values (AdomdClientV9 is 0), so reordering changes any
         /// value stored as a number.
         /// </summary>
-        Mondrian // added so all property and method info that was similar to the V9 Connection and Cube could reside in 1 class
+        Mondrian, // added so all property and method info that was similar to the V9 Connection and Cube could reside in 1 class
+        // Other spellings of AdomdClientV9 used across the proxies; placed after Mondrian so the
+        // numbers above stay as they are.
+        ADODBV9 = AdomdClientV9,
+        ADOMDClient9 = AdomdClientV9,
+        ADOMDclientV9 = AdomdClientV9
     }
 
     #endregion
