@@ -266,10 +266,11 @@ public class IAForms
         String msgID = getMessage(theForm.Name + ":" + ((Control)sender).Name);
         if (msgID != "")
         {
-            // Newlines are turned back into ` before the text is passed to TerminologyManager and
-            // showHelp.
+            // Newlines are turned back into ` for the TerminologyManager lookup (its file holds one
+            // text a line), then into newlines again, the line break showHelp splits on.
             msgID = msgID.Replace("\n", "`");
             msgID = TerminologyManager._MSG_(TerminologyManager.TextType.BLANK, msgID);
+            msgID = msgID.Replace("`", "\n");
             contextHelp.showHelp(hlpevent.MousePos.X, hlpevent.MousePos.Y, msgID);
         }
 

@@ -73,7 +73,8 @@ namespace IAHelp
             }
 
             l.Width = Convert.ToInt32(w + 1);
-            l.Height = Convert.ToInt32(h + 1);
+            // Two pixels more for the label's single border, or the last line has no room and is not drawn.
+            l.Height = Convert.ToInt32(h + 3);
             p.Width = l.Width;
             p.Height = l.Height;
             p.Visible = true;

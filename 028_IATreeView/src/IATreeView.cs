@@ -58,7 +58,7 @@ namespace IATreeView
                 }
             }
 
-            tt.SetToolTip(butOrder, TerminologyManager._MSG_(TerminologyManager.TextType.Tooltip,"Click to order members"));
+            tt.SetToolTip(butOrder, TerminologyManager._MSG_(TerminologyManager.TextType.TOOLTIP,"Click to order members"));
 
             p_sel = new ArrayList();
             HideSelection = true;
@@ -739,12 +739,12 @@ namespace IATreeView
         private void TranslateTexts()
         {
 
-            this.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Title, this.Text); 		
+            this.Text = TerminologyManager._MSG_(TerminologyManager.TextType.TITLE, this.Text); 		
 
-            this.label1.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Label, this.label1.Text); 		
-            this.butCancel.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Button, this.butCancel.Text); 		
-            this.butOK.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Button, this.butOK.Text); 		
-            this.colHeader.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Button, this.colHeader.Text); 
+            this.label1.Text = TerminologyManager._MSG_(TerminologyManager.TextType.LABEL, this.label1.Text); 		
+            this.butCancel.Text = TerminologyManager._MSG_(TerminologyManager.TextType.BUTTON, this.butCancel.Text); 		
+            this.butOK.Text = TerminologyManager._MSG_(TerminologyManager.TextType.BUTTON, this.butOK.Text); 		
+            this.colHeader.Text = TerminologyManager._MSG_(TerminologyManager.TextType.BUTTON, this.colHeader.Text); 
 		}
 
         #endregion

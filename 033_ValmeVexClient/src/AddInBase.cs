@@ -13,6 +13,10 @@ namespace ValmeVex.Client
             IAReporter,
             IACalcVis,
             IADataEntry,
+            // The names 006 and 022 use for the same add-ins.
+            Add_In = IACalcVis,
+            ExcelAddIn = IAReporter,
+            DataEntry = IADataEntry,
         }
 
         /// <summary>
