@@ -75,6 +75,13 @@ namespace FensaTec.Wrapper {
       [return: MarshalAs(UnmanagedType.Interface)]
       public virtual extern valbeRenEntityCollection GetCollection(
          [In, MarshalAs(UnmanagedType.BStr)] string EntityName);
+      public virtual extern bool DeleteRecord { set; }
+      public virtual extern string IdField { get; }
+      public virtual extern string OrderBy { get; set; }
+      public virtual extern int RecordCount { get; }
+      public virtual extern int RecordID { get; }
+      public virtual extern bool eof { get; }
+      public virtual extern object this[[In, MarshalAs(UnmanagedType.BStr)] string FieldName] { get; set; }
    }
 
    /// <summary>
@@ -163,6 +170,7 @@ namespace FensaTec.Wrapper {
       [DispId(23), MethodImplAttribute(MethodImplOptions.InternalCall)]
       public virtual extern void RemoveLookup(
          [In, MarshalAs(UnmanagedType.BStr)] string Item);
+      public virtual extern bool DisplayForm { get; set; }
    }
 
    /// <summary>
@@ -236,6 +244,7 @@ namespace FensaTec.Wrapper {
       [DispId(7), MethodImplAttribute(MethodImplOptions.InternalCall)]
       public virtual extern void DeleteEntry(
          [In, MarshalAs(UnmanagedType.BStr)] string EntryName);
+      public virtual extern bool DisplayForm { get; set; }
    }
 
    [
@@ -263,6 +272,11 @@ namespace FensaTec.Wrapper {
       [return: MarshalAs(UnmanagedType.BStr)]
       public virtual extern string LockData(
          [Optional, In, MarshalAs(UnmanagedType.Struct)] object Arg);
+      public virtual extern bool DisplayForm { get; set; }
+      public virtual extern string DirectoryPath { get; set; }
+      public virtual extern string FileName { get; set; }
+      public virtual extern bool ProperCase { get; set; }
+      public virtual extern bool Translate { get; set; }
    }
 
    [ComImport,

@@ -47,6 +47,7 @@ namespace FensaTec.Wrapper
         public virtual extern void AddButton([MarshalAs(UnmanagedType.BStr), In] string ButtonString);
         [DispId(0x210), MethodImpl(MethodImplOptions.InternalCall)]
         public virtual extern void DeleteBlock([MarshalAs(UnmanagedType.BStr), In] string BlockName);
+        public virtual extern bool DisplayForm { get; set; }
     }
 
     /// <summary>
@@ -68,6 +69,7 @@ namespace FensaTec.Wrapper
         public virtual extern IEnumerator GetEnumerator();
         [MethodImpl(MethodImplOptions.InternalCall)][return: MarshalAs(UnmanagedType.BStr)][DispId(0x24c)]
         public virtual extern string LockData([In, Optional, MarshalAs(UnmanagedType.Struct)] object Arg);
+        public virtual extern bool DisplayForm { get; set; }
     }
 
     [ComImport, Guid("904855E9-71CF-4CAF-B931-54AB328F4AA5"), TypeLibType((short) 2), ClassInterface(ClassInterfaceType.None), DefaultMember("Name")]
@@ -81,6 +83,7 @@ namespace FensaTec.Wrapper
         public virtual extern IEnumerator GetEnumerator();
         [DispId(0x24c)][return: MarshalAs(UnmanagedType.BStr)][MethodImpl(MethodImplOptions.InternalCall)]
         public virtual extern string LockData([In, Optional, MarshalAs(UnmanagedType.Struct)] object Arg);
+        public virtual extern bool DisplayForm { get; set; }
     }
 
     /// <summary>
@@ -188,5 +191,28 @@ namespace FensaTec.Wrapper
         public virtual extern bool ChartTitle([MarshalAs(UnmanagedType.BStr), In] string Text);
         [DispId(0x99), MethodImpl(MethodImplOptions.InternalCall)]
         public virtual extern bool ManualChartEntry([In, MarshalAs(UnmanagedType.BStr)] string Values, [In] bool MakeNull);
+        public virtual extern bool DisplayForm { get; set; }
+        public virtual extern int BarWidthPerc { get; set; }
+        public virtual extern string DateTimeFormat { get; set; }
+        public virtual extern bool DifferentColors { get; set; }
+        public virtual extern string LabelX { get; set; }
+        public virtual extern string LabelY { get; set; }
+        public virtual extern bool LegendOnly { get; set; }
+        public virtual extern int MaxX { get; set; }
+        public virtual extern int MaxY { get; set; }
+        public virtual extern int MinX { get; set; }
+        public virtual extern int MinY { get; set; }
+        public virtual extern string SQLText { get; set; }
+        public virtual extern string XLProp { get; set; }
+        public virtual extern string XProp { get; set; }
+        public virtual extern string YProp { get; set; }
+        public virtual extern int Border { get; set; }
+        public virtual extern string Description { get; set; }
+        public virtual extern int ImageHeight { get; set; }
+        public virtual extern int ImageWidth { get; set; }
+        public virtual extern bool SaveAsGifs { get; set; }
+        public virtual extern string Value { get; set; }
+        public virtual extern int hSpace { get; set; }
+        public virtual extern int vSpace { get; set; }
     }
 }

@@ -140,6 +140,17 @@ namespace FensaTec.Wrapper
         public virtual extern bool PipelineStyle([MarshalAs(UnmanagedType.BStr), In] string Mode, [MarshalAs(UnmanagedType.BStr), In] string Value);
         [MethodImpl(MethodImplOptions.InternalCall), DispId(3)]
         public virtual extern bool ChooseBackground([In] int Value);
+        public virtual extern bool DisplayForm { get; set; }
+        public virtual extern int Border { get; set; }
+        public virtual extern string Description { get; set; }
+        public virtual extern int ImageHeight { get; set; }
+        public virtual extern int ImageWidth { get; set; }
+        public virtual extern bool SaveAsGifs { get; set; }
+        public virtual extern string Value { get; set; }
+        public virtual extern int hSpace { get; set; }
+        public virtual extern int vSpace { get; set; }
+        public virtual extern string Pipe_Summary { get; set; }
+        public virtual extern int Selected { get; set; }
     }
 
     /// <summary>
@@ -169,6 +180,9 @@ namespace FensaTec.Wrapper
         [MethodImpl(MethodImplOptions.InternalCall), DispId(10)]
         public virtual extern void NextRecord();
 
+        public virtual extern IeWareFieldValues FieldValue { get; }
+        public virtual extern string SQL { set; }
+        public virtual extern bool eof { get; }
     }
 
     /// <summary>
@@ -211,6 +225,13 @@ namespace FensaTec.Wrapper
         /// </summary>
         [MethodImpl(MethodImplOptions.InternalCall), DispId(14)]
         public virtual extern void SetWorkflowInfo([MarshalAs(UnmanagedType.BStr), In] string vWorkflowName, [MarshalAs(UnmanagedType.BStr), In] string vWorkflowState);
+        public virtual extern bool DeleteRecord { set; }
+        public virtual extern string IdField { get; }
+        public virtual extern string OrderBy { get; set; }
+        public virtual extern int RecordCount { get; }
+        public virtual extern int RecordID { get; }
+        public virtual extern bool eof { get; }
+        public virtual extern object this[[In, MarshalAs(UnmanagedType.BStr)] string FieldName] { get; set; }
     }
 
 

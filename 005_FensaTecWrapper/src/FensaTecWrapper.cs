@@ -155,6 +155,14 @@ namespace FensaTec.Wrapper
 
         [DispId(149), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         bool TextOutCenter([In] int Left, [In] int Top, [In] int Right, [In] int Bottom, [In, MarshalAs(UnmanagedType.BStr)] string Text, [In] bool Transparent, [In] bool Ellipse);
+        int Border { get; set; }
+        int ImageHeight { get; set; }
+        int ImageWidth { get; set; }
+        int hSpace { get; set; }
+        int vSpace { get; set; }
+        string Description { get; set; }
+        string Value { get; set; }
+        bool SaveAsGifs { get; set; }
     }
 
     /// <summary>
@@ -338,6 +346,14 @@ namespace FensaTec.Wrapper
         [DispId(588), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string LockData([In, Optional, MarshalAs(UnmanagedType.Struct)] object Arg);
+        int HorizontalMaximum { get; set; }
+        int HorizontalMinimum { get; set; }
+        int VerticalMaximum { get; set; }
+        int VerticalMinimum { get; set; }
+        int ScrollSpeed { get; set; }
+        string NewsFamily { get; set; }
+        string StyleSheet { get; set; }
+        string Title { get; set; }
     }
 }
 

@@ -49,6 +49,7 @@ namespace FensaTec.Wrapper
         [return: MarshalAs(UnmanagedType.BStr)]
         [MethodImpl(MethodImplOptions.InternalCall)]
         string LockData([Optional, In, MarshalAs(UnmanagedType.Struct)] object Arg);
+        bool DisplayForm { get; set; }
     }
 
     /// <summary>
@@ -383,6 +384,20 @@ namespace FensaTec.Wrapper
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(0x99)]
         bool ManualChartEntry([In, MarshalAs(UnmanagedType.BStr)] string Values, [In] bool MakeNull);
+        int BarWidthPerc { get; set; }
+        int MaxX { get; set; }
+        int MaxY { get; set; }
+        int MinX { get; set; }
+        int MinY { get; set; }
+        string DateTimeFormat { get; set; }
+        string LabelX { get; set; }
+        string LabelY { get; set; }
+        string SQLText { get; set; }
+        string XLProp { get; set; }
+        string YProp { get; set; }
+        string XProp { get; set; }
+        bool DifferentColors { get; set; }
+        bool LegendOnly { get; set; }
     }
 
     /// <summary>

@@ -252,6 +252,10 @@ namespace FensaTec.Wrapper
         [DispId(588)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string LockData([MarshalAs(UnmanagedType.Struct), Optional, In] object Arg);
+        string DirectoryPath { get; set; }
+        string FileName { get; set; }
+        bool Translate { get; set; }
+        bool ProperCase { get; set; }
     }
 }
 

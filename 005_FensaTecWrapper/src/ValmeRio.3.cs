@@ -47,6 +47,14 @@ namespace FensaTec.Wrapper
 
         [DispId(18)]
         void RemoveRecipient([MarshalAs(UnmanagedType.BStr)] [In] string Address);
+        string mAddressFrom { get; set; }
+        string mBody { get; set; }
+        string mNameFrom { get; set; }
+        string mSubject { get; set; }
+        string mErrorMessage { get; }
+        bool mSentOK { get; }
+        bool mShowBCC { get; set; }
+        bool mShowCC { get; set; }
     }
 
     /// <summary>

@@ -127,6 +127,8 @@ namespace FensaTec.Wrapper
         bool PipelineStyle([In, MarshalAs(UnmanagedType.BStr)] string Mode, [In, MarshalAs(UnmanagedType.BStr)] string Value);
         [DispId(3), MethodImpl(MethodImplOptions.InternalCall)]
         bool ChooseBackground([In] int Value);
+        string Pipe_Summary { get; set; }
+        int Selected { get; set; }
     }
 
     /// <summary>
@@ -153,6 +155,9 @@ namespace FensaTec.Wrapper
         IEnumerator GetEnumerator();
         [DispId(10), MethodImpl(MethodImplOptions.InternalCall)]
         void NextRecord();
+        bool eof { get; }
+        string SQL { set; }
+        IeWareFieldValues FieldValue { get; }
     }
     [Guid("B55EDAB3-68F8-44BB-8961-D6F8E9EDD4DC"), TypeLibType(0x1040), ComImport]
     public interface IeWareRecord : IEnumerable
@@ -189,6 +194,13 @@ namespace FensaTec.Wrapper
         void SetUpdateQuery();
         [DispId(14), MethodImpl(MethodImplOptions.InternalCall)]
         void SetWorkflowInfo([In, MarshalAs(UnmanagedType.BStr)] string vWorkflowName, [In, MarshalAs(UnmanagedType.BStr)] string vWorkflowState);
+        bool DeleteRecord { set; }
+        bool eof { get; }
+        string IdField { get; }
+        int RecordCount { get; }
+        int RecordID { get; }
+        string OrderBy { get; set; }
+        object this[[In, MarshalAs(UnmanagedType.BStr)] string FieldName] { get; set; }
     }
     [Guid("B8446E29-2CB8-11D5-A96E-005004A81B13"), TypeLibType(0x1040), ComImport]
     public interface IeWareReportBlock

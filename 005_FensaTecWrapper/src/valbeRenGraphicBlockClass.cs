@@ -167,5 +167,14 @@ namespace FensaTec.Wrapper
 		/// </summary>
 		[MethodImpl(MethodImplOptions.InternalCall), DispId(0x95)]
 		public virtual extern bool TextOutCenter([In] int Left, [In] int Top, [In] int Right, [In] int Bottom, [In, MarshalAs(UnmanagedType.BStr)] string Text, [In] bool Transparent, [In] bool Ellipse);
+	    public virtual extern bool DisplayForm { get; set; }
+	    public virtual extern int Border { get; set; }
+	    public virtual extern string Description { get; set; }
+	    public virtual extern int ImageHeight { get; set; }
+	    public virtual extern int ImageWidth { get; set; }
+	    public virtual extern bool SaveAsGifs { get; set; }
+	    public virtual extern string Value { get; set; }
+	    public virtual extern int hSpace { get; set; }
+	    public virtual extern int vSpace { get; set; }
 	}
 }

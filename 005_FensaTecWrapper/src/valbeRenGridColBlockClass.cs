@@ -33,5 +33,6 @@ namespace FensaTec.Wrapper
 		[MethodImpl(MethodImplOptions.InternalCall), DispId(588)]
 		[return: MarshalAs(UnmanagedType.BStr)]
 		public virtual extern string LockData([In, Optional, MarshalAs(UnmanagedType.Struct)] object Arg);
+	    public virtual extern bool DisplayForm { get; set; }
 	}
 }

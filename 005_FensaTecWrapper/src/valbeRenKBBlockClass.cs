@@ -32,5 +32,6 @@ namespace FensaTec.Wrapper
 		[DispId(588), MethodImpl(MethodImplOptions.InternalCall)]
 		[return: MarshalAs(UnmanagedType.BStr)]
 		public virtual extern string LockData([In, Optional, MarshalAs(UnmanagedType.Struct)] object Arg);
+	    public virtual extern bool DisplayForm { get; set; }
 	}
 }

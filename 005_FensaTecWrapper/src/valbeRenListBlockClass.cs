@@ -67,5 +67,6 @@ namespace FensaTec.Wrapper
 
 		[DispId(9), MethodImpl(MethodImplOptions.InternalCall)]
 		public virtual extern void DeleteGridCol([In, MarshalAs(UnmanagedType.BStr)] string ColName);
+	    public virtual extern bool DisplayForm { get; set; }
 	}
 }

@@ -42,4 +42,13 @@ public class valbeRenMarqueeBlockClass : IeWareMarqueeBlock, valbeRenMarqueeBloc
     [DispId(588)]
     [return: MarshalAs(UnmanagedType.BStr)]
     extern virtual public string LockData([In][Optional][MarshalAs(UnmanagedType.Struct)] object Arg);
+    public virtual extern bool DisplayForm { get; set; }
+    public virtual extern int HorizontalMaximum { get; set; }
+    public virtual extern int HorizontalMinimum { get; set; }
+    public virtual extern string NewsFamily { get; set; }
+    public virtual extern int ScrollSpeed { get; set; }
+    public virtual extern string StyleSheet { get; set; }
+    public virtual extern string Title { get; set; }
+    public virtual extern int VerticalMaximum { get; set; }
+    public virtual extern int VerticalMinimum { get; set; }
 }

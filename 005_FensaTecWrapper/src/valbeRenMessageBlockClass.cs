@@ -57,4 +57,13 @@ public class valbeRenMessageBlockClass : IeWareMessageBlock, valbeRenMessageBloc
     [DispId(17)]
     [MethodImpl(MethodImplOptions.InternalCall)]
     extern virtual public void AddRecipient([In][MarshalAs(UnmanagedType.BStr)] string Address, [In][MarshalAs(UnmanagedType.BStr)] string Name, [In][MarshalAs(UnmanagedType.BStr)] string MsgType);
+    public virtual extern bool DisplayForm { get; set; }
+    public virtual extern string mAddressFrom { get; set; }
+    public virtual extern string mBody { get; set; }
+    public virtual extern string mErrorMessage { get; }
+    public virtual extern string mNameFrom { get; set; }
+    public virtual extern bool mSentOK { get; }
+    public virtual extern bool mShowBCC { get; set; }
+    public virtual extern bool mShowCC { get; set; }
+    public virtual extern string mSubject { get; set; }
 }

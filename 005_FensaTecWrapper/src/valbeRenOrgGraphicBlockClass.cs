@@ -199,4 +199,13 @@ public class valbeRenOrgGraphicBlockClass : IeWareOrgGraphicBlock, valbeRenOrgGr
     [MethodImpl(MethodImplOptions.InternalCall)]
     [return: MarshalAs(UnmanagedType.BStr)]
     extern virtual public string OrgTree([In][MarshalAs(UnmanagedType.BStr)] string Mode, [In][MarshalAs(UnmanagedType.BStr)] string Value);
+    public virtual extern bool DisplayForm { get; set; }
+    public virtual extern int Border { get; set; }
+    public virtual extern string Description { get; set; }
+    public virtual extern int ImageHeight { get; set; }
+    public virtual extern int ImageWidth { get; set; }
+    public virtual extern bool SaveAsGifs { get; set; }
+    public virtual extern string Value { get; set; }
+    public virtual extern int hSpace { get; set; }
+    public virtual extern int vSpace { get; set; }
 }

@@ -5,7 +5,6 @@ using FensaTec.Data;
 using FensaTec.HTML;
 using FensaTec.Utils;
 using FensaTec.UI;
-using FensaTec.Validation;
 using FensaTec.WebObject;
 
 using RelatedEntities.Common;

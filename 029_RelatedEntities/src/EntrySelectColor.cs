@@ -5,7 +5,6 @@ using FensaTec.Data;
 using FensaTec.HTML;
 using FensaTec.UI;
 using FensaTec.Utils;
-using FensaTec.Validation;
 using FensaTec.WebObject;
 
 namespace RelatedEntities

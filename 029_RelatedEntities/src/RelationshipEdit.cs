@@ -6,7 +6,6 @@ using FensaTec.WebObject;
 using FensaTec.Data;
 using FensaTec.HTML;
 using FensaTec.Controls;
-using FensaTec.Validation;
 using FensaTec.Utils;
 
 using RelatedEntities.Common;

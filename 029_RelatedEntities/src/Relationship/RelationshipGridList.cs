@@ -5,7 +5,6 @@ using System.Xml.XPath;
 using System.Collections.Generic;
 
 using FensaTec.WebObject;
-using FensaTec.Adm;
 using FensaTec.Data;
 using FensaTec.Utils;
 using FensaTec.Controls;
@@ -26,13 +25,15 @@ namespace RelatedEntities.Relationship
 		private int Entity1Id;
 		private string EntityName;
 		private string LinkType;
+		private string Entity1Name;
 		// Constructor
-		public RelationshipGridList( Web aOwner, int aEntity1Id, string aEntityName, string aLinkType)
+		public RelationshipGridList( Web aOwner, int aEntity1Id, string aEntityName, string aLinkType, string aEntity1Name)
 		{
 			Owner = aOwner;
 			Entity1Id = aEntity1Id;
 			EntityName = aEntityName;
 			LinkType = aLinkType;
+			Entity1Name = aEntity1Name;
 
 		}
 
@@ -44,7 +45,7 @@ namespace RelatedEntities.Relationship
 		{
 			QuerySelect query = Owner.GetQuery();
 
-			RelationshipHelper.OpenListRelatedEntityDataQuery(Owner, EntityName, LinkType, Entity1Id, query);
+			RelationshipHelper.OpenListRelatedEntityDataQuery(Owner, Entity1Name, EntityName, LinkType, Entity1Id, query);
             if (query.Eof())
                 return "";
             else 
@@ -109,7 +110,8 @@ namespace RelatedEntities.Relationship
 				list.SelectSql = "SELECT * FROM " + ViewNames.ListRelatedEntityData + ", "+securityViewFields+" WHERE " + FieldNames.REnD_Entity2Id + 
 					" = " + tabInfo.IdField + " AND " + FieldNames.REnL_Entity2 + 
 					" = '" + RelationshipHelper.EscapeSqlString(EntityName) + "' AND " + FieldNames.REnL_Type + 
-					" = '" + RelationshipHelper.EscapeSqlString(LinkType) + "' AND " + FieldNames.REnD_Entity1Id + " = " + Entity1Id;
+					" = '" + RelationshipHelper.EscapeSqlString(LinkType) + "' AND " + FieldNames.REnD_Entity1Id + " = " + Entity1Id +
+					" AND " + FieldNames.REnL_Entity1 + " = '" + RelationshipHelper.EscapeSqlString(Entity1Name) + "'";
 
 				// All rows are shown on one screen, with no paging.
 				list.RowsPerScreen = lstSelectFrom.RecordCount;

@@ -5,7 +5,6 @@ using System.Xml.XPath;
 using System.Collections.Generic;
 
 using FensaTec.WebObject;
-using FensaTec.Adm;
 using FensaTec.Data;
 using FensaTec.Utils;
 using FensaTec.Controls;
@@ -126,11 +125,12 @@ namespace RelatedEntities.Relationship
 			return aValue.Replace("'", "''");
 		}
 
-		internal static void OpenListRelatedEntityDataQuery(Web aOwner, string aEntityName, string aLinkType, int aEntity1Id, QuerySelect aQuery)
+		internal static void OpenListRelatedEntityDataQuery(Web aOwner, string aEntity1Name, string aEntityName, string aLinkType, int aEntity1Id, QuerySelect aQuery)
 		{
 			aQuery.SQLCommand = "SELECT * FROM " + ViewNames.ListRelatedEntityData + " WHERE " + FieldNames.REnL_Entity2 + 
 				" = '" + EscapeSqlString(aEntityName) + "' AND " + FieldNames.REnL_Type + 
-				" = '" + EscapeSqlString(aLinkType) + "' AND " + FieldNames.REnD_Entity1Id + " = " + aEntity1Id.ToString();
+				" = '" + EscapeSqlString(aLinkType) + "' AND " + FieldNames.REnD_Entity1Id + " = " + aEntity1Id.ToString()
+				+ " AND " + FieldNames.REnL_Entity1 + " = '" + EscapeSqlString(aEntity1Name) + "'";
 			aQuery.ExecuteReader();
 		}
 

@@ -259,7 +259,7 @@ namespace RelatedEntities.Relationship
 				foreach (KeyValuePair<String, String> translation in relEntitiesLookupFamily)
 				{
 					// One grid per related entity in the RelatedEntities caption family.
-					hGrids.Add(new RelationshipGridList(this, Entity1Id, translation.Key, relationshipType));
+					hGrids.Add(new RelationshipGridList(this, Entity1Id, translation.Key, relationshipType, Helper.GetTableName(lTabInfo)));
 				}
 				
 				Int32 counter = 0;

@@ -109,7 +109,7 @@ namespace RelatedEntities.Relationship
 
         private string SelectDeselectAllJavaScript()
         {
-            return "var selected=false;for(i=0;i<document.EntryForm.length;i++) {if (elements[i].name=='hInputSelectDeselect') {selected=document.EntryForm.elements[i].checked;break;}}for(i=0;i<document.EntryForm.length;i++) {if (elements[i].name=='_CKBX" + Common.FieldNames.REnD_Deleted + "') {document.EntryForm.elements[i].checked=selected;}}";
+            return "var selected=false;for(i=0;i<document.EntryForm.length;i++) {if (document.EntryForm.elements[i].name=='hInputSelectDeselect') {selected=document.EntryForm.elements[i].checked;break;}}for(i=0;i<document.EntryForm.length;i++) {if (document.EntryForm.elements[i].name=='_CKBX" + Common.FieldNames.REnD_Deleted + "') {document.EntryForm.elements[i].checked=selected;}}";
         }
 
         private string DeleteFieldJavaScript()

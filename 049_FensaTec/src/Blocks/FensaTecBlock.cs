@@ -31,7 +31,7 @@ namespace FensaTec.Blocks
 				{
 					// Releases the COM block when the wrapper is finalized. Failures are only
 					// logged, so finalization never throws.
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(baseCrmBlock);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(baseCrmBlock)) System.Runtime.InteropServices.Marshal.ReleaseComObject(baseCrmBlock);
 				}
 			}
 			catch(Exception e)

@@ -1,4 +1,5 @@
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.Blocks
 {

@@ -1,5 +1,6 @@
 using System;
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.Controls
 {
@@ -48,7 +49,7 @@ namespace FensaTec.Controls
 			try
 			{
 				if( iBaseEntry != null )
-					System.Runtime.InteropServices.Marshal.ReleaseComObject( iBaseEntry );
+					if (System.Runtime.InteropServices.Marshal.IsComObject(iBaseEntry)) System.Runtime.InteropServices.Marshal.ReleaseComObject( iBaseEntry );
 			}
 			catch( Exception ex )
 			{

@@ -1,5 +1,6 @@
 using FensaTec.Data;
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.Controls
 {

@@ -1,6 +1,7 @@
 using FensaTec.Data;
 using FensaTec.UI;
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.Controls
 {

@@ -4,6 +4,7 @@ using FensaTec.UI;
 using FensaTec.Wrapper;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
+using Sage;
 
 namespace FensaTec.Controls
 {
@@ -72,7 +73,7 @@ namespace FensaTec.Controls
             try
             {
                 if (_entryGroup != null)
-                    Marshal.ReleaseComObject(_entryGroup);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(_entryGroup)) Marshal.ReleaseComObject(_entryGroup);
             }
             catch (System.Exception ex)
             {

@@ -1,6 +1,7 @@
 using System;
 using FensaTec.Wrapper;
 using FensaTec.HTML;
+using Sage;
 
 namespace FensaTec.Controls
 {

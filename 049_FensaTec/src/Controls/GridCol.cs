@@ -1,5 +1,6 @@
 using System;
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.Controls
 {
@@ -54,7 +55,7 @@ namespace FensaTec.Controls
 			try
 			{
 				if( _gridCol != null )
-					System.Runtime.InteropServices.Marshal.ReleaseComObject( ( Object ) _gridCol );
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_gridCol)) System.Runtime.InteropServices.Marshal.ReleaseComObject( ( Object ) _gridCol );
 			}
 			catch( Exception ex )
 			{

@@ -19,7 +19,7 @@ namespace FensaTec.Controls
 		/// <summary>Constructor</summary>
 		/// <param name="fieldName">the name of the field in the grid to which this column stands for</param>
 		public GridColCheckBox( string fieldName )
-			: base( fieldName, FensaTec.Controls.EntryTypes.CheckBox )
+			: base( fieldName, Sage.EntryTypes.CheckBox )
 		{
 			// The "as" cast gives null if the created column is not a check box, and the
 			// properties below would then throw.

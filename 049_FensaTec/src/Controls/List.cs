@@ -51,7 +51,7 @@ namespace FensaTec.Controls
 				// here is logged, not thrown.
 				if (_list != null)
 				{
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(_list);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_list)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_list);
 				}
 			}
 			catch(Exception e)

@@ -24,7 +24,7 @@ namespace FensaTec.Data
 			{
 				if (FEntityCollection!=null)
 				{
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(FEntityCollection);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(FEntityCollection)) System.Runtime.InteropServices.Marshal.ReleaseComObject(FEntityCollection);
 				}
 			}
 			catch(Exception e)

@@ -34,7 +34,7 @@ namespace FensaTec.Data
             try
             {
 				if( _querySelect != null )
-					System.Runtime.InteropServices.Marshal.ReleaseComObject( ( Object ) _querySelect );
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_querySelect)) System.Runtime.InteropServices.Marshal.ReleaseComObject( ( Object ) _querySelect );
             }
             catch( Exception ex )
             {

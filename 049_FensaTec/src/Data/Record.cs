@@ -48,7 +48,7 @@ namespace FensaTec.Data
             try 
             {
                 if(_record != null) 
-                    Marshal.ReleaseComObject(_record);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(_record)) Marshal.ReleaseComObject(_record);
 
             }
              catch(Exception ex)

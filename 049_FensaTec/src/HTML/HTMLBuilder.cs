@@ -1,5 +1,6 @@
 using System;
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.HTML
 {

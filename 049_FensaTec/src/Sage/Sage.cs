@@ -22,6 +22,8 @@ namespace Sage {
 		Edit = 1,
 		Insert = 2,
 		Delete = 3,
+		/// <summary>The read right, as View.</summary>
+		SELECT = View,
 	};
 	
 	/// <summary>
@@ -323,6 +325,8 @@ namespace Sage {
         [Description("dotnetfunc")] DotNetFunction = 252,
         [Description("SearchNumericOperators")] SearchNumericOperators = 253,
         [Description("KeywordPopupWindow")] KeywordPopupWindow = 254,
+        /// <summary>The session key of the tab group the entity tab was opened from.</summary>
+        sArg_TabGroup = 255,
     };
 
 	/// <summary>
@@ -481,9 +485,12 @@ namespace Sage {
 		PreDelete	= 3,	
 		PostDelete	= 4,	
 		/// <summary>
-		/// Code that casts an int to Mode can receive 5, which has no named member here.
+		/// Query by example (search): there is no single record in this mode.
 		/// </summary>
+		QBE			= 5,
 		Clear		= 6,
+		/// <summary>An entry group built as a new screen; the host never posts it.</summary>
+		New			= 7,
 
 	};
 

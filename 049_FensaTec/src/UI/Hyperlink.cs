@@ -1,5 +1,3 @@
-using FensaTec.Script;
-using FensaTec.Web;
 using FensaTec.Wrapper;
 
 namespace FensaTec.UI

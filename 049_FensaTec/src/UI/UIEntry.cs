@@ -1,7 +1,7 @@
 #region Using Directives
 using FensaTec.Utils;
-using FensaTec.UI.Controls;
 using FensaTec.HTML;
+using Sage;
 #endregion
 
 namespace FensaTec.UI

@@ -4,6 +4,7 @@ using FensaTec.WebObject;
 using FensaTec.Controls;
 using FensaTec.Errors;
 using FensaTec.Blocks;
+using Sage;
 
 namespace FensaTec.Utils
 {

@@ -20,7 +20,7 @@ namespace FensaTec.Utils
 		{
 			try
 			{
-				if (_tableInfo != null) System.Runtime.InteropServices.Marshal.ReleaseComObject(_tableInfo);
+				if (_tableInfo != null) if (System.Runtime.InteropServices.Marshal.IsComObject(_tableInfo)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_tableInfo);
 			}
 			catch (System.Exception ex)
 			{

@@ -39,7 +39,7 @@ namespace FensaTec.Utils
                 {
                     // Runs on the finalizer thread; any failure is logged rather than thrown,
                     // since an exception escaping a finalizer would end the process.
-                    Marshal.ReleaseComObject(_translationFamily);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(_translationFamily)) Marshal.ReleaseComObject(_translationFamily);
                 }
             }
             catch (System.Exception ex)

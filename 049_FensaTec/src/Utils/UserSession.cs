@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using Sage;
 
 
 namespace FensaTec.Utils

@@ -1,12 +1,12 @@
 using System;
 using FensaTec.Controls;
 using FensaTec.Utils;
-using FensaTec.Security;
 using FensaTec.Errors;
 using FensaTec.Wrapper;
 using FensaTec.Data;
 using FensaTec.Blocks;
 using FensaTec.UI;
+using Sage;
 
 
 namespace FensaTec.WebObject

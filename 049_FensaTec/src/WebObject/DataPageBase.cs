@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using _RES = FensaTec.Captions;
+using _RES = Sage.Captions;
 using myWeb = FensaTec.WebObject.Web;
 using FensaTec.Utils;
 using FensaTec.HTML;
@@ -9,6 +9,7 @@ using FensaTec.Data;
 using FensaTec.Errors;
 using FensaTec.Wrapper;
 using FensaTec.UI;
+using Sage;
 
 namespace FensaTec.WebObject
 {
@@ -453,6 +454,8 @@ namespace FensaTec.WebObject
 						CRMWrapper.ICrmWebPage.AddTabHead( _title );
 				}
 				
+				if( BodyContents.Length > 0 )
+					AddContent( BodyContents.ToString() );
 				AddContent( HTML.Form() );
 				AddContent( HTML.InputHidden( "HiddenMode", "" ) );
 				// The hidden page type is posted back so the server can route the next request to

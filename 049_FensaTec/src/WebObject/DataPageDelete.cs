@@ -1,15 +1,13 @@
 using System;
-using FensaTec.Script;
 using FensaTec.UI;
 using FensaTec.WebObject;
 using FensaTec.Utils;
-using FensaTec.Api;
 using FensaTec.Wrapper;
 using FensaTec.Controls;
 using FensaTec.Data;
 using FensaTec.Errors;
 using FensaTec.HTML;
-using FensaTec.Web;
+using Sage;
 
 namespace FensaTec.WebObject
 {

@@ -1,15 +1,13 @@
 using System;
-using FensaTec.Script;
 using FensaTec.UI;
 using FensaTec.WebObject;
 using FensaTec.Utils;
-using FensaTec.Api;
 using FensaTec.Wrapper;
 using FensaTec.Controls;
 using FensaTec.Data;
 using FensaTec.Errors;
 using FensaTec.HTML;
-using FensaTec.Web;
+using Sage;
 
 
 namespace FensaTec.WebObject
@@ -133,7 +131,7 @@ namespace FensaTec.WebObject
         {
             // The delete button is shown only when the flag is set and the current user has delete
             // rights over this record's territory, assignee, team and creator.
-            if (DeleteButton && (CurrentUser.IsInRange(FensaTec.Api.PermissionType.Delete, EntityName, TerritoryId, AssignedToUserId, AssignedToTeamId, CreatedByUserId)))
+            if (DeleteButton && (CurrentUser.IsInRange(Sage.PermissionType.Delete, EntityName, TerritoryId, AssignedToUserId, AssignedToTeamId, CreatedByUserId)))
             {
                 string url = UrlDotNet(ThisDotNetDll, DeleteMethod);
                 AddUrlButton("Delete", "Delete.gif", url);

@@ -4,7 +4,6 @@ using FensaTec.Controls;
 using FensaTec.UI;
 using FensaTec.Utils;
 using FensaTec.Errors;
-using FensaTec.DAL;
 using FensaTec.Wrapper;
 
 namespace FensaTec.WebObject

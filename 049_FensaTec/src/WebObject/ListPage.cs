@@ -2,10 +2,9 @@ using System;
 using FensaTec.Controls;
 using FensaTec.Data;
 using FensaTec.Errors;
-using FensaTec.DAL;
 using FensaTec.Utils;
-using FensaTec.UI.Controls;
 using FensaTec.Wrapper;
+using Sage;
 
 namespace FensaTec.WebObject
 {

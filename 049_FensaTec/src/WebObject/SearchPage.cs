@@ -8,6 +8,7 @@ using FensaTec.Blocks;
 using FensaTec.Utils;
 using FensaTec.HTML;
 using FensaTec.UI;
+using Sage;
 
 namespace FensaTec.WebObject
 {
@@ -56,7 +57,7 @@ namespace FensaTec.WebObject
         {
             try
             {
-                if (_savedSearch != null) { Marshal.ReleaseComObject(_savedSearch); }
+                if (_savedSearch != null) { if (System.Runtime.InteropServices.Marshal.IsComObject(_savedSearch)) Marshal.ReleaseComObject(_savedSearch); }
 
             }
             catch (Exception e)

@@ -7,6 +7,7 @@ using FensaTec.HTML;
 using FensaTec.Blocks;
 using FensaTec.UI;
 using System.Text;
+using Sage;
 
 namespace FensaTec.WebObject
 {
@@ -61,6 +62,9 @@ namespace FensaTec.WebObject
 		private string _entityName = "";
 
 		private int _mode = -1;
+
+		/// <summary>Text a page puts before its screen; DataPageBase renders it above the form.</summary>
+		public StringBuilder BodyContents { get; } = new StringBuilder();
 
 		/// <summary>
 		/// The html output mode. MODE_NONE, MODE_ADD, MODE_BULK, MODE_CONTENT_ONLY, MODE_DETAIL, MODE_DETAIL_READONLY, MODE_DIALOG, MODE_DISPLAY_EDIT_MESSAGE, 

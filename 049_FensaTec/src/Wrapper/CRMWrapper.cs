@@ -10,6 +10,7 @@ using FensaTec.Blocks;
 using FensaTec.Errors;
 using FensaTec.Utils;
 using FensaTec.HTML;
+using Sage;
 
 namespace FensaTec.Wrapper
 {
@@ -338,25 +339,25 @@ namespace FensaTec.Wrapper
 				{
 					// ReleaseComObject decrements the runtime-callable wrapper count; the host
 					// object is freed only when its count reaches zero.
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmMetadata);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_iCrmMetadata)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmMetadata);
 					LogDotNetMessage("Metadata Unload.");
 				}
 
 				if (_iCrmKeys != null)
 				{
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmKeys);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_iCrmKeys)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmKeys);
 					LogDotNetMessage("Keys Unload.");
 				}
 
 				if (_iCrmUserSession != null)
 				{
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmUserSession);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_iCrmUserSession)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmUserSession);
 					LogDotNetMessage("UserSession Unload.");
 				}
 
 				if (_iCrmDispatch != null)
 				{
-					System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmDispatch);
+					if (System.Runtime.InteropServices.Marshal.IsComObject(_iCrmDispatch)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmDispatch);
 					LogDotNetMessage("Dispatch Unload.");
 				}
 			}
@@ -370,7 +371,7 @@ namespace FensaTec.Wrapper
 		{
 			LogDotNetMessage("Unloading WebPage");
 			// Throws if no page was ever set, because ReleaseComObject rejects null.
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmWebPage);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(_iCrmWebPage)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_iCrmWebPage);
 		}
 		#endregion
         /////////////////

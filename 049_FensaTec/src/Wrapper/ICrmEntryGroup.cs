@@ -1,6 +1,5 @@
 using System.Runtime.InteropServices;
 using FensaTec.Wrapper;
-using FensaTec.BusinessObject;
 
 namespace FensaTec.Wrapper
 {
