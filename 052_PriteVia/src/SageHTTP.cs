@@ -114,6 +114,24 @@ namespace PriteVia
 		{
 			fStatusCode=-1;
 			fLastException=aException.Message;
+			// A reply with an error status (e.g. 401) keeps the server's status code.
+			WebException lWebException = aException as WebException;
+			if (lWebException != null && lWebException.Response is HttpWebResponse)
+				fStatusCode=(int)((HttpWebResponse)lWebException.Response).StatusCode;
+		}
+		/// <summary>
+		/// Milliseconds to wait after the reply arrives before its body is read.
+		/// </summary>
+		public int ResponseReadDelay
+		{
+			get
+			{
+				return fResponseReadDelay;
+			}
+			set
+			{
+				fResponseReadDelay = value;
+			}
 		}
 
 		#endregion
@@ -125,6 +143,7 @@ namespace PriteVia
 		private string fUser=string.Empty;
 		private string fPassword=string.Empty;
 		private bool fAuthenticate=false;
+		private int fResponseReadDelay=0;
 		//http status code
 		private int fStatusCode=0;
 		//client side exceptioon
@@ -142,6 +161,10 @@ namespace PriteVia
 		}
 		public SageHTTP()
 		{
+		}
+		public SageHTTP(string aUrl)
+		{
+			fUrl = aUrl;
 		}
 
 		/// <summary>
@@ -283,11 +306,15 @@ namespace PriteVia
 			// status kept.
 			if(fStatusCode==(int)HttpStatusCode.OK)
 			{
+				if(fResponseReadDelay>0)
+					System.Threading.Thread.Sleep(fResponseReadDelay);
 				//Get the response stream
 				Stream stream =HTTPWebResponse.GetResponseStream();
 				StreamReader reader=new StreamReader(stream,Encoding.UTF8);
 				response=reader.ReadToEnd();
 			}
+			// Closing the reply frees the connection for the next request to the same server.
+			HTTPWebResponse.Close();
 			return response;
 		}
 

@@ -1,7 +1,6 @@
 using System;
 using Sage.Utilities;
 using Sage.ExceptionHandling;
-using Sage.Utilities.Metrics;
 
 namespace Sage.CrmOtlPlugin
 {

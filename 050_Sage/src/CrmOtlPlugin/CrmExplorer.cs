@@ -1,7 +1,7 @@
 using System;
 using Microsoft.Office.Interop.Outlook;
+using Exception = System.Exception;
 using Microsoft.Office.Core;
-using Sage.Exceptions;
 using Sage.ExceptionHandling;
 using Sage.OtlSyncFramework;
 
@@ -39,6 +39,47 @@ namespace Sage.CrmOtlPlugin
 		}
 
 		#region *** PLUGIN MENU/TOOLBAR MANIPULATION
+
+		/// <summary>
+		/// Builds the plugin's toolbar and menu in this explorer, hooks their buttons to the plugin
+		/// and follows the selection (to enable View/Add contact).
+		/// </summary>
+		public void Initialize()
+		{
+			CrmOutlookPlugin lPlugin = CrmOutlookPlugin.Instance();
+			crmCommandBar = new CrmCommandBar("CRM", this);
+			AddButton("FILEEMAIL", "FileEmail", lPlugin.FileEmailButtonClick);
+			AddButton("BT_SYNC", "Sync", lPlugin.SyncButtonClick);
+			AddButton("ADDCONTACT", "AddContact", lPlugin.AddContactButtonClick).button.Enabled = false;
+			AddButton("VIEWCONTACT", "ViewContact", lPlugin.ViewContactButtonClick).button.Enabled = false;
+			fViewConflictLogToolbarButton = AddButton("VIEWCONFLICTS", "ViewConflicts", lPlugin.ViewConflictsLog);
+
+			crmTopMenuRoot = new CrmTopMenuItem(this, 1, "CRM", "CRM");
+			// Each menu button goes on top of the ones before it, so they are added bottom up.
+			AddMenuItem("SYNCINFORESET", "ResetSyncInfo", lPlugin.SyncInfoResetButtonClick);
+			AddMenuItem("VIEWSKIPPED", "ViewSkippedItems", lPlugin.ViewSkippedItemsButtonClick);
+			fViewColflictLogMenuItem = AddMenuItem("VIEWCONFLICTS", "ViewConflicts", lPlugin.ViewConflictsLog);
+			AddMenuItem("SYNC", "Sync", lPlugin.SyncButtonClick);
+			AddMenuItem("FILEEMAIL", "FileEmail", lPlugin.FileEmailButtonClick);
+
+			SetViewConflictLogEnabled(SOSF_ConflictHeadersList.Instance().Count > 0);
+			explorer.SelectionChange += new ExplorerEvents_10_SelectionChangeEventHandler(ExplorerSelectionChange);
+		}
+
+		private CrmButton AddButton(string aId, string aCaptionCode, _CommandBarButtonEvents_ClickEventHandler aHandler)
+		{
+			CrmButton lButton = new CrmButton(crmCommandBar.commandBar, aId, Sage.Utilities.Localization.BelneNia.GetTrans(aCaptionCode));
+			lButton.button.Click += aHandler;
+			crmCommandBar.buttons.Add(lButton);
+			return lButton;
+		}
+
+		private CrmTopMenuItem AddMenuItem(string aId, string aCaptionCode, _CommandBarButtonEvents_ClickEventHandler aHandler)
+		{
+			CrmTopMenuItem lItem = new CrmTopMenuItem(crmTopMenuRoot, aId, Sage.Utilities.Localization.BelneNia.GetTrans(aCaptionCode));
+			lItem.menuItem.Click += aHandler;
+			return lItem;
+		}
 
 		
 		// Keep track of local buttons/menus differently, as we may want those to be initially disabled, and only enable them on certain conditions (e.g. when there are conflicts)

@@ -6,6 +6,7 @@ using Sage.ExceptionHandling;
 using Sage.Utilities;
 
 using Microsoft.Office.Interop.Outlook;
+using Exception = System.Exception;
 
 namespace Sage.CrmOtlPlugin
 {

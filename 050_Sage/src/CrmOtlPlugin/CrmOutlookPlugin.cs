@@ -10,6 +10,7 @@ using Sage.Utilities;
 using Sage.Utilities.Localization;
 using Sage.ExceptionHandling;
 using Sage.OtlSyncFramework;
+using PriteVia;
 using Exception = System.Exception;
 
 namespace Sage.CrmOtlPlugin
@@ -850,7 +851,7 @@ namespace Sage.CrmOtlPlugin
                 mResult = mX.SendRequest();
                 fLogger.Log("MJ1255", "Status code:" + mX.StatusCode);
                 // check if CRM decided that we can't anonymously pass througt it
-                if (mX.StatusCode == System.Net.HttpStatusCode.Unauthorized && !mX.Authenticate && mCount < 2)
+                if ((System.Net.HttpStatusCode)mX.StatusCode == System.Net.HttpStatusCode.Unauthorized && !mX.Authenticate && mCount < 2)
                 {
                     fLogger.LogF("MJ1256", "Setting authenticate to true");
                     mX.Authenticate = true;
@@ -863,7 +864,7 @@ namespace Sage.CrmOtlPlugin
 
             // Any final status other than 200 throws. The exception carries the response text and
             // is not passed back as a result.
-            if (mX.StatusCode != System.Net.HttpStatusCode.OK)
+            if ((System.Net.HttpStatusCode)mX.StatusCode != System.Net.HttpStatusCode.OK)
             {
                 throw new SageAdvException(string.Format("Cannot connect to CRM server, response status: '{0}', response: '{1}'", mX.StatusCode, mResult),
                     "MJ1250", SageExceptionImportanceLevel.ilMajorError, false);

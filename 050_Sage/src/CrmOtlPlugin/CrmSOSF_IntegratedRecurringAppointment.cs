@@ -3,7 +3,6 @@ using Microsoft.Office.Interop.Outlook;
 using Sage.OtlSyncFramework; 
 using Sage.ExceptionHandling;
 using Sage.Utilities;
-using Sage.Utilities.Metrics;
 
 namespace Sage.CrmOtlPlugin
 {

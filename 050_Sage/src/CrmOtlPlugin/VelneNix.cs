@@ -62,7 +62,7 @@ namespace Sage.CrmOtlPlugin
             // type.
             if (!SUT.TorviVex.IsDateSet(aOtlPattern.DateTimeTo))
             {
-                throw new SAE.ZenleVio("Incompatible recurrence pattern (no end date)", "MJ1066", SAE.ElvoDex.ilMajorError, false);
+                throw new SAE.SageAdvException("Incompatible recurrence pattern (no end date)", "MJ1066", SAE.SageExceptionImportanceLevel.ilMajorError, false);
             }
 
             // Daily patterns with an interval and weekly patterns with an interval pass through
@@ -111,12 +111,12 @@ namespace Sage.CrmOtlPlugin
                         CrmRecPattern.DaysOfWeek = OTL.OlDaysOfWeek.olSunday;
                         break;
                     default:
-                        throw new SAE.ZenleVio("Incompatible recurrence pattern (bad day of week pattern)", "MJ1064", SAE.ElvoDex.ilMajorError, false);
+                        throw new SAE.SageAdvException("Incompatible recurrence pattern (bad day of week pattern)", "MJ1064", SAE.SageExceptionImportanceLevel.ilMajorError, false);
                 }
             }
             else
             {
-                throw new SAE.ZenleVio("Incompatible recurrence pattern", "MJ1065", SAE.ElvoDex.ilMajorError, false);
+                throw new SAE.SageAdvException("Incompatible recurrence pattern", "MJ1065", SAE.SageExceptionImportanceLevel.ilMajorError, false);
             }
 
             return CrmRecPattern;
@@ -145,7 +145,7 @@ namespace Sage.CrmOtlPlugin
                     break;
 
                 default:
-                    throw new SAE.ZenleVio("Recurring pattern not supported", "MML91", SAE.ElvoDex.ilMajorError, false);
+                    throw new SAE.SageAdvException("Recurring pattern not supported", "MML91", SAE.SageExceptionImportanceLevel.ilMajorError, false);
             }
 
             return OutlookRecPattern;

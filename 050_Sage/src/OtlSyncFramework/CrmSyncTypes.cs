@@ -13,20 +13,13 @@ namespace Sage.OtlSyncFramework
     public enum CrmSynchronizationStatus { cssNotStarted, cssStarted, cssStopped, cssFailed, cssStopping }
 	public enum CrmIncrementalLoadModes { ilmContinueOldLoad, ilmStartNewLoad}
 	
-    public enum CrmServletType { stDo, stSender }
+    public enum CrmServletType { stDo, stGo, stOtl, stLogout, stContactDump }
 
-    public enum SOSF_ConflictType { ctUnknown, ctNotFoundInCrmFixed, ctNotFoundInCrmUpdated, ctUpdatedInCRM, ctUpdatedInOTLAndCRM, ctUnableToStore, ctUpdatedinCrmAndOTL}
+    public enum SOSF_ConflictType { sctModification }
     /// <summary>
     /// The order sets the underlying values, so new modes go at the end to keep stored or
     /// serialised values valid.
     /// </summary>
-    public enum SOSF_ConflictResolvingModes { crmOTLWins,
-                                              crmCrmWins,
-                                              crmNewerWins,
-                                              crmAllEntriesOTLWin,
-                                              crmAllEntriesCrmWins,
-                                              crmIntelligent,
-                                              crmSubsequentlyChanged
-                }
-    public enum SOSF_ConflictResolvingWinner { crwWinnerUnknown, crwOtlWon, crwCRMWon, crwCRMVersionArchived, crwOTLVersionArchived }
+    public enum SOSF_ConflictResolvingModes { cmTelveBex, cmOutlookWins, cmSageServerWins, cmOrganizerWins, cmUserDecides }
+    public enum SOSF_ConflictResolvingWinner { wnOTL, wnServer }
     }

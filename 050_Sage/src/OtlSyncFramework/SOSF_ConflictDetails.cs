@@ -1,4 +1,5 @@
 using System;
+using Sage.Utilities;
 
 namespace Sage.OtlSyncFramework
 {
@@ -128,7 +129,7 @@ namespace Sage.OtlSyncFramework
             // Exactly one side is empty here. If the winning side is the empty one, its blank
             // overwrites the other value and the data is lost; otherwise the value is added. For
             // example, Otl "" and Server "Smith" with the Otl side winning gives dlLost.
-            if (((Owner.WhoWon == SOSF_ConflictResolvingWinner.wnOtl) && (OtlValue == ""))
+            if (((Owner.WhoWon == SOSF_ConflictResolvingWinner.wnOTL) && (OtlValue == ""))
               || ((Owner.WhoWon == SOSF_ConflictResolvingWinner.wnServer) && (ServerValue == "")))
             {
               return SOSF_DataLossFlag.dlLost;

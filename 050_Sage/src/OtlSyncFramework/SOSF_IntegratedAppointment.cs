@@ -113,7 +113,7 @@ namespace Sage.OtlSyncFramework
             SOSF_OutlookIntegrator.Logger.Log("MJ858", "Outlook initial value:" + organizer);
             // This creates the Redemption SafeMailItem through its registered ProgID. Reading
             // Sender this way avoids the Outlook object model security prompt.
-            Type t = Type.GetTypeFromProgID("crmoutlookplugin2.Mail");
+            Type t = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Mail").GetType();
             SafeMailItem m = (SafeMailItem)Activator.CreateInstance(t);
             m.Item = aAppointment;
             SOSF_OutlookIntegrator.Logger.Log("MJ859", "Redemption item created");
@@ -403,7 +403,7 @@ namespace Sage.OtlSyncFramework
                 // negative, also pass the check. The date uses the current culture's short date
                 // pattern, because the Outlook Restrict filter reads dates in locale format.
                 if ((DateTime.Now.Subtract(DateTimeFrom)) < new TimeSpan(1000, 0, 0, 0))
-                    oSB.Append("and [Start] = \"" + DateTimeFrom.ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + "\"");
+                    oSB.Append(" and [Start] = \"" + DateTimeFrom.ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + "\"");
                 oAppointment = (AppointmentItem)FindOutlookItemUsingCondition(oSB.ToString(), SOSF_OutlookIntegrator.Instance().CalendarFolder);
             }
             return oAppointment;

@@ -21,6 +21,31 @@ namespace Sage.OtlSyncFramework
         private Outlook.MAPIFolder fDeletedItemsFolder = null;
 
         /// <summary>
+        /// Hooks the handlers to Outlook: items added to the calendar, tasks, contacts and Deleted
+        /// Items folders, and items being sent.
+        /// </summary>
+        public SOSF_OutlookEvents(Outlook.Application aApplication, Sage.Utilities.SageLogger aLogger,
+            Outlook.MAPIFolder aCalendarFolder, Outlook.MAPIFolder aTasksFolder, Outlook.MAPIFolder aContactsFolder)
+        {
+            Logger = aLogger;
+            fCalendarFolder = aCalendarFolder;
+            fTasksFolder = aTasksFolder;
+            fContactsFolder = aContactsFolder;
+            fDeletedItemsFolder = aApplication.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderDeletedItems);
+            // The Items objects are kept in fields: Outlook stops raising events for an Items
+            // object that has been garbage collected.
+            fCalendarItems = fCalendarFolder.Items;
+            fTaskItems = fTasksFolder.Items;
+            fContactItems = fContactsFolder.Items;
+            fDeletedItemsItems = fDeletedItemsFolder.Items;
+            fCalendarItems.ItemAdd += new Outlook.ItemsEvents_ItemAddEventHandler(OutlookEvent_CalendarFolderItemAdd);
+            fTaskItems.ItemAdd += new Outlook.ItemsEvents_ItemAddEventHandler(OutlookEvent_TaskFolderItemAdd);
+            fContactItems.ItemAdd += new Outlook.ItemsEvents_ItemAddEventHandler(OutlookEvent_ContactFolderItemAdd);
+            fDeletedItemsItems.ItemAdd += new Outlook.ItemsEvents_ItemAddEventHandler(OutlookEvent_DeletedItemsFolderItemAdd);
+            aApplication.ItemSend += new Outlook.ApplicationEvents_11_ItemSendEventHandler(OutlookEvent_ItemSend);
+        }
+
+        /// <summary>
         /// Stamps an appointment with UP_ITEMID and, if it has recipients, with UP_MEETING. Only
         /// missing properties are added, and the item is saved only when something was added. The
         /// return value is true exactly when something was added. A non-zero aOutlookUniqueID is
@@ -31,7 +56,7 @@ namespace Sage.OtlSyncFramework
          Logger.Log("MJ1015", "Creating redemption object for calendar item");
          // The item is wrapped in a Redemption object created from this ProgID, and Recipients is
          // read through that wrapper rather than through the Outlook item.
-         Type missSafeAppointmentItemType = Type.GetTypeFromProgID("crmoutlookplugin2.Appointment");
+         Type missSafeAppointmentItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Appointment").GetType();
          Redemption.SafeAppointmentItem missSafeAppointmentItem = (Redemption.SafeAppointmentItem)Activator.CreateInstance(missSafeAppointmentItemType);
          missSafeAppointmentItem.Item = aItem;
          return UpdateAppointmentUserProperties(missSafeAppointmentItem, aOutlookUniqueID);
@@ -83,7 +108,7 @@ namespace Sage.OtlSyncFramework
         public static bool UpdateTaskUserProperties(Outlook.TaskItem aTaskItem, uint aOutlookUniqueID)
       {
          Logger.Log("MJ987", "Creating redemption object - we have a task item");
-         Type missSafeTaskItemType = Type.GetTypeFromProgID("crmoutlookplugin2.Task");
+         Type missSafeTaskItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Task").GetType();
          Redemption.SafeTaskItem missSafeTaskItem = (Redemption.SafeTaskItem)Activator.CreateInstance(missSafeTaskItemType);
          missSafeTaskItem.Item = aTaskItem;
          return UpdateTaskUserProperties(missSafeTaskItem, aOutlookUniqueID);
@@ -222,14 +247,14 @@ namespace Sage.OtlSyncFramework
             if (objItem != null)
             {
                 Logger.Log("MJ774", "Creating redemption object - we have a calendar item!");
-                missSafeItemType = Type.GetTypeFromProgID("crmoutlookplugin2.Appointment");
+                missSafeItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Appointment").GetType();
                 aSafeAppointmentItem = (Redemption.SafeAppointmentItem)Activator.CreateInstance(missSafeItemType);
                 aSafeAppointmentItem.Item = objItem;
             }
             if (objMeetingItem != null)
             {
                 Logger.Log("MJ775", "Creating redemption object -  - we have a meeting item");
-                missSafeItemType = Type.GetTypeFromProgID("crmoutlookplugin2.SafeMeetingItem");
+                missSafeItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.SafeMeetingItem").GetType();
                 aSafeMeetingItem = (Redemption.SafeMeetingItem)Activator.CreateInstance(missSafeItemType);
                 aSafeMeetingItem.Item = objMeetingItem;
             }
@@ -281,7 +306,7 @@ namespace Sage.OtlSyncFramework
                 if (objItem != null)
                 {
                     Logger.Log("MJ795", "Creating redemption object for associated appointment");
-                    missSafeItemType = Type.GetTypeFromProgID("crmoutlookplugin2.Appointment");
+                    missSafeItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Appointment").GetType();
                     aSafeAppointmentItem = (Redemption.SafeAppointmentItem)Activator.CreateInstance(missSafeItemType);
                     aSafeAppointmentItem.Item = objItem;
                     if (aResponseStatus == Outlook.OlResponseStatus.olResponseAccepted)
@@ -375,7 +400,7 @@ namespace Sage.OtlSyncFramework
                 if (objAppointmentItem != null)
                 {
                     Logger.Log("MJ773", "Creating redemption object - we have a calendar item");
-                    Type missSafeAppointmentItemType = Type.GetTypeFromProgID("crmoutlookplugin2.Appointment");
+                    Type missSafeAppointmentItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Appointment").GetType();
                     aSafeAppointmentItem = (Redemption.SafeAppointmentItem)Activator.CreateInstance(missSafeAppointmentItemType);
                     aSafeAppointmentItem.Item = objAppointmentItem;
                     SOSF_OutlookEvents.UpdateAppointmentUserProperties(aSafeAppointmentItem, 0);
@@ -553,7 +578,7 @@ namespace Sage.OtlSyncFramework
         public static bool UpdateContactUserProperties(Outlook.ContactItem aContactItem, uint aOutlookUniqueID)
       {
          Logger.Log("MML101", "Creating redemption object - we have a contact item");
-         Type missSafeContactItemType = Type.GetTypeFromProgID("crmoutlookplugin2.Contact");
+         Type missSafeContactItemType = Microsoft.VisualBasic.Interaction.CreateObject("crmoutlookplugin2.Contact").GetType();
          Redemption.SafeContactItem missSafeContactItem = (Redemption.SafeContactItem)Activator.CreateInstance(missSafeContactItemType);
          missSafeContactItem.Item = aContactItem;
          return UpdateContactUserProperties(missSafeContactItem, aOutlookUniqueID);

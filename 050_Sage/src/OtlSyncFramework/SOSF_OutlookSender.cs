@@ -2,7 +2,6 @@ using System;
 
 using Sage.OtlSyncFramework;
 using Sage.ExceptionHandling;
-using Sage.Utilities.Metrics;
 
 namespace Sage.OtlSyncFramework
 {

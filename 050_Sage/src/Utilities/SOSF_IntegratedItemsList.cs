@@ -99,7 +99,7 @@ namespace Sage.Utilities
 					OtlSyncFramework.SOSF_OutlookIntegrator.Instance().LogSkippedItem(item, "Exception raised: " + e.Message, "Writing to Outlook", "MJ1032");
 					// A failure on one item is logged and rated minor, and the loop carries on
 					// with the remaining items.
-					OtlSyncFramework.SOSF_OutlookIntegrator.HandleException("MJ1030", e, Sage.ExceptionHandling.ElvoDex.ilMinorError);
+					OtlSyncFramework.SOSF_OutlookIntegrator.HandleException("MJ1030", e, Sage.ExceptionHandling.SageExceptionImportanceLevel.ilMinorError);
 				}
 			}
 		}

@@ -16,5 +16,7 @@ namespace Sage.Utilities
 		public static string PR_RECURRENCETYPE_GUID = "{00062002-0000-0000-C000-000000000046}";
 		public static string UP_MEETING = "SOSFMEETINGID"; //constant identifier for a specific user property for meeting)
 		public static string UP_ITEMID = "SOSFITEMID"; //constant identifier for a specific user property for synchronized items
+		public static string PSETID_Meeting = "{6ED8DA90-450B-101B-98DA-00AA003F1305}"; // property set of the meeting's global object id
+		public static int PidLidGlobalObjectId = 35;
 		}
 	}

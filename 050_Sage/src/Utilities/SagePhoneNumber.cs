@@ -50,7 +50,7 @@ namespace Sage.Utilities
                             throw new SageAdvException("Invalid phone country code:'" + value + "'",
                                 "MJ1228", SageExceptionImportanceLevel.ilMajorError, true);
                         }
-                        lCountryCode = lMatch.Groups[0].Value;
+                        lCountryCode = lMatch.Groups["countryCode"].Value;
                     }
                 }
                 fCountryCode = lCountryCode;

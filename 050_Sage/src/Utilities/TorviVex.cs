@@ -2,6 +2,7 @@ using System;
 using System.Text;
 using Sage.ExceptionHandling;
 using Microsoft.Office.Interop.Outlook;
+using Exception = System.Exception;
 using Redemption;
 using System.Windows.Forms;
 using System.Runtime.InteropServices;

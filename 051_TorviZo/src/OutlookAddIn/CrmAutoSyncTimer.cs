@@ -1,12 +1,13 @@
 using System;
 using Outlook = Microsoft.Office.Interop.Outlook;
 using System.Windows.Forms;
-using TorviZo;
+using Sage.OtlSyncFramework;
+using Sage.Utilities;
 using Sage.ExceptionHandling;
 using System.Threading;
-using Sage.Translations;
+using Sage.Utilities.Localization;
 
-namespace OutlookAddIn
+namespace Sage.CrmOtlPlugin
 {
 	/// <summary>
 	/// Checks every 45 seconds whether a sync is due; the interval itself comes from
@@ -19,7 +20,10 @@ namespace OutlookAddIn
 		private System.Timers.Timer fTimer;
 		private bool fFirstSync;
 		private DateTime fCreatedAt;
-		private ProgressEventArgs fLastSyncProgress;
+		private SageProgressEventArgs fLastSyncProgress;
+		private CrmAutoSyncTimerInterval fInterval = CrmAutoSyncTimerInterval.ctiNormal;
+		private SOSF_SyncDirections? fSyncDirection;
+		private SOSF_SyncObjectTypes? fSyncObjectTypes;
 
 		public CrmAutoSyncTimer()
 		{
@@ -29,16 +33,23 @@ namespace OutlookAddIn
 			fTimer.Start();
 			fFirstSync = true;
 			fCreatedAt = DateTime.Now;
-			fLastSyncProgress = new ProgressEventArgs("Starting", 1, false);
+			fLastSyncProgress = new SageProgressEventArgs("Starting", 1, false);
 		}
 
 		private void TimerEventHandler(object sender, System.Timers.ElapsedEventArgs e)
 		{
+			// After a contact was added in the CRM, its contacts come to Outlook at the next tick.
+			if (fInterval == CrmAutoSyncTimerInterval.ctiContactAdd)
+			{
+				ChangeInterval(CrmAutoSyncTimerInterval.ctiNormal);
+				DoSync(SOSF_SyncDirections.sdFromCrmToOTL, SOSF_SyncObjectTypes.soContacts, true);
+				return;
+			}
 			int syncInterval = CrmGlobalSettings.AutoSyncInterval;
 
 			// A zero or negative AutoSyncInterval turns autosync off, as does a cancelled login or
 			// a global block on sync.
-			if((syncInterval > 0) && (CrmOutlookPlugin.DelphiPlugin.GetProperty("LoginCancelled") == "N") && (ValroTo.AllowSync))
+			if((syncInterval > 0) && (CrmOutlookPlugin.DelphiPlugin.GetProperty("LoginCancelled") == "N") && (SOSF_OutlookIntegrator.AllowSync))
 			{
 				// The first sync runs cOUTLOOKSTARTTIME minutes after the timer was created,
 				// measured from fCreatedAt. Later syncs are measured from the last sync time.
@@ -49,7 +60,7 @@ namespace OutlookAddIn
 				DateTime sw = fCreatedAt;
 				if (!fFirstSync)
 				{
-					sw = ValroTo.LastSyncTime;
+					sw = SOSF_OutlookIntegrator.LastSyncTime;
 				}
 				// Example: last sync at 10:00 with an interval of 15 means a sync fires on the
 				// first tick at or after 10:15.
@@ -62,9 +73,9 @@ namespace OutlookAddIn
 			}
 		}
 
-		private void OnSyncProgress(object o, ProgressEventArgs e)
+		private void OnSyncProgress(object o, SageProgressEventArgs e)
 		{
-			if (!ValroTo.Silent)
+			if (!SOSF_OutlookIntegrator.Silent)
 			{
 				CrmOutlookPlugin.DelphiPlugin.ShowProgress(e.CurrentStage, e.StageProgress, e.ShowWindow);
 			}
@@ -73,25 +84,25 @@ namespace OutlookAddIn
 			fLastSyncProgress = e;
 		}
 
-		private bool OnAcceptDeletions(object o, AllowDeletionsEventArgs e)
+		private bool OnAcceptDeletions(object o, SOSF_AllowDeletionsEventArgs e)
 		{
 			string ItemsTypeStr = "unknown";
 
 			// The first matching type wins: appointments come before tasks, and tasks before
 			// contacts.
 			if (
-					((e.ItemsType & OutlookMappedItemType.itRegularAppointment) == OutlookMappedItemType.itRegularAppointment) 
+					((e.ItemsType & SOSF_MappedItemType.itRegularAppointment) == SOSF_MappedItemType.itRegularAppointment) 
 					||
-					((e.ItemsType & OutlookMappedItemType.itRecurringAppointment) == OutlookMappedItemType.itRecurringAppointment)
+					((e.ItemsType & SOSF_MappedItemType.itRecurringAppointment) == SOSF_MappedItemType.itRecurringAppointment)
 				)
 			{
 				ItemsTypeStr = "appointments";
 			}
-			else if ((e.ItemsType & OutlookMappedItemType.itTask) == OutlookMappedItemType.itTask)
+			else if ((e.ItemsType & SOSF_MappedItemType.itTask) == SOSF_MappedItemType.itTask)
 			{
 				ItemsTypeStr = "tasks";
 			}
-			else if ((e.ItemsType & OutlookMappedItemType.itContact) == OutlookMappedItemType.itContact)
+			else if ((e.ItemsType & SOSF_MappedItemType.itContact) == SOSF_MappedItemType.itContact)
 			{
 				ItemsTypeStr = "contacts";
 			}
@@ -136,9 +147,33 @@ namespace OutlookAddIn
 			return DeletionEnabled;
 		}
 
+		/// <summary>ctiContactAdd: the next tick comes in 10 seconds and syncs the CRM's contacts; ctiNormal: every 45 seconds.</summary>
+		public void ChangeInterval(CrmAutoSyncTimerInterval aInterval)
+		{
+			fInterval = aInterval;
+			fTimer.Interval = aInterval == CrmAutoSyncTimerInterval.ctiContactAdd ? 10000 : 45000;
+			fTimer.Start();
+		}
+
+		/// <summary>A sync of only these objects in only this direction.</summary>
+		public void DoSync(SOSF_SyncDirections aSyncDirection, SOSF_SyncObjectTypes aSyncObjectTypes, bool aSilent)
+		{
+			fSyncDirection = aSyncDirection;
+			fSyncObjectTypes = aSyncObjectTypes;
+			try
+			{
+				DoSync(aSilent);
+			}
+			finally
+			{
+				fSyncDirection = null;
+				fSyncObjectTypes = null;
+			}
+		}
+
 		public void DoSync(bool aSilent)
 		{
-			ValroTo i;
+			SOSF_OutlookIntegrator i;
 
 			// The timer is stopped so that ticks cannot pile up during a long sync. It is
 			// restarted in the outer finally only while autosync is on.
@@ -149,9 +184,9 @@ namespace OutlookAddIn
 			{
 				// If a sync is already running, the hidden progress window is shown instead of
 				// starting a second sync.
-				if (ValroTo.SyncInProgress)
+				if (SOSF_OutlookIntegrator.SyncInProgress)
 				{
-					ValroTo.Silent = false;
+					SOSF_OutlookIntegrator.Silent = false;
 					CrmOutlookPlugin.DelphiPlugin.ShowProgress(fLastSyncProgress.CurrentStage, fLastSyncProgress.StageProgress, true);
 				}
 				else if (CrmOutlookPlugin.DelphiPlugin.GetProperty("SYNCINPROGRESS") == "Y")
@@ -161,7 +196,7 @@ namespace OutlookAddIn
 				}
 				else
 				{
-					lock (ValroTo.Mutex)
+					lock (SOSF_OutlookIntegrator.Mutex)
 					{
 						try
 						{
@@ -170,7 +205,7 @@ namespace OutlookAddIn
 							CrmOutlookPlugin.DelphiPlugin.SetProperty("SYNCINPROGRESS", "Y");
 							CrmOutlookPlugin.Explorers.SetButtonCaption("BT_SYNC", BelneNia.GetTrans("SyncRunning"));
 							
-							i = ValroTo.Instance();
+							i = SOSF_OutlookIntegrator.Instance();
 							// The check is repeated inside the lock so that only one caller sets
 							// the integrator up.
 							if (!i.Initialised)
@@ -179,12 +214,13 @@ namespace OutlookAddIn
 								{
 									if (!i.Initialised)
 									{
-										ValroTo.Silent = aSilent;
+										SOSF_OutlookIntegrator.Silent = aSilent;
 
 										i.WorkingDirectory = CrmGlobalSettings.UserAppData;
 										i.MapiNamespace = CrmOutlookPlugin.MapiNamespace;
 										i.CalendarFolder = CrmOutlookPlugin.CalendarFolder;
 										i.TasksFolder = CrmOutlookPlugin.TasksFolder;
+										i.ContactsFolder = CrmOutlookPlugin.ContactsFolder;
 										i.OutlookVersion = CrmOutlookPlugin.OutlookVersion;
 										try
 										{
@@ -207,7 +243,7 @@ namespace OutlookAddIn
 										// A different server connection means the stored sync
 										// state belongs to another account. The user must agree to
 										// reset it, or the sync stops.
-										if (SageSynchronizationSettings.TargetSystemConnectionStringDiffers(i.SageServerSender.TargetSystemConnectionString()))
+										if (SOSF_SynchronizationSettings.TargetSystemConnectionStringDiffers(i.SageServerSender.TargetSystemConnectionString()))
 										{
 											if (CrmOutlookPlugin.MessageDlg(BelneNia.GetTrans("ConfirmUserChange"), CrmMsgDlgType.mtConfirmation,
 												CrmMsgDlgButtons.mbYesNo, CrmModalResult.mrNo) != CrmModalResult.mrYes)
@@ -218,16 +254,16 @@ namespace OutlookAddIn
 											else
 											{
 												CrmOutlookPlugin.Logger.LogF("MJ1051", "Connection info changed - sync info reset confirmed");
-												ValroTo.SyncInfoReset();
+												SOSF_OutlookIntegrator.SyncInfoReset();
 											}
 										}
 
 										i.ConflictResolvingMode = CrmGlobalSettings.SynchronizationSettings.ConflictResolvingMode;
-										i.SyncDirection = CrmGlobalSettings.SynchronizationSettings.SyncDirection;
-										i.SyncObjectTypes = CrmGlobalSettings.SynchronizationSettings.SyncObjectTypes;
+										i.SyncDirection = fSyncDirection ?? CrmGlobalSettings.SynchronizationSettings.SyncDirection;
+										i.SyncObjectTypes = fSyncObjectTypes ?? CrmGlobalSettings.SynchronizationSettings.SyncObjectTypes;
 										i.SyncDeletions = CrmGlobalSettings.SynchronizationSettings.SyncDeletions;
-										i.OnProgress += new ProgressEventHandler(OnSyncProgress);
-										i.OnAcceptDeletions += new AllowDeletionsEventHandler(OnAcceptDeletions);
+										i.OnProgress += new SageProgressEventHandler(OnSyncProgress);
+										i.OnAcceptDeletions += new SOSF_AllowDeletionsEventHandler(OnAcceptDeletions);
 										i.OtlApp = CrmOutlookPlugin.OtlApp;
 										// Both addresses must be present and exactly equal, since
 										// String.Equals is case-sensitive; otherwise the sync
@@ -251,7 +287,7 @@ namespace OutlookAddIn
 						}
 						finally
 						{
-							ValroTo.Release();
+							SOSF_OutlookIntegrator.Release();
 							CrmOutlookPlugin.DelphiPlugin.SetProperty("SYNCINPROGRESS", "N");
 							CrmOutlookPlugin.Explorers.SetButtonCaption("BT_SYNC", BelneNia.GetTrans("Sync"));
 						}

@@ -1,12 +1,12 @@
 using System;
 using System.Collections.Generic;
 
-namespace TorviZo
+namespace Sage.OtlSyncFramework
 {
     /// <summary>
     /// A list of attendees that keeps addresses unique regardless of case.
     /// </summary>
-    public class SageAttendeesList : List<SageAttendee>
+    public class SOSF_AttendeesList : List<SOSF_Attendee>
     {
         /// <summary>
         /// Returns the first case-insensitive match, or -1; addresses are not trimmed here.
@@ -27,10 +27,10 @@ namespace TorviZo
         }
 
         /// <summary>
-        /// Hides List.Add only when called through this type; through a List&lt;SageAttendee&gt;
+        /// Hides List.Add only when called through this type; through a List&lt;SOSF_Attendee&gt;
         /// reference, nulls and duplicates get in.
         /// </summary>
-        public new void Add(SageAttendee aAttendee)
+        public new void Add(SOSF_Attendee aAttendee)
         {
             if (aAttendee == null) return;
             if (aAttendee.EmailAddress == null) return;

@@ -3,22 +3,22 @@ using System.Collections.Generic;
 using System.Text;
 
 using Sage.ExceptionHandling;
-using Sage.StandaloneUtilities;
+using Sage.Utilities;
 
 using Microsoft.Office.Interop.Outlook;
 using System.Globalization;
 using System.Threading;
-using TorviZo;
-using OutlookAddIn;
+using Sage.OtlSyncFramework;
+using Sage.CrmOtlPlugin;
 using System.Runtime.CompilerServices;
 
 
-namespace TorviZo
+namespace Sage.OtlSyncFramework
 {
-    public class ValroTo
+    public class SOSF_OutlookIntegrator
     {
 
-        private static volatile ValroTo fValroTo = null;
+        private static volatile SOSF_OutlookIntegrator fValroTo = null;
         private static Object fMutex = new Object();
 
         public static SageLogger Logger;
@@ -26,7 +26,7 @@ namespace TorviZo
         //
         // Summary:
         //     Object that manages the mapping between Outlook item IDs and FensaTec item IDs.
-        public static OutlookIntegratorIDMapper IDMapper;
+        public static SOSF_MappedItemsList IDMapper;
 
         //
         // Summary:
@@ -48,7 +48,7 @@ namespace TorviZo
         //
         // Summary:
         //     The mode used to resolve a conflict between FensaTec and Outlook items.
-        public SageConflictResolvingModes ConflictResolvingMode;
+        public SOSF_ConflictResolvingModes ConflictResolvingMode;
         
         //
         // Summary:
@@ -60,32 +60,32 @@ namespace TorviZo
         //
         // Summary:
         //     Items from Outlook changed (deleted, new or modified).
-        public AlbeRo NewModifiedDeletedOutlookItems;
+        public SOSF_IntegratedItemsList NewModifiedDeletedOutlookItems;
         
         //
         // Summary:
         //     Items from FensaTec changed (deleted, new or modified).
-        public AlbeRo NewModifiedDeletedSageItems;
+        public SOSF_IntegratedItemsList NewModifiedDeletedSageItems;
         
         //
         // Summary:
         //     The object used to communicate with the FensaTec server.
-        public SageOtlSender SageServerSender;
+        public SOSF_OutlookSender SageServerSender;
 
-        public SageSyncDirections SyncDirection;
+        public SOSF_SyncDirections SyncDirection;
 
-        public SageSyncObjectTypes SyncObjectTypes;
+        public SOSF_SyncObjectTypes SyncObjectTypes;
 
-        private ProgressEventHandler fOnProgress;
+        private SageProgressEventHandler fOnProgress;
 
-        private AllowDeletionsEventHandler fOnAcceptDeletions;
+        private SOSF_AllowDeletionsEventHandler fOnAcceptDeletions;
 
         public static bool SyncInProgress = false;
 
         //
         // Summary:
         //     Event whose subscribers are notified about synchronization progress.
-        public event ProgressEventHandler OnProgress
+        public event SageProgressEventHandler OnProgress
         {
             // Synchronized accessors lock the instance while a handler is added or removed.
             [MethodImplAttribute(MethodImplOptions.Synchronized)]
@@ -99,7 +99,7 @@ namespace TorviZo
         //     Event whose subscribers are informed about the pending deletions of Outlook
         //     items because of synchronization. If the subscribers return FALSE,
         //     synchronization will be aborted with an exception.
-        public event AllowDeletionsEventHandler OnAcceptDeletions
+        public event SOSF_AllowDeletionsEventHandler OnAcceptDeletions
         {
            // A subscriber returning false makes the caller throw, which aborts the
            // synchronization.
@@ -127,7 +127,7 @@ namespace TorviZo
         // Summary:
         //     A holder for the Outlook version that is being run. Use only when
         //     Initialized is TRUE.
-        public OutlookVersion OutlookVersion;
+        public SageOtlVersion OutlookVersion;
         
         //
         // Summary:
@@ -137,6 +137,8 @@ namespace TorviZo
 
         public MAPIFolder TasksFolder;
 
+        public MAPIFolder ContactsFolder;
+
         //
         // Summary:
         //     Estabilished MAPI Namespase for Outlook interop. Use only when Initialized
@@ -145,20 +147,20 @@ namespace TorviZo
         static public object Mutex = new Object();
         static public DateTime LastSyncTime = DateTime.MinValue;
 
-        private ValroTo()
+        private SOSF_OutlookIntegrator()
             : base()
         {
             Initialised = false;
             // IDMapper is a static shared with other code. Construction fails unless the mapper
             // was initialised beforehand.
-            IDMapper = OutlookIntegratorIDMapper.Instance();
+            IDMapper = SOSF_MappedItemsList.Instance();
             if (!IDMapper.Initialised)
             {
                 throw new SageAdvException("IDMapper not initialized", "MJ785", SageExceptionImportanceLevel.ilMajorError, false);
             }
             WorkingDirectory = "";
-            NewModifiedDeletedOutlookItems = new AlbeRo();
-            NewModifiedDeletedSageItems = new AlbeRo();
+            NewModifiedDeletedOutlookItems = new SOSF_IntegratedItemsList();
+            NewModifiedDeletedSageItems = new SOSF_IntegratedItemsList();
             SkippedItemsCount = 0;
             Silent = false;
             SyncInProgress = false;
@@ -169,7 +171,7 @@ namespace TorviZo
         /// throws until the caller sets Initialised. If the constructor throws, fValroTo stays null
         /// and the next call tries again.
         /// </summary>
-        public static ValroTo Instance()
+        public static SOSF_OutlookIntegrator Instance()
         {
             // This is double-checked creation. fValroTo is volatile, so the check outside the lock
             // reads the published reference.
@@ -179,7 +181,7 @@ namespace TorviZo
                 {
                     if (fValroTo == null)
                     {
-                        fValroTo = new ValroTo();
+                        fValroTo = new SOSF_OutlookIntegrator();
                     }
                 }
             }
@@ -230,7 +232,7 @@ namespace TorviZo
                 {
                     // The address is stored lower-cased and trimmed; the organizer comparison in
                     // GetConflictResolvingMode relies on this form.
-                    if (OtlApp != null) fCurrentUserEmailAddress = SageOutlookUtilities.GetEmailAddressForRecipient(OtlApp.Session.CurrentUser, Logger).Trim().ToLower();
+                    if (OtlApp != null) fCurrentUserEmailAddress = TorviVex.GetEmailAddressForRecipient(OtlApp.Session.CurrentUser, Logger).Trim().ToLower();
                 }
                 return fCurrentUserEmailAddress;
             }
@@ -257,19 +259,27 @@ namespace TorviZo
         private void GetOutlookChanges()
         {
             FireOnProgress("ReadNewModAppFromOtl", 0, false);
-            if ((SyncDirection & SageSyncDirections.sdFromOTLToCRM) == SageSyncDirections.sdFromOTLToCRM)
+            if ((SyncDirection & SOSF_SyncDirections.sdFromOTLToCRM) == SOSF_SyncDirections.sdFromOTLToCRM)
             {
-                if ((SyncObjectTypes & SageSyncObjectTypes.soAppointments) == SageSyncObjectTypes.soAppointments)
+                if ((SyncObjectTypes & SOSF_SyncObjectTypes.soAppointments) == SOSF_SyncObjectTypes.soAppointments)
                 {
                     GetOutlookCalendarChanges();
                 }
             }
             FireOnProgress("ReadNewModTasksFromOtl", 0, false);
-            if ((SyncDirection & SageSyncDirections.sdFromOTLToCRM) == SageSyncDirections.sdFromOTLToCRM)
+            if ((SyncDirection & SOSF_SyncDirections.sdFromOTLToCRM) == SOSF_SyncDirections.sdFromOTLToCRM)
             {
-                if ((SyncObjectTypes & SageSyncObjectTypes.soTasks) == SageSyncObjectTypes.soTasks)
+                if ((SyncObjectTypes & SOSF_SyncObjectTypes.soTasks) == SOSF_SyncObjectTypes.soTasks)
                 {
                     GetOutlookTasksChanges();
+                }
+            }
+            FireOnProgress("ReadNewModContactsFromOtl", 0, false);
+            if ((SyncDirection & SOSF_SyncDirections.sdFromOTLToCRM) == SOSF_SyncDirections.sdFromOTLToCRM)
+            {
+                if ((SyncObjectTypes & SOSF_SyncObjectTypes.soContacts) == SOSF_SyncObjectTypes.soContacts)
+                {
+                    GetOutlookContactsChanges();
                 }
             }
         }
@@ -281,14 +291,14 @@ namespace TorviZo
         private void GetOutlookTasksChanges()
         {
             StringBuilder vStr = new StringBuilder();
-            if (!SageSynchronizationSettings.LastTaskSyncTime.Equals(DateTime.MinValue))
+            if (!SOSF_SynchronizationSettings.LastTaskSyncTime.Equals(DateTime.MinValue))
             {
                 // Items changed up to five minutes before the last task sync are read again,
                 // giving an overlap. For example, a last sync at 10:03 gives a filter from 09:58.
                 // The date uses the current culture's short date pattern with 24-hour time.
                 // Re-read items whose CRC32 still matches the mapper are dropped in
                 // AddOutlookItemsFromRestrictedFolder.
-                vStr.Append("[LastModificationTime] >= \"" + SageSynchronizationSettings.LastTaskSyncTime.AddMinutes(-5).ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + '"' + " and ");
+                vStr.Append("[LastModificationTime] >= \"" + SOSF_SynchronizationSettings.LastTaskSyncTime.AddMinutes(-5).ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + '"' + " and ");
             }
             vStr.Append("[Sensitivity]<=2"); // We don't want to synchronize items marked confidential (3)
             Logger.Log("MJ966", "Restricting tasks forder to: '" + vStr.ToString() + "'");
@@ -297,8 +307,8 @@ namespace TorviZo
             if (SyncDeletions)
             {
 
-                DeletedItemsReport vDeletedItems = GetDeletedItems(OutlookMappedItemType.itTask);
-                if (!AllowDeletions(vDeletedItems.DeletedItems.Count, IDMapper.Count(OutlookMappedItemType.itTask), OutlookMappedItemType.itTask))
+                SOSF_DeletedItemsReport vDeletedItems = GetDeletedItems(SOSF_MappedItemType.itTask);
+                if (!AllowDeletions(vDeletedItems.DeletedItems.Count, IDMapper.Count(SOSF_MappedItemType.itTask), SOSF_MappedItemType.itTask))
                 {
                     throw new SageAdvException("Detetions not allowed", "MJ936", SageExceptionImportanceLevel.ilMajorError, false);
                 }
@@ -306,7 +316,33 @@ namespace TorviZo
             }
             // The new task sync time is stored only if reading and the deletion check did not
             // throw. It takes effect on disk when Synchronize saves the settings.
-            SageSynchronizationSettings.LastTaskSyncTime = DateTime.Now;
+            SOSF_SynchronizationSettings.LastTaskSyncTime = DateTime.Now;
+        }
+
+        //
+        // Summary:
+        //     Reads new, edited and deleted contacts from Outlook into the NewModifiedDeletedOutlookItems
+        //     list, as GetOutlookTasksChanges does for tasks.
+        private void GetOutlookContactsChanges()
+        {
+            StringBuilder vStr = new StringBuilder();
+            if (!SOSF_SynchronizationSettings.LastContactSyncTime.Equals(DateTime.MinValue))
+            {
+                vStr.Append("[LastModificationTime] >= \"" + SOSF_SynchronizationSettings.LastContactSyncTime.AddMinutes(-5).ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + '"' + " and ");
+            }
+            vStr.Append("[Sensitivity]<=2");
+            Logger.Log("MML126", "Restricting contacts folder to: '" + vStr.ToString() + "'");
+            AddOutlookItemsFromRestrictedFolder(ContactsFolder.Items.Restrict(vStr.ToString()), typeof(ContactItem));
+            if (SyncDeletions)
+            {
+                SOSF_DeletedItemsReport vDeletedItems = GetDeletedItems(SOSF_MappedItemType.itContact);
+                if (!AllowDeletions(vDeletedItems.DeletedItems.Count, IDMapper.Count(SOSF_MappedItemType.itContact), SOSF_MappedItemType.itContact))
+                {
+                    throw new SageAdvException("Detetions not allowed", "MJ938", SageExceptionImportanceLevel.ilMajorError, false);
+                }
+                NewModifiedDeletedOutlookItems.AddRange(vDeletedItems.DeletedItems);
+            }
+            SOSF_SynchronizationSettings.LastContactSyncTime = DateTime.Now;
         }
 
         private void AddOutlookItemsFromRestrictedFolder(Items aRestrictedFolder, Type aOutlookItemsType)
@@ -320,7 +356,7 @@ namespace TorviZo
             // to use GetFirst/GetNext instead of Item(x) in order to avoid Outlook crashes.
             for (object vItem = aRestrictedFolder.GetFirst(); vItem != null; vItem = aRestrictedFolder.GetNext())
             {
-                SageIntegratedItem vIntegratedItem = null;
+                SOSF_IntegratedItem vIntegratedItem = null;
                 try
                 {
                     if (aOutlookItemsType == typeof(AppointmentItem))
@@ -336,21 +372,29 @@ namespace TorviZo
                       
                         if (vAppointment.IsRecurring)
                         {
-                            vIntegratedItem = new SageIntegratedRecurringAppointment();
+                            vIntegratedItem = new SOSF_IntegratedRecurringAppointment();
                         }
                         else
                         {
-                            vIntegratedItem = new SageIntegratedAppointment();
+                            vIntegratedItem = new SOSF_IntegratedAppointment();
                         }
-                        ((SageIntegratedAppointment)vIntegratedItem).ReadFromAppointmentItem(vAppointment);
+                        ((SOSF_IntegratedAppointment)vIntegratedItem).ReadFromAppointmentItem(vAppointment);
                     }
                     else if (aOutlookItemsType == typeof(TaskItem))
                     {
                         FireOnProgress("ReadNewModTasksFromOtl", vProcessedCount++, vCount);
                         TaskItem vTask = (TaskItem)vItem;
                         SOSF_OutlookEvents.UpdateTaskUserProperties(vTask, 0 /* For the moment forget about sync direction */); 
-                        vIntegratedItem = new SageIntegratedTask();  
-                        ((SageIntegratedTask)vIntegratedItem).ReadFromTaskItem(vTask);
+                        vIntegratedItem = new SOSF_IntegratedTask();  
+                        ((SOSF_IntegratedTask)vIntegratedItem).ReadFromTaskItem(vTask);
+                    }
+                    else if (aOutlookItemsType == typeof(ContactItem))
+                    {
+                        FireOnProgress("ReadNewModContactsFromOtl", vProcessedCount++, vCount);
+                        ContactItem vContact = (ContactItem)vItem;
+                        SOSF_OutlookEvents.UpdateContactUserProperties(vContact, 0);
+                        vIntegratedItem = new SOSF_IntegratedContact();
+                        ((SOSF_IntegratedContact)vIntegratedItem).ReadFromContactItem(vContact);
                     }
                     else
                     {
@@ -406,11 +450,11 @@ namespace TorviZo
             // modification time.
             vStr.Append("[End] >= \"" + DateTime.Now.AddDays(-7).ToShortDateString() + "\"");
 
-            if (!SageSynchronizationSettings.LastAppointmentSyncTime.Equals(DateTime.MinValue))
+            if (!SOSF_SynchronizationSettings.LastAppointmentSyncTime.Equals(DateTime.MinValue))
             {
                 // This is the same five-minute overlap as for tasks, applied to the last
                 // appointment sync time.
-                vStr.Append(" and [LastModificationTime] >= \"" + SageSynchronizationSettings.LastAppointmentSyncTime.AddMinutes(-5).ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + '"');
+                vStr.Append(" and [LastModificationTime] >= \"" + SOSF_SynchronizationSettings.LastAppointmentSyncTime.AddMinutes(-5).ToString(Thread.CurrentThread.CurrentCulture.DateTimeFormat.ShortDatePattern + " HH:mm") + '"');
             }
             vStr.Append(" and [Sensitivity]<=2"); // We don't want to synchronize items marked confidential (3)
             Logger.Log("MJ893", "Restricting calendar forder to: '" + vStr.ToString() + "'");
@@ -419,15 +463,15 @@ namespace TorviZo
             // Get deleted items
             if (SyncDeletions)
             {
-                DeletedItemsReport vDeletedItems = GetDeletedItems(OutlookMappedItemType.itRegularAppointment | OutlookMappedItemType.itRecurringAppointment);
-                if (!AllowDeletions(vDeletedItems.DeletedItems.Count, IDMapper.Count((OutlookMappedItemType.itRegularAppointment | OutlookMappedItemType.itRecurringAppointment)), OutlookMappedItemType.itRegularAppointment | OutlookMappedItemType.itRecurringAppointment))
+                SOSF_DeletedItemsReport vDeletedItems = GetDeletedItems(SOSF_MappedItemType.itRegularAppointment | SOSF_MappedItemType.itRecurringAppointment);
+                if (!AllowDeletions(vDeletedItems.DeletedItems.Count, IDMapper.Count((SOSF_MappedItemType.itRegularAppointment | SOSF_MappedItemType.itRecurringAppointment)), SOSF_MappedItemType.itRegularAppointment | SOSF_MappedItemType.itRecurringAppointment))
                 {
                     throw new SageAdvException("Detetions not allowed", "MJ937", SageExceptionImportanceLevel.ilMajorError, false);
                 }
-                // Find deleted items using the OutlookDeclinedItemMapper
-                int vProcessedCount = OutlookDeclinedItemMapper.Instance().Count;
+                // Find deleted items using the SOSF_OutlookDeclinedItemMapper
+                int vProcessedCount = SOSF_OutlookDeclinedItemMapper.Instance().Count;
                 int vItemNo = 0;
-                foreach (OutlookDeclinedItem vDeclinedItem in OutlookDeclinedItemMapper.Instance())
+                foreach (SOSF_OutlookDeclinedItem vDeclinedItem in SOSF_OutlookDeclinedItemMapper.Instance())
                 {
                     FireOnProgress("ReadDeclAppFromOtl", vItemNo++, vProcessedCount);
                     try
@@ -436,13 +480,13 @@ namespace TorviZo
                         // because it is updated only at the end of this method. An item is taken
                         // if it was declined at least one minute after that time. When the time is
                         // DateTime.MinValue, every declined item qualifies.
-                        if ((vDeclinedItem.DeclinedAt.AddMinutes(-1)).CompareTo(SageSynchronizationSettings.LastAppointmentSyncTime) >= 0)
+                        if ((vDeclinedItem.DeclinedAt.AddMinutes(-1)).CompareTo(SOSF_SynchronizationSettings.LastAppointmentSyncTime) >= 0)
                         {
-                            SageIntegratedAppointment vIntegratedItem = new SageIntegratedAppointment();
+                            SOSF_IntegratedAppointment vIntegratedItem = new SOSF_IntegratedAppointment();
                             vIntegratedItem.Declined = true;
                             // Declined items are found by meeting ID rather than entry ID. Mapper
                             // may be null when no mapping exists.
-                            vIntegratedItem.Mapper = OutlookIntegratorIDMapper.Instance().FindUsingOutlookMeetingID(vDeclinedItem.MeetingID);
+                            vIntegratedItem.Mapper = SOSF_MappedItemsList.Instance().FindUsingOutlookMeetingID(vDeclinedItem.MeetingID);
                             vIntegratedItem.OutlookMeetingID = vDeclinedItem.MeetingID;
                             // Declined items are added to the deletion report after AllowDeletions
                             // has run, so they are not counted in the number of deletions offered
@@ -460,44 +504,48 @@ namespace TorviZo
             }
             // This is set only if nothing above threw. An aborted deletion check keeps the old
             // time, so the same window is read again on the next run.
-            SageSynchronizationSettings.LastAppointmentSyncTime = DateTime.Now;
+            SOSF_SynchronizationSettings.LastAppointmentSyncTime = DateTime.Now;
         }
 
         // Creates a collection of SageIntegratedAppointments/SageIntegratedRecurringAppointments/SageIntegratedTasks/whatever
         // for whose corresponding Outlook items exist in the Mapper, but don't exist in Outlook. Called from
         // GetOutlookChanges(), so you shouldn't call it yourself.
-        private DeletedItemsReport GetDeletedItems(OutlookMappedItemType aItemType)
+        private SOSF_DeletedItemsReport GetDeletedItems(SOSF_MappedItemType aItemType)
         {
             // Get the folder using the type
             string vFolderID = null;
-            if (((aItemType & OutlookMappedItemType.itRegularAppointment) == OutlookMappedItemType.itRegularAppointment) || ((aItemType & OutlookMappedItemType.itRecurringAppointment) == OutlookMappedItemType.itRecurringAppointment))
+            if (((aItemType & SOSF_MappedItemType.itRegularAppointment) == SOSF_MappedItemType.itRegularAppointment) || ((aItemType & SOSF_MappedItemType.itRecurringAppointment) == SOSF_MappedItemType.itRecurringAppointment))
             {
                 vFolderID = CalendarFolder.StoreID;
             }
-            else if (aItemType == OutlookMappedItemType.itTask)
+            else if (aItemType == SOSF_MappedItemType.itTask)
             {
                 vFolderID = TasksFolder.StoreID;
+            }
+            else if (aItemType == SOSF_MappedItemType.itContact)
+            {
+                vFolderID = ContactsFolder.StoreID;
             }
             else
             {
                 throw new SageAdvException("Incorrect object type", "MJ894", SageExceptionImportanceLevel.ilMajorError, false);
             }
-            DeletedItemsReport vResult = new DeletedItemsReport();
+            SOSF_DeletedItemsReport vResult = new SOSF_DeletedItemsReport();
             // The total counts all mapped items, not only those of the requested type, so the
             // progress percentage covers the whole mapper.
             int vProcessedCount = IDMapper.Count();
             int vItemNo = 0;
             // Find deleted items using the mapper
-            foreach (OutlookSageMappedItem vMappedItem in IDMapper)
+            foreach (SOSF_MappedItem vMappedItem in IDMapper)
             {
                 object vItem = null;
                 try
                 {
-                    if (((aItemType & OutlookMappedItemType.itRegularAppointment) == OutlookMappedItemType.itRegularAppointment) || ((aItemType & OutlookMappedItemType.itRecurringAppointment) == OutlookMappedItemType.itRecurringAppointment))
+                    if (((aItemType & SOSF_MappedItemType.itRegularAppointment) == SOSF_MappedItemType.itRegularAppointment) || ((aItemType & SOSF_MappedItemType.itRecurringAppointment) == SOSF_MappedItemType.itRecurringAppointment))
                     {
                         FireOnProgress("ReadDelAppFromOtl", vItemNo++, vProcessedCount);
                     }
-                    else if (aItemType == OutlookMappedItemType.itTask)
+                    else if (aItemType == SOSF_MappedItemType.itTask)
                     {
                         FireOnProgress("ReadDelTasksFromOtl", vItemNo++, vProcessedCount);
                     }
@@ -508,22 +556,26 @@ namespace TorviZo
                     {
                         // A null result means the entry ID is no longer found in the folder's
                         // store, and the item is reported as deleted.
-                        vItem = SageOutlookUtilities.SafeGetItemFromId(MapiNamespace, vFolderID, vMappedItem.OutlookEntryID);
+                        vItem = TorviVex.SafeGetItemFromId(MapiNamespace, vFolderID, vMappedItem.OutlookEntryID);
                         if (vItem == null)
                         {
                             // A deleted item
-                            SageIntegratedItem vIntegratedItem = null;
-                            if (vMappedItem.ItemType == OutlookMappedItemType.itRegularAppointment)
+                            SOSF_IntegratedItem vIntegratedItem = null;
+                            if (vMappedItem.ItemType == SOSF_MappedItemType.itRegularAppointment)
                             {
-                                vIntegratedItem = new SageIntegratedAppointment();
+                                vIntegratedItem = new SOSF_IntegratedAppointment();
                             }
-                            else if (vMappedItem.ItemType == OutlookMappedItemType.itRecurringAppointment)
+                            else if (vMappedItem.ItemType == SOSF_MappedItemType.itRecurringAppointment)
                             {
-                                vIntegratedItem = new SageIntegratedRecurringAppointment();
+                                vIntegratedItem = new SOSF_IntegratedRecurringAppointment();
                             }
-                            else if (vMappedItem.ItemType == OutlookMappedItemType.itTask)
+                            else if (vMappedItem.ItemType == SOSF_MappedItemType.itTask)
                             {
-                                vIntegratedItem = new SageIntegratedTask();
+                                vIntegratedItem = new SOSF_IntegratedTask();
+                            }
+                            else if (vMappedItem.ItemType == SOSF_MappedItemType.itContact)
+                            {
+                                vIntegratedItem = new SOSF_IntegratedContact();
                             }
                             // A mapped type other than the three handled leaves vIntegratedItem
                             // null. The resulting exception is caught below and the entry is
@@ -546,26 +598,26 @@ namespace TorviZo
 
         // Determines whether the Outlook or Sage item should be synchronized as a result of conflicts between
         // them. The appropriate rules can be set as a constant or by some other class method.
-        private SageConflictResolvingModes GetConflictResolvingMode(SageIntegratedItem lOoutlookItem, SageIntegratedItem lSageItem)
+        private SOSF_ConflictResolvingModes GetConflictResolvingMode(SOSF_IntegratedItem lOoutlookItem, SOSF_IntegratedItem lSageItem)
         {
             // cmOrganizerWins becomes a concrete winner per item. Outlook wins only for
             // appointments whose Organizer is exactly the lower-cased, trimmed
             // CurrentUserEmailAddress; tasks always go to the server.
-            if (ConflictResolvingMode == SageConflictResolvingModes.cmOutlookWins || ConflictResolvingMode == SageConflictResolvingModes.cmSageServerWins)
+            if (ConflictResolvingMode == SOSF_ConflictResolvingModes.cmOutlookWins || ConflictResolvingMode == SOSF_ConflictResolvingModes.cmSageServerWins)
                 return ConflictResolvingMode;
-            else if (ConflictResolvingMode == SageConflictResolvingModes.cmOrganizerWins)
+            else if (ConflictResolvingMode == SOSF_ConflictResolvingModes.cmOrganizerWins)
             {
                 // Use the outlook version if the user is the organizer of the meeting
-                if (lSageItem is SageIntegratedAppointment
+                if (lSageItem is SOSF_IntegratedAppointment
                     &&
-                    (((SageIntegratedAppointment)lSageItem).Organizer == CurrentUserEmailAddress)
+                    (((SOSF_IntegratedAppointment)lSageItem).Organizer == CurrentUserEmailAddress)
                    )
-                    return SageConflictResolvingModes.cmOutlookWins;
+                    return SOSF_ConflictResolvingModes.cmOutlookWins;
                 else
-                    return SageConflictResolvingModes.cmSageServerWins;
+                    return SOSF_ConflictResolvingModes.cmSageServerWins;
             }
             else
-                return SageConflictResolvingModes.cmUserDecides;
+                return SOSF_ConflictResolvingModes.cmUserDecides;
         }
 
         // Makes Outlook and Sage lists agree, e.g. removes double edits by the same user
@@ -585,18 +637,18 @@ namespace TorviZo
                    NewModifiedDeletedOutlookItems.Count>0)
             {
                 FireOnProgress("ResolvingConflicts", vSageIndex, NewModifiedDeletedSageItems.Count);
-                SageIntegratedItem vSageItem = NewModifiedDeletedSageItems[vSageIndex];
+                SOSF_IntegratedItem vSageItem = NewModifiedDeletedSageItems[vSageIndex];
                 int vOtlIndex=0;
                 while (vOtlIndex<NewModifiedDeletedOutlookItems.Count)
                 {
-                    SageIntegratedItem vOtlItem = NewModifiedDeletedOutlookItems[vOtlIndex];
+                    SOSF_IntegratedItem vOtlItem = NewModifiedDeletedOutlookItems[vOtlIndex];
                     // Items are paired by OutlookEntryID only. Each Sage item is matched against
                     // the first Outlook item with the same ID; the break below ends the inner
                     // search after that match.
                     vFoundAnything = vSageItem.OutlookEntryID == vOtlItem.OutlookEntryID;
                     if (vFoundAnything)
                     {
-                        SageConflictResolvingModes vConflictResolvingMode = GetConflictResolvingMode(vOtlItem, vSageItem);
+                        SOSF_ConflictResolvingModes vConflictResolvingMode = GetConflictResolvingMode(vOtlItem, vSageItem);
                         // A conflict is counted and logged only when the conflict checksums
                         // differ. Pairs with equal checksums (the same edit made on both sides)
                         // still go through the switch, so one side is dropped without being
@@ -604,10 +656,12 @@ namespace TorviZo
                         if (vSageItem.CRC32ForConflicts() != vOtlItem.CRC32ForConflicts())
                         {
                             // Conflict!
-                            if (typeof(SageIntegratedAppointment).IsInstanceOfType(vSageItem))
-                                SageConflictsLogger.LogAppointmentConflict(this, CrmOutlookPlugin.DelphiPlugin, (SageIntegratedAppointment)vOtlItem, (SageIntegratedAppointment)vSageItem, vConflictResolvingMode);
-                            else if (typeof(SageIntegratedTask).IsInstanceOfType(vSageItem))
-                                SageConflictsLogger.LogTaskConflict(this, CrmOutlookPlugin.DelphiPlugin, (SageIntegratedTask)vOtlItem, (SageIntegratedTask)vSageItem, vConflictResolvingMode);
+                            if (typeof(SOSF_IntegratedAppointment).IsInstanceOfType(vSageItem))
+                                SOSF_ConflictsLogger.LogAppointmentConflict(this, (SOSF_IntegratedAppointment)vOtlItem, (SOSF_IntegratedAppointment)vSageItem, vConflictResolvingMode);
+                            else if (typeof(SOSF_IntegratedTask).IsInstanceOfType(vSageItem))
+                                SOSF_ConflictsLogger.LogTaskConflict(this, (SOSF_IntegratedTask)vOtlItem, (SOSF_IntegratedTask)vSageItem, vConflictResolvingMode);
+                            else if (typeof(SOSF_IntegratedContact).IsInstanceOfType(vSageItem))
+                                SOSF_ConflictsLogger.LogContactConflict(this, (SOSF_IntegratedContact)vOtlItem, (SOSF_IntegratedContact)vSageItem, vConflictResolvingMode);
                             vConflictsResolved++;
                         }
                        
@@ -617,7 +671,7 @@ namespace TorviZo
                         // synchronization.
                         switch (vConflictResolvingMode)
                         {
-                            case SageConflictResolvingModes.cmSageServerWins:
+                            case SOSF_ConflictResolvingModes.cmSageServerWins:
                                 {
                                     // The Sage item is kept, so vSageIndex is advanced here.
                                     // vOtlIndex is not used again after the break.
@@ -625,7 +679,7 @@ namespace TorviZo
                                     vSageIndex++;
                                     break;
                                 }
-                            case SageConflictResolvingModes.cmOutlookWins:
+                            case SOSF_ConflictResolvingModes.cmOutlookWins:
                                 {
                                     // Removing the Sage item shifts the next one into vSageIndex,
                                     // so the index is left unchanged.
@@ -679,24 +733,24 @@ namespace TorviZo
         {
             // On the first run the folder entry IDs are recorded. Later runs abort if either
             // folder differs, because the ID mapping refers to items in the recorded folders.
-            if (SageSynchronizationSettings.CalendarFolderID == null || SageSynchronizationSettings.CalendarFolderID == "")
+            if (SOSF_SynchronizationSettings.CalendarFolderID == null || SOSF_SynchronizationSettings.CalendarFolderID == "")
             {
-                SageSynchronizationSettings.CalendarFolderID = CalendarFolder.EntryID;
+                SOSF_SynchronizationSettings.CalendarFolderID = CalendarFolder.EntryID;
             }
             else
             {
-                if (SageSynchronizationSettings.CalendarFolderID != CalendarFolder.EntryID)
+                if (SOSF_SynchronizationSettings.CalendarFolderID != CalendarFolder.EntryID)
                 {
                     throw new SageAdvException("Calendar folder has changed since last synchronization. Contact your system administrator.", "MJ1019", SageExceptionImportanceLevel.ilMajorError, true);
                 }
             }
-            if (SageSynchronizationSettings.TasksFolderID == null || SageSynchronizationSettings.TasksFolderID == "")
+            if (SOSF_SynchronizationSettings.TasksFolderID == null || SOSF_SynchronizationSettings.TasksFolderID == "")
             {
-                SageSynchronizationSettings.TasksFolderID = TasksFolder.EntryID;
+                SOSF_SynchronizationSettings.TasksFolderID = TasksFolder.EntryID;
             }
             else
             {
-                if (SageSynchronizationSettings.TasksFolderID != TasksFolder.EntryID)
+                if (SOSF_SynchronizationSettings.TasksFolderID != TasksFolder.EntryID)
                 {
                     throw new SageAdvException("Tasks folder has changed since last synchronization. Contact your system administrator.", "MJ1019", SageExceptionImportanceLevel.ilMajorError, true);
                 }
@@ -710,9 +764,9 @@ namespace TorviZo
         public static void SyncInfoReset()
         {
             Logger.LogF("MJ1048", "Resetting sync info");
-            SageSynchronizationSettings.ResetData();
-            OutlookDeclinedItemMapper.Instance().ResetData();
-            OutlookIntegratorIDMapper.Instance().ResetData();
+            SOSF_SynchronizationSettings.ResetData();
+            SOSF_OutlookDeclinedItemMapper.Instance().ResetData();
+            SOSF_MappedItemsList.Instance().ResetData();
             CrmOutlookPlugin.DelphiPlugin.SyncInfoReset();
         }
 
@@ -755,7 +809,9 @@ namespace TorviZo
                         RemoveExcessIncomingItems();
 
                         Logger.LogF("MML22", "Resolving conflicts...");
+                        SOSF_ConflictsLogger.SessionID = Guid.NewGuid().ToString();
                         vConflictsCount += ResolveConflicts();
+                        SOSF_ConflictHeadersList.Instance().Save();
                         Logger.LogF("MML22", "Conflicts resolved!");
                         Logger.LogF("MML23", "Updating modifications in outlook...");
                         SaveModificationsInOutlook();
@@ -764,18 +820,12 @@ namespace TorviZo
                         SageServerSender.PushUpdates();
                         Logger.Log("MJ897", "Updates pushed to Sage Server!");
                         Logger.LogF("MML50", "Saving server settings...");
-                        SageSynchronizationSettings.LastTargetSystemConnectionString = SageServerSender.TargetSystemConnectionString();
-                        SageSynchronizationSettings.Save();
+                        SOSF_SynchronizationSettings.LastTargetSystemConnectionString = SageServerSender.TargetSystemConnectionString();
+                        SOSF_SynchronizationSettings.Save();
                         Logger.LogF("MML51", "Server settings saved!");
                         Logger.LogF("MML52", "Clearing all data...");
                         ClearAllData();
                         Logger.LogF("MML53", "All data cleared!");
-
-                        // Sync contacts
-                        Logger.Log("MJ995", "About to call Delphi plugin to synchronize contacts");
-
-                        vConflictsCount += CrmOutlookPlugin.DelphiPlugin.DoSyncContacts();
-                        Logger.Log("MJ996", "Contacts synchronized");
 
                         LastSyncTime = DateTime.Now;
                     }
@@ -804,7 +854,7 @@ namespace TorviZo
             // visited yet.
             for (int vCntr = NewModifiedDeletedSageItems.Count - 1; vCntr >= 0; vCntr--)
             {
-                SageIntegratedItem vTestedItem = NewModifiedDeletedSageItems[vCntr];
+                SOSF_IntegratedItem vTestedItem = NewModifiedDeletedSageItems[vCntr];
                 // An item is treated as an echo of this client's own upload when its CRC32 equals
                 // the one stored in the mapper at send time. Such items are removed.
                 if (!vTestedItem.Deleted && vTestedItem.Mapper != null)
@@ -820,12 +870,12 @@ namespace TorviZo
                         Logger.Log("MJ1056", String.Format("Server ID {0}: CRC is different (sent: {1}, received: {2}), leaving on the list", new object[] { vTestedItem.SageServerID, vTestedItem.Mapper.SageServerCRC32, vActualCRC32 }));
                     }
                 }
-                else if (vTestedItem is SageIntegratedAppointment)
+                else if (vTestedItem is SOSF_IntegratedAppointment)
                 {
-                    SageIntegratedAppointment vAppointment = (SageIntegratedAppointment)vTestedItem;
+                    SOSF_IntegratedAppointment vAppointment = (SOSF_IntegratedAppointment)vTestedItem;
                     // Deleted or unmapped appointments are dropped when their meeting was declined
                     // in Outlook, so a declined meeting is not restored from the server.
-                    if (OutlookDeclinedItemMapper.Instance().Find(vAppointment.OutlookMeetingID) != null)
+                    if (SOSF_OutlookDeclinedItemMapper.Instance().Find(vAppointment.OutlookMeetingID) != null)
                     {
                         Logger.Log("MJ1084", String.Format("Server ID {0} (subject '{1}'): item was declined, removing from list", new object[] { vTestedItem.SageServerID, vAppointment.Subject }));
                         NewModifiedDeletedSageItems.RemoveAt(vCntr);
@@ -854,7 +904,7 @@ namespace TorviZo
         /// <param name="aDeletionsCount">Number of Outlook items that are about to be deleted.</param>
         /// <param name="aTotalItemsCount">Total number of Outlook items.</param>
         /// <returns>TRUE if deleting aDeletionsCount Outlook items is allowed.</returns>
-        private bool AllowDeletions(int aDeletionsCount, int aTotalItemsCount, OutlookMappedItemType aItemsType)
+        private bool AllowDeletions(int aDeletionsCount, int aTotalItemsCount, SOSF_MappedItemType aItemsType)
         {
             // Zero or negative counts are approved without asking. With no subscribers, deletions
             // are always approved.
@@ -864,7 +914,7 @@ namespace TorviZo
             }
             else if (fOnAcceptDeletions != null)
             {
-                return fOnAcceptDeletions(this, new AllowDeletionsEventArgs(aDeletionsCount, aTotalItemsCount, aItemsType));
+                return fOnAcceptDeletions(this, new SOSF_AllowDeletionsEventArgs(aDeletionsCount, aTotalItemsCount, aItemsType));
             }
             else
             {
@@ -881,7 +931,7 @@ namespace TorviZo
         {
             if (fOnProgress != null)
             {
-                ProgressEventArgs vArgs = new ProgressEventArgs(aCurrentStage, aStageProgress, aShowWindow);
+                SageProgressEventArgs vArgs = new SageProgressEventArgs(aCurrentStage, aStageProgress, aShowWindow);
                 fOnProgress(this, vArgs);
             }
         }
@@ -894,7 +944,7 @@ namespace TorviZo
                 // Integer percentage: 3 of 8 gives 300 / 8 = 37. aIterationsCount must not be
                 // zero. Callers pass a count taken before iterating over a non-empty collection.
                 int vStageProgress = 100 * aIterationNo / aIterationsCount;
-                ProgressEventArgs vArgs = new ProgressEventArgs(aCurrentStage, vStageProgress, false);
+                SageProgressEventArgs vArgs = new SageProgressEventArgs(aCurrentStage, vStageProgress, false);
                 fOnProgress(this, vArgs);
             }
         }
@@ -911,7 +961,7 @@ namespace TorviZo
                 // overloads.
                 if (fOnProgress != null)
                 {
-                    ProgressEventArgs vArgs = new ProgressEventArgs(aCurrentStage, aStageProgress, false);
+                    SageProgressEventArgs vArgs = new SageProgressEventArgs(aCurrentStage, aStageProgress, false);
                     fOnProgress(this, vArgs);
                 }
             }
@@ -928,7 +978,7 @@ namespace TorviZo
         /// <param name="aCause">Why the item was skipped</param>
         /// <param name="aAction">What the integrator was doing with it</param>
         /// <param name="aSourceMarker">Code marker that should let the user find out on which code level was the exception raised.</param>
-        public void LogSkippedItem(SageIntegratedItem aItem, string aCause, string aAction, string aSourceMarker)
+        public void LogSkippedItem(SOSF_IntegratedItem aItem, string aCause, string aAction, string aSourceMarker)
         {
             // The counter is never reset in this class, so it accumulates across synchronizations.
             SkippedItemsCount++;
@@ -944,31 +994,31 @@ namespace TorviZo
             }
             else
             {
-                if (aItem is SageIntegratedAppointment)
+                if (aItem is SOSF_IntegratedAppointment)
                 {
-                    SageIntegratedAppointment vAppointment = (SageIntegratedAppointment)aItem;
+                    SOSF_IntegratedAppointment vAppointment = (SOSF_IntegratedAppointment)aItem;
                     // An appointment exception is reported with its original occurrence time as
                     // well as its current start.
-                    if (aItem is SageIntegratedRecurringAppointmentException)
+                    if (aItem is SOSF_IntegratedRecurringAppointmentException)
                     {
-                        SageIntegratedRecurringAppointmentException vException = (SageIntegratedRecurringAppointmentException)aItem;
+                        SOSF_IntegratedRecurringAppointmentException vException = (SOSF_IntegratedRecurringAppointmentException)aItem;
                         vStr.AppendLine("Type: Recurring appointment exception");
                         vStr.AppendLine("Original date & time: " + vException.OriginalDateTime.ToString());
                     }
-                    else if (aItem is SageIntegratedRecurringAppointment)
+                    else if (aItem is SOSF_IntegratedRecurringAppointment)
                     {
                         vStr.AppendLine("Type: Recurring appointment");
                     }
-                    else if (aItem is SageIntegratedAppointment)
+                    else if (aItem is SOSF_IntegratedAppointment)
                     {
                         vStr.AppendLine("Type: Appointment");
                     }
                     vStr.AppendLine("Subject: " + vAppointment.Subject);
                     vStr.AppendLine("Date & time: " + vAppointment.DateTimeFrom.ToString());
                 }
-                else if (aItem is SageIntegratedTask)
+                else if (aItem is SOSF_IntegratedTask)
                 {
-                    SageIntegratedTask vTask = (SageIntegratedTask)aItem;
+                    SOSF_IntegratedTask vTask = (SOSF_IntegratedTask)aItem;
                     vStr.AppendLine("Type: Task");
                     vStr.AppendLine("Subject: " + vTask.Subject);
                 }
