@@ -36,4 +36,41 @@ namespace IAEngine.IAEngineRx
         {
         }
     }
+    // The sequence extractors and the item/number placeholders of the report-link patterns
+    // (RSLinking): a placeholder carries its one-digit position at index 2, as {%1} does.
+    public class IADigitSeqRx : Regex
+    {
+        public IADigitSeqRx()
+            : base("\\d+", System.Text.RegularExpressions.RegexOptions.None)
+        {
+        }
+    }
+    public class IALetterSeqRx : Regex
+    {
+        public IALetterSeqRx()
+            : base("\\p{L}+", System.Text.RegularExpressions.RegexOptions.None)
+        {
+        }
+    }
+    public class IACharSeqRx : Regex
+    {
+        public IACharSeqRx()
+            : base("\\w+", System.Text.RegularExpressions.RegexOptions.None)
+        {
+        }
+    }
+    public class IAInsertItemRx : Regex
+    {
+        public IAInsertItemRx()
+            : base("\\{\\$\\d\\}", System.Text.RegularExpressions.RegexOptions.None)
+        {
+        }
+    }
+    public class IAInsertNumRx : Regex
+    {
+        public IAInsertNumRx()
+            : base("\\{\\#\\d\\}", System.Text.RegularExpressions.RegexOptions.None)
+        {
+        }
+    }
 }

@@ -4,7 +4,6 @@ using System.Text.RegularExpressions;
 using IAEngine;
 using IAEngine.IAUserSession;
 using IAEngine.IAUserCommand;
-using IAEngine.IAXmlUtility;
 using IAEngine.IAEngineEnum;
 
 namespace AlteRo
@@ -646,7 +645,7 @@ namespace AlteRo
 				{
 					// For a generic level, the grouping field is written as the member caption as
 					// a constant Value, not as a MEMBER_CAPTION data field (see DataSets).
-					bool _hasLevel = _m.Level.LevelType == IAEngine.IAEngineEnum.IALevelType.IA_LEVELTYPE_GENERIC;
+					bool _hasLevel = _m.Level.LevelType == (int)IAEngine.IAEngineEnum.IALevelTypes.MDLEVEL_TYPE_REGULAR;
 					string _mcf = FormFieldGroupingName(_m.LevelName, _m.UniqueName, _m.Caption, _hasLevel);
 
 					_x._node("RowGrouping");							

@@ -12,7 +12,7 @@ using System.Data.Common;
 
 using System.Collections;
 using System.Collections.Generic;
-using GarmeNex;
+using IAEngine;
 
 namespace AlteRo
 {

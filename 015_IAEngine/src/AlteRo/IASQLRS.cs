@@ -6,7 +6,7 @@ using System.Collections;
 using IAEngine;
 using IAEngine.IAUserSession;
 using IAEngine.IAEngineEnum;
-using IAEngineRegex;
+using IAEngine.IAEngineRx;
 using AlteRo;
 using IAServiceCore;
 
@@ -1130,7 +1130,7 @@ namespace AlteRo
             rsref = _onSession.SessionId;
 
             string _rand = IAService.FindTemp();
-            _rand += "\\RS" + Guid.NewGuid().ToString() + ".html";
+            _rand = Path.Combine(_rand, "RS" + Guid.NewGuid().ToString() + ".html");
 
             // The rendered bytes go to a uniquely named file in the temp folder, which is then
             // read back as text with the reader's default encoding. The file is left in place.
@@ -1262,7 +1262,7 @@ namespace AlteRo
                 _LastParameterV = _CloneHashTable(this._ParameterV);
 
                 string _rand = IAService.FindTemp();
-                _rand = _rand + "\\RS" + Guid.NewGuid().ToString() + _filetype;
+                _rand = Path.Combine(_rand, "RS" + Guid.NewGuid().ToString() + _filetype);
 
                 _hlinks = RSParse.ParseToFile(_rand, _bytes, this.YourRef);
 

@@ -17,12 +17,12 @@ namespace IAEngine
         private TreeView trvDimHiers;
         private Button butOk;
         
-        public DimensionBrowser(IAEngine.IAUserSession.IADimension dimension)
+        public DimensionBrowser(global::IAEngine.IAUserSession.IADimension dimension)
         {
             InitializeComponent();
             TreeNode DimNode, HierNode;
             DimNode = trvDimHiers.Nodes.Add(dimension.UniqueName, dimension.Caption);
-            foreach (IAEngine.IAUserSession.IAHierarchy theHier in dimension.Hierarchies)
+            foreach (global::IAEngine.IAUserSession.IAHierarchy theHier in dimension.Hierarchies)
             {
                 HierNode = DimNode.Nodes.Add(theHier.UniqueName, theHier.Caption);
                 // The OK handler casts this Tag back to read the hierarchy's unique name.
@@ -40,7 +40,7 @@ namespace IAEngine
             // node is accepted.
             if (trvDimHiers.SelectedNode != null && trvDimHiers.SelectedNode.Nodes.Count == 0)
             {
-                IAEngine.IAUserSession.IAHierarchy theHier = (IAEngine.IAUserSession.IAHierarchy)trvDimHiers.SelectedNode.Tag;
+                global::IAEngine.IAUserSession.IAHierarchy theHier = (global::IAEngine.IAUserSession.IAHierarchy)trvDimHiers.SelectedNode.Tag;
                 SelectedHierarchy = theHier.UniqueName;
                 this.Close();
             }

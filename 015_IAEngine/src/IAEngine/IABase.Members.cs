@@ -11,7 +11,7 @@ using Adomd13Proxy = ValmeVex.AdomdProxy;
 namespace IAEngine
 {
 	using IAEngineEnum;
-	using IASession;
+	using global::IAEngine.IAUserSession;
 
 	/// <summary>
 	/// Static helpers that build MDX for member lookups on the session's cube and hand each member

@@ -175,7 +175,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Obtain a result from mdx",
                                         false };
-                IAReport.aMethodRe(anError);
+                IAReport.__e(anError);
                 theResult = false;
                 error = e.Message;
             }
@@ -233,7 +233,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Non Query MDX Fails",
                                         false };
-                IAReport.aMethodRe(anError);
+                IAReport.__e(anError);
                 theResult = false;
                 error = e.Message;
             }
@@ -288,7 +288,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result axes",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -330,7 +330,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result axis",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
 
@@ -369,7 +369,7 @@ namespace IAEngine
                         {
                             String[] dimhier = _IABracketNameRx.Split(aMember.UniqueName);
                             object[] memberClientParams = new Object[12];
-                            IAEngine.IABaseMember.FindMemberByName(_theSession,
+                            global::IAEngine.IABaseMember.FindMemberByName(_theSession,
                                                                     dimhier[0],
                                                                     aMember.Name,
                                                                     out memberClientParams);
@@ -402,7 +402,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result dimensions",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -478,7 +478,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         msg.ToString(),
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
 
@@ -509,7 +509,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result coordinates",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -609,7 +609,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result coordinates",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -657,7 +657,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result coordinates",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         void GetNames(ValmeVex.AdomdProxy.BIMember member,
@@ -748,7 +748,7 @@ namespace IAEngine
                                 // least two parts.
                                 String[] dimhier = _IABracketNameRx.Split(aMember.UniqueName);
                                 object[] memberClientParams = new Object[12];
-                                IAEngine.IABaseMember.FindMemberByName(_theSession,
+                                global::IAEngine.IABaseMember.FindMemberByName(_theSession,
                                                                         dimhier[0],
                                                                         aMember.Name,
                                                                         out memberClientParams);
@@ -811,7 +811,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting result dimensions",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
 
@@ -1261,7 +1261,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting properties available for cells in the grid",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -1301,7 +1301,7 @@ namespace IAEngine
                             "BaseCommand",
                             "Getting result grid",
                             true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -1407,7 +1407,7 @@ namespace IAEngine
                         // found it is built here in the 12-slot layout, with null hierarchy and
                         // dimension.
                         object[] lastParams = null;
-                        IAEngine.IABaseMember.FindMemberByName(_theSession,
+                        global::IAEngine.IABaseMember.FindMemberByName(_theSession,
                                 aMember.UniqueName,
                                 out lastParams);
                         if (lastParams == null) lastParams = new object[]
@@ -1481,7 +1481,7 @@ namespace IAEngine
                     else
                     {
                         object[] lastParams = null;
-                        IAEngine.IABaseMember.FindMemberByName(_theSession,
+                        global::IAEngine.IABaseMember.FindMemberByName(_theSession,
                                 aMember.UniqueName,
                                 out lastParams);
                         if (lastParams == null) lastParams = new object[]
@@ -1648,7 +1648,7 @@ namespace IAEngine
                             "BaseCommand",
                             "Getting a value",
                             true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
             return result;
         }
@@ -1682,7 +1682,7 @@ namespace IAEngine
                             "BaseCommand",
                             "Getting formatted value",
                             true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
             return result;
         }
@@ -1742,7 +1742,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting a cell property",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
             return aValue;
         }
@@ -1772,7 +1772,7 @@ namespace IAEngine
                             "BaseCommand",
                             "Setting a value",
                             true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
 
@@ -1803,7 +1803,7 @@ namespace IAEngine
                             "BaseCommand",
                             "Setting a formatted (string) value",
                             true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -1835,7 +1835,7 @@ namespace IAEngine
                 // byMethod passed in. The instances are not kept.
                 foreach (ValmeVex.AdomdProxy.BIMember aMember in thePosition.Members)
                 {
-                    IAEngine.IABaseMembers aCM = new
+                    global::IAEngine.IABaseMembers aCM = new
                     IABaseMembers(_theSession,
                         null, // for all dimensions
                         null, // for all hierarchies
@@ -1848,7 +1848,7 @@ namespace IAEngine
                 thePosition = _theCellset.Axes[1].Positions[onRow];
                 foreach (ValmeVex.AdomdProxy.BIMember aMember in thePosition.Members)
                 {
-                    IAEngine.IABaseMembers aCM = new
+                    global::IAEngine.IABaseMembers aCM = new
                     IABaseMembers(_theSession,
                         null, // for all dimensions
                         null, // for all hierarchies
@@ -1865,7 +1865,7 @@ namespace IAEngine
                 {
                     foreach (ValmeVex.AdomdProxy.BIMember aMember in aPosition.Members)
                     {
-                        IAEngine.IABaseMembers aCM = new
+                        global::IAEngine.IABaseMembers aCM = new
                         IABaseMembers(_theSession,
                             null, // for all dimensions
                             null, // for all hierarchies
@@ -1885,7 +1885,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting drill cell",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
 
@@ -1920,7 +1920,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting drill record fields",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
         /// <summary>
@@ -1958,7 +1958,7 @@ namespace IAEngine
                                         "BaseCommand",
                                         "Getting drill through",
                                         true };
-                IAReport.aMethodRe(aParams);
+                IAReport.__e(aParams);
             }
         }
 

@@ -43,7 +43,7 @@ namespace IAEngine
             }
             catch (Exception e)
             {
-                IAReport.__e(new object[]{e, this, IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
+                IAReport.__e(new object[]{e, this, global::IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
                     "Base - connection", "Open Fails",
                     true});
             }
@@ -63,7 +63,7 @@ namespace IAEngine
             }
             catch (Exception e)
             {
-                IAReport.__e(new object[] { e, this, IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
+                IAReport.__e(new object[] { e, this, global::IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
                     "Base - connection", "Open Local CUB File Fails",
                     true});
             }
@@ -86,7 +86,7 @@ namespace IAEngine
             }
             catch (Exception e)
             {
-                IAReport.__e(new object[] { e, this, IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
+                IAReport.__e(new object[] { e, this, global::IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
                     "Base - connection", "Open using given connection string fails",
                     true});
             }
@@ -109,7 +109,7 @@ namespace IAEngine
             }
             catch (Exception e)
             {
-                IAReport.__e(new object[]{e, this, IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
+                IAReport.__e(new object[]{e, this, global::IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
                     "Base - connection", "Closing ADODB connection fails",
                     false});
             }
@@ -171,7 +171,7 @@ namespace IAEngine
             }
             catch (Exception e)
             {
-                IAReport.__e(new object[]{e, this, IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
+                IAReport.__e(new object[]{e, this, global::IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_CONN,
                     "Base - connection", "Closing ADODB connection fails",
                     false});
             }

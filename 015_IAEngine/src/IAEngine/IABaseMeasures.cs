@@ -5,7 +5,7 @@ using Microsoft.AnalysisServices.AdomdClient;
 using c___ADOMD = ValmeVex.AdomdProxy;
 
 using static IAEngine.IAReport;
-using static IAEngine.IAEngineEnum;
+using IAEngine.IAEngineEnum;
 
 namespace IAEngine
 {

@@ -8,7 +8,7 @@ using System.Reflection;
 using c___ADOMD = ValmeVex.AdomdProxy;
 
 using static IAEngine.IAReport;
-using static IAEngine.IAEngineEnum;
+using IAEngine.IAEngineEnum;
 
 namespace IAEngine
 {

@@ -3,7 +3,7 @@ using System;
 using c___ADOMD = ValmeVex.AdomdProxy;
 
 using static IAEngine.IAReport;
-using static IAEngine.IAEngineEnum;
+using IAEngine.IAEngineEnum;
 using System.Collections;
 
 namespace IAEngine

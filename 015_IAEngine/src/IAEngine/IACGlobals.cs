@@ -193,13 +193,13 @@ namespace IAEngine
     [ComVisible(true)]
     public interface IIAMeasureGroup : IIARoot
     {
-        IAEngine.IAUserSession.IAMember Member { get; }
+        global::IAEngine.IAUserSession.IAMember Member { get; }
     }
     [InterfaceType(ComInterfaceType.InterfaceIsDual)]
     [ComVisible(true)]
     public interface IIAMeasureGroups:IIARootCollection
     {
-        IAEngine.IAUserSession.IAMeasureGroup this[object index] { get; }
+        global::IAEngine.IAUserSession.IAMeasureGroup this[object index] { get; }
     }
 
 
@@ -241,14 +241,14 @@ namespace IAEngine
     	/// report on that file.
     	/// </summary>
     	void LoginCubeFile(string aProvider, string aCubeFile);
-    	IAEngine.IAMetadata.IACatalogs GetCatalogs();
-    	IAEngine.IAMetadata.IACatalogs Catalogs {get;} 
-    	IAEngine.IAMetadata.IACatalog Catalog (string aName);
+    	global::IAEngine.IAMetadata.IACatalogs GetCatalogs();
+    	global::IAEngine.IAMetadata.IACatalogs Catalogs {get;} 
+    	global::IAEngine.IAMetadata.IACatalog Catalog (string aName);
     
     	string GetCurrentCatalog();
     	string CurrentCatalog {get;} 
-    	IAEngine.IAMetadata.IAProvider GetCurrentProvider();
-    	IAEngine.IAMetadata.IAProvider CurrentProvider {get;} 
+    	global::IAEngine.IAMetadata.IAProvider GetCurrentProvider();
+    	global::IAEngine.IAMetadata.IAProvider CurrentProvider {get;} 
     	string GetCurrentServer();
     	string CurrentServer {get;} 
     	string GetCurrentUserName();
@@ -257,8 +257,8 @@ namespace IAEngine
     	bool LocalFileInUse {get;} 
     	string GetLocalFileName();
     	string LocalFileName {get;} 
-    	IAEngine.IAMetadata.IAProviders GetProviders();
-    	IAEngine.IAMetadata.IAProviders Providers {get;} 
+    	global::IAEngine.IAMetadata.IAProviders GetProviders();
+    	global::IAEngine.IAMetadata.IAProviders Providers {get;} 
     }
     
 }

@@ -6,7 +6,6 @@ using System.Runtime.InteropServices;
 using Microsoft.Win32;
 using MSAdomd = Microsoft.AnalysisServices.AdomdClient;
 using IAEngine.IAEngineEnum;
-using IAEngine.IAEngineErrorHandling;
 using IAEngine.IAMetadata;
 
 namespace IAEngine

@@ -3,7 +3,6 @@ using System.Collections;
 
 // We need the following for throwing exceptions
 using IAEngine.IAEngineEnum;
-using IAEngine.IAEngineErrorHandling;
 
 namespace IAEngine
 {

@@ -4,7 +4,6 @@ using System.IO;
 
 using EltaTix;
 using GalteTixType = EltaTix.GalteTixType;
-using IALogger = EltaTix.IALogger;
 using IAEngine.IAEngineRx;
 using IAEngineRx = IAEngine.IAEngineRx;
 using IAEngine.IAEngineEnum;
@@ -36,7 +35,7 @@ namespace IAEngine
 
     public class IAReport
     {
-        static string _more_info_file = @"\Messages\Terminology.txt";
+        static string _more_info_file = Path.Combine("Messages", "Terminology.txt");
         static IAMsgLayoutRx _IAMsgLayoutRx = new IAMsgLayoutRx();
 
         public static void LogSource()
@@ -106,7 +105,7 @@ namespace IAEngine
         /// Called by __IA__ if an exception is being logged.
         /// </summary>
         /// <param name="a">__IA__ information.</param>
-        public static void __e(object[] a)
+        public static void __e(params object[] a)
         {
             // The throw sits in finally, so a[5] decides whether to rethrow even when logging
             // fails. a[0] must be an Exception and a[5] must be convertible to bool.
@@ -168,7 +167,7 @@ namespace IAEngine
         /// Read once, when the type is first used. Later changes to the logging level do not affect
         /// WriteLine or LogInfo.
         /// </summary>
-        static bool debugMode = DrameVo.IALog.ClientWillLog(GalteTixType.Debug);
+        static bool debugMode = DrameVo.IALog.ClientWillLog(GalteTixType.DBUG);
         
         public static void WriteLine(string s, params object[] a)
         {

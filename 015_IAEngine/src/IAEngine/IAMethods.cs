@@ -5,11 +5,9 @@ using System.Collections;
 
 using MSAdomd = Microsoft.AnalysisServices.AdomdClient;
 using AS = Microsoft.AnalysisServices;
-using ADOMDClient; // MDC
 
 using EltaTix;
 using GalteTixType = EltaTix.GalteTixType;
-using IALogger = EltaTix.IALogger;
 using IAEngine.IAEngineRx;
 
 namespace IAEngine
@@ -48,7 +46,7 @@ namespace IAEngine
 						_m.Invoke(o, withParams);
 		}
 
-		internal static object perform(string aMethod, object anObj, object [] withParams)
+		internal static object perform(string aMethod, object anObj, params object [] withParams)
 		{
 			if (anObj != null)
 			{

@@ -277,7 +277,7 @@ namespace IAEngine
 		/// be thrown.
 		/// </summary>
 		/// <returns>as returned by the parent routine, usually an instance of the connection object which, in turn, returns the outer most instance of user session.</returns>
-		internal virtual object onConnection()
+		internal virtual IABaseConnection onConnection()
 		{
 			// The chain ends at the first ancestor that overrides this member; an object with no
 			// parent that reaches the base version throws IAException.
@@ -554,7 +554,7 @@ namespace IAEngine
 		/// <summary>
 		/// my Base Session - runs up the session object chain until Session itself is root of the dual chain.
 		/// </summary>
-		internal virtual object baseSession
+		internal virtual IABaseSession baseSession
 		{get {return(Parent == null) ? throw new IAException(new object[] 
 			{ null, this, IAExceptionCodes.IA_TXT_ERR_NOIMP, 
 				  "Root - subclasses", "Implementing baseSession" }, "Subclasses fail to implement")
@@ -564,7 +564,7 @@ namespace IAEngine
 		/// <summary>
 		/// my base command objectt
 		/// </summary>
-		internal virtual object baseCommand
+		internal virtual IABaseCommand baseCommand
 		{get {return(Parent == null) ? throw new IAException(new object[] 
 			{ null, this, IAExceptionCodes.IA_TXT_ERR_NOIMP, 
 				  "Root - subclasses", "Implementing baseCommand" }, "Subclasses fail to implement")
@@ -697,7 +697,7 @@ namespace IAEngine
 		/// <summary>
 		/// my Base Axes - runs up the axes object chain until axes object itself is root of the dual chain.
 		/// </summary>
-		internal virtual object  myAxes
+		internal virtual IAUserCommand.IAAxes myAxes
 		{get {return(Parent == null) ? throw new IAException(new object[] 
 			{ null, this, IAExceptionCodes.IA_TXT_ERR_NOIMP, 
 				  "Root - subclasses", "Implementing myAxes" }, "Subclasses fail to implement")
@@ -717,7 +717,7 @@ namespace IAEngine
 		/// <summary>
 		/// my Base Command - runs up the command object chain until command object itself is root of the dual chain.
 		/// </summary>
-		internal virtual object myCommand
+		internal virtual IAUserCommand.IACommand myCommand
 		{get {return(Parent == null) ? throw new IAException(new object[] 
 			{ null, this, IAExceptionCodes.IA_TXT_ERR_NOIMP, 
 				  "Root - subclasses", "Implementing myCommand" }, "Subclasses fail to implement")
@@ -727,7 +727,7 @@ namespace IAEngine
 		/// <summary>
 		/// The session invariant retruns the session object (wrapped)
 		/// </summary>
-		internal virtual object mySession
+		internal virtual IAUserSession.IASession mySession
 		{get {return(Parent == null) ? throw new IAException(new object[] 
 			{ null, this, IAExceptionCodes.IA_TXT_ERR_NOIMP, 
 				  "Root - subclasses", "Implementing mySession" }, "Subclasses fail to implement")

@@ -293,7 +293,7 @@ namespace IAEngine
 		/// </summary>
 		/// <param name="byMethod"></param>
 		/// <param name="aParams"></param>
-		internal void allPerform(string byMethod, object[] aParams)
+		internal void allPerform(string byMethod, params object[] aParams)
 		{ 
 			__IA_.allPerform(byMethod, this.List, aParams);
 		}

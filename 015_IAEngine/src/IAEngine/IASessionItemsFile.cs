@@ -68,7 +68,7 @@ namespace IAEngine
 		/// Used when no directory is given. BaseDirectory's setter changes only this string, not
 		/// _base_info, so later listings keep the directory fixed at construction.
 		/// </summary>
-		private string					_base_dir		= "c:\\";
+		private string					_base_dir		= Path.GetPathRoot(Path.GetTempPath());
 		private DirectoryInfo			_base_info;
 
 		public IAFileSystem()

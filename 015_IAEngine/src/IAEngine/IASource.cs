@@ -486,7 +486,7 @@ namespace IAEngine
 		/// makes sense to offer a designated dual path for connection to server and the one to provider - connection.
 		/// NOTE: the onConnection is considered the accessor to the connectino both server and provider level.
 		/// </summary>
-		internal override object onConnection()
+		internal override IABaseConnection onConnection()
 		{
 			// This ends the onConnection chain, so every descendant reaches this connection, which
 			// is null before login or after Close.

@@ -4,7 +4,7 @@ using AX = Microsoft.AnalysisServices;
 using AN = Microsoft.AnalysisServices;
 
 using IAEngine;
-using IAEngineRegex;
+using IAEngine.IAEngineRx;
 using IAEngine.IAEngineRx;
 
 namespace IAEngine
@@ -74,9 +74,9 @@ namespace IAEngine
 				// copy is updated only after SetSourceProperty returns, so a failure leaves the
 				// old value.
 				if (t==null)
-					global::IAEngine.IAMetadata.IABaseSourceProperties.SetSourceProperty(base.myProvider, base.Name, value);
+					IABaseSourceProperties.SetSourceProperty(base.myProvider, base.Name, value);
 				else
-					global::IAEngine.IAMetadata.IABaseSourceProperties.SetSourceProperty(t, base.Name, value);
+					IABaseSourceProperties.SetSourceProperty(t, base.Name, value);
 				_theValue = value;
 			}
 		}

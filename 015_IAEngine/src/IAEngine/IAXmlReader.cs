@@ -3,7 +3,7 @@ namespace IAEngine
     using System;
     using System.IO;
     using System.Runtime.InteropServices;
-    using IAEngine.IAEngineEnum;
+    using global::IAEngine.IAEngineEnum;
     using System.Xml;
 
     [ComVisible(true), ClassInterface(ClassInterfaceType.AutoDual)]

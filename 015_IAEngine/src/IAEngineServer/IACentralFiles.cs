@@ -1,8 +1,6 @@
 using System;
 using System.IO;
 using System.Net;
-using IAEngineClient;
-using IAEngineClient.IAEngineServerWS;
 
 namespace IAEngineServer
 {
@@ -14,7 +12,7 @@ namespace IAEngineServer
     // Location
     static IIAEngineServer _srv = null;
     static bool _co_loc = false;
-    static string _TempBase = @"c:\IAStore\Temp";
+    static string _TempBase = Path.Combine(Path.GetPathRoot(Path.GetTempPath()), Path.Combine("IAStore", "Temp"));
     static bool _allow_co_loc = true;
 
     // Force the connection type used to reach the engine server.
@@ -530,7 +528,7 @@ namespace IAEngineServer
       // The temp name is a fresh GUID under TempBase, for example c:\IAStore\Temp\<guid>.
       // GetFromServer creates the folder if it is missing. The caller owns the file and must
       // delete it.
-      string toLocal = _TempBase + @"\" + Guid.NewGuid().ToString();
+      string toLocal = Path.Combine(_TempBase, Guid.NewGuid().ToString());
       if (CopyFromServer(null, null, fromCentral, toLocal))
       {
         return toLocal;

@@ -37,9 +37,9 @@ namespace IAEngineServer {
 						string	filepath = IAService.FindConfig() ;
 						StreamReader	sr = new StreamReader(filepath) ;
 						string	line ;
-						IAEngine.IAEngineRx.IAAppServicesRx	rx = new IAEngine.IAEngineRx.IAAppServicesRx();
-						IAEngine.IAEngineRx.IATcpRx			tcpRx = new IAEngine.IAEngineRx.IATcpRx() ;
-						IAEngine.IAEngineRx.IAHttpRx			httpRx = new IAEngine.IAEngineRx.IAHttpRx() ;
+						global::IAEngine.IAEngineRx.IAAppServicesRx	rx = new global::IAEngine.IAEngineRx.IAAppServicesRx();
+						global::IAEngine.IAEngineRx.IATcpRx			tcpRx = new global::IAEngine.IAEngineRx.IATcpRx() ;
+						global::IAEngine.IAEngineRx.IAHttpRx			httpRx = new global::IAEngine.IAEngineRx.IAHttpRx() ;
 						while ((line = sr.ReadLine()) != null) {
 							// Only lines matching the server pattern are considered; the last
 							// matching TCP and HTTP lines win.

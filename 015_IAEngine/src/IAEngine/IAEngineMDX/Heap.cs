@@ -104,7 +104,7 @@ namespace IAEngine.IAEngineMDX
             }
         }
 
-        internal IAEngine.IAUserSession.IAMember LookupValueAsMember(object _iax)
+        internal global::IAEngine.IAUserSession.IAMember LookupValueAsMember(object _iax)
         {
             try 
             {

@@ -4,8 +4,8 @@ namespace IAEngine.IAEngineMDX
 {
     public class IAEngineMDXGenerator
     {
-        internal static IAEngine.IAEngineRx.IAEnclCurlRx _IAEnclCurlRx = new IAEngine.IAEngineRx.IAEnclCurlRx();
-        internal static IAEngine.IAEngineRx.IAEnclBrktRx _IAEnclBrktRx = new IAEngine.IAEngineRx.IAEnclBrktRx();
+        internal static global::IAEngine.IAEngineRx.IAEnclCurlRx _IAEnclCurlRx = new global::IAEngine.IAEngineRx.IAEnclCurlRx();
+        internal static global::IAEngine.IAEngineRx.IAEnclBrktRx _IAEnclBrktRx = new global::IAEngine.IAEngineRx.IAEnclBrktRx();
 
 
 
@@ -14,12 +14,12 @@ namespace IAEngine.IAEngineMDX
         /// entry is the stop marker for every axis loop. AXIS_FILTER at index 0 is never visited by
         /// the walk because the cursor is advanced before it is read.
         /// </summary>
-        private static IAEngine.IAEngineEnum.IAAxisConstants[] OnAxis =
-           new IAEngine.IAEngineEnum.IAAxisConstants[] { 
-             IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER
-             , IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS
-             , IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS
-             , IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS,
+        private static global::IAEngine.IAEngineEnum.IAAxisConstants[] OnAxis =
+           new global::IAEngine.IAEngineEnum.IAAxisConstants[] { 
+             global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER
+             , global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS
+             , global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS
+             , global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS,
            };
 
         private IAUserCommand.IACommandDelegate caller;
@@ -34,8 +34,8 @@ namespace IAEngine.IAEngineMDX
         private bool __X_useSUBSET;
         private bool __X_SUPPRESS;
         private bool __X_useXJ;
-        private IAEngine.IAEngineEnum.IAAxisConstants __X_usingSUM;
-        private IAEngine.IAEngineEnum.IAAxisConstants __X_usingSET;
+        private global::IAEngine.IAEngineEnum.IAAxisConstants __X_usingSUM;
+        private global::IAEngine.IAEngineEnum.IAAxisConstants __X_usingSET;
         private int __X_dims;
 
         public IAEngineMDXGenerator(IAUserCommand.IACommandDelegate aCaller)
@@ -1127,7 +1127,7 @@ namespace IAEngine.IAEngineMDX
         /// <summary>
         /// Throws IndexOutOfRangeException if the cursor is read after running past NO_AXIS.
         /// </summary>
-        private IAEngine.IAEngineEnum.IAAxisConstants ThisAxis
+        private global::IAEngine.IAEngineEnum.IAAxisConstants ThisAxis
         {
             get
             {
@@ -1138,26 +1138,26 @@ namespace IAEngine.IAEngineMDX
         /// Only rows and columns pair with each other; any other axis gets NO_AXIS, which has no
         /// bits in common with the usingSUM and usingSET masks.
         /// </summary>
-        private IAEngine.IAEngineEnum.IAAxisConstants OtherAxis
+        private global::IAEngine.IAEngineEnum.IAAxisConstants OtherAxis
         {
             get
             {
                 switch (ThisAxis)
                 {
-                    case IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS:
-                        return IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS;
-                    case IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS:
-                        return IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS;
+                    case global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS:
+                        return global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS;
+                    case global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS:
+                        return global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS;
                 };
 
-                return IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS;
+                return global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS;
             }
         }
         private bool ThisRowColumnAxis
         {
             get
             {
-                return ((this.ThisAxis == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS) || (this.ThisAxis == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS));
+                return ((this.ThisAxis == global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS) || (this.ThisAxis == global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS));
             }
         }
 
@@ -1197,16 +1197,16 @@ namespace IAEngine.IAEngineMDX
             object[] state_obj = this.MDX_Caller_Stack_state();
             this.MDX_Caller_New_state();
             this.MDX_Callers_Axis_spec_index = (Convert.ToInt32(state_obj[0]) + 1);
-            return (ThisAxis != IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS);
+            return (ThisAxis != global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS);
 
 
         }
-        internal bool Query_NonEmpty(IAEngine.IAEngineEnum.IAAxisConstants aAxis)
+        internal bool Query_NonEmpty(global::IAEngine.IAEngineEnum.IAAxisConstants aAxis)
         {
             return caller.Query_NonEmpty(aAxis);
         }
 
-        internal bool Query_NonEmptyCrossJoin(IAEngine.IAEngineEnum.IAAxisConstants aAxis)
+        internal bool Query_NonEmptyCrossJoin(global::IAEngine.IAEngineEnum.IAAxisConstants aAxis)
         {
             return caller.Query_NonEmptyCrossJoin(aAxis);
         }
@@ -1217,14 +1217,14 @@ namespace IAEngine.IAEngineMDX
         }
         internal bool MDX_Caller_Any_Axis_HasCalc()
         {
-            return caller.Query_DimensionsHaveCalcs(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER) || caller.Query_DimensionsHaveCalcs(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS) || caller.Query_DimensionsHaveCalcs(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS);
+            return caller.Query_DimensionsHaveCalcs(global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER) || caller.Query_DimensionsHaveCalcs(global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS) || caller.Query_DimensionsHaveCalcs(global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS);
         }
-        internal int Query_MultipleDimensions(IAEngine.IAEngineEnum.IAAxisConstants aAxis)
+        internal int Query_MultipleDimensions(global::IAEngine.IAEngineEnum.IAAxisConstants aAxis)
         {
             return caller.Query_MultipleDimensions(aAxis);
         }
 
-        internal bool Query_IsTupleCollection(IAEngine.IAEngineEnum.IAAxisConstants aAxis)
+        internal bool Query_IsTupleCollection(global::IAEngine.IAEngineEnum.IAAxisConstants aAxis)
         {
             return caller.Query_IsTupleCollection(aAxis);
         }

@@ -1,7 +1,6 @@
 using System;
 
 using IAEngine.IAUserSession;
-using IAEngine.IAEngineMDX.IAEngineMDXTypes;
 using IAEngine.IAUserCommand;
 
 using Microsoft.AnalysisServices;

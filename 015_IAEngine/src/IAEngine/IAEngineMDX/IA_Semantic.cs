@@ -118,7 +118,7 @@ namespace IAEngine.IAEngineMDX
         /// gives [Time].[2004]. Null entries are skipped without leaving an empty segment. An
         /// all-null array gives an empty string.
         /// </summary>
-        internal string MDX_Semantic_NameForm(string[] a)
+        internal string MDX_Semantic_NameForm(params string[] a)
         {
             StringBuilder sb = new StringBuilder();
 

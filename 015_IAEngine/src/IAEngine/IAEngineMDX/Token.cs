@@ -1,5 +1,4 @@
 using System;
-using IAEngine.IAServices;
 using IAEngine.IAUserSession;
 using IAEngine.IAEngineEnum;
 

@@ -4,7 +4,7 @@ namespace IAEngine.IAExcelRemote
 	using System.Runtime.Remoting.Activation;
 	using System.Security.Principal;
 	using System.IO;
-	using IAEngine.IAEngineRx;
+	using global::IAEngine.IAEngineRx;
 	using IAServiceCORE = IAServiceCore.IAService;
 
 	/// <summary>

@@ -1,5 +1,5 @@
 using System;
-using IAService;
+using IAServiceCore;
 using System.Runtime.InteropServices;
 
 

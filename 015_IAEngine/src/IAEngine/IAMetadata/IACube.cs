@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using IAEngine;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAEngineMDX;
-using IAEngine.IAEngineUtils;
 using IAEngine.IAUserSession;
 
 namespace IAEngine.IAMetadata

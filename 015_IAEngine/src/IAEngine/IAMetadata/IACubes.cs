@@ -3,8 +3,6 @@ using System.Runtime.InteropServices;
 using IAEngine;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAEngineMDX;
-using IAEngine.IAEngineOLAP;
-using IAEngine.IAEngineUtils;
 using IAEngine.IAUserSession;
 
 namespace IAEngine.IAMetadata

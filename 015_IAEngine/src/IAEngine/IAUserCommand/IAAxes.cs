@@ -221,7 +221,7 @@ namespace IAEngine.IAUserCommand
 				this[(IAAxisConstants)Enum.Parse(typeof(IAAxisConstants),_s)]._xmlload(_xmlr,_errors);
 			}
 		}
-		internal override object myAxes { get { return this; } }
+		internal override IAAxes myAxes { get { return this; } }
 		internal void DimSelectionHasChanged(IADimension aDimension, IAAxis onAxis, object hint)
 		{
 			// A failing notification is reported and does not stop the change that caused it.

@@ -21,7 +21,7 @@ namespace IAEngine.IAUserCommand
 		};
 
 		private IADimSelections							_theDimSelections;
-		private IAEngine.IAEngineEnum.IAAxisConstants	_onAxis;
+		private global::IAEngine.IAEngineEnum.IAAxisConstants	_onAxis;
 		private IAAxisFilters							_theFilters;
 		private IAAxisSorter							_theSorter;
 		private bool									_isNonEmpty;
@@ -39,7 +39,7 @@ namespace IAEngine.IAUserCommand
 		public IAAxis(IARoot sender):base(sender)
 		{
 		}
-		public	IAAxis(IARoot sender, IAEngine.IAEngineEnum.IAAxisConstants onAxis): base(sender)
+		public	IAAxis(IARoot sender, global::IAEngine.IAEngineEnum.IAAxisConstants onAxis): base(sender)
 		{
 			this._onAxis		= onAxis;
 			this._theDimSelections	= new IADimSelections(this);
@@ -62,7 +62,7 @@ namespace IAEngine.IAUserCommand
 			}
 		}
 
-		public IAEngine.IAEngineEnum.IAAxisConstants AxisConstant
+		public global::IAEngine.IAEngineEnum.IAAxisConstants AxisConstant
 		{
 			get
 			{
@@ -194,7 +194,7 @@ namespace IAEngine.IAUserCommand
 		{
 			return _theDimSelections.FindDimensionByName(aDimName);
 		}
-		public int	FindDimensionByType(IAEngine.IAEngineEnum.IADimTypes aDimType)
+		public int	FindDimensionByType(global::IAEngine.IAEngineEnum.IADimTypes aDimType)
 		{
 			return _theDimSelections.FindDimensionByType(aDimType);
 		}
@@ -205,7 +205,7 @@ namespace IAEngine.IAUserCommand
 		/// <summary>
 		/// Every call raises _onSelectChange, even when the values are unchanged.
 		/// </summary>
-		internal void	SetFilterInfo(int	aFilterIndex, IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
+		internal void	SetFilterInfo(int	aFilterIndex, global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
 		{
 			IAAxisFilter	theFilter	= _theFilters.GetFilter(aFilterIndex);
 
@@ -218,16 +218,16 @@ namespace IAEngine.IAUserCommand
 			_onSelectChange();
 		}
 	
-		public void	SetFilter1Info(IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
+		public void	SetFilter1Info(global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
 		{
 			this.SetFilterInfo(1, aFilterType, aEliminateFlag, val1, val2, aTuple, hint);
 		}
-		public void	SetFilter2Info(IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
+		public void	SetFilter2Info(global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
 		{
 			this.SetFilterInfo(2, aFilterType, aEliminateFlag, val1, val2, aTuple, hint);
 		}
 			
-		public void	SetSortInfo(IAEngine.IAEngineEnum.IASortTypeConstants aSortType, IAMemberSet aSortTuple, object hint)
+		public void	SetSortInfo(global::IAEngine.IAEngineEnum.IASortTypeConstants aSortType, IAMemberSet aSortTuple, object hint)
 		{
 			_theSorter.SortType       = aSortType;
 			_theSorter.MemberSet      = aSortTuple;
@@ -236,7 +236,7 @@ namespace IAEngine.IAUserCommand
 		}
 
 
-		internal void	GetFilterInfo(int	aFilterIndex, out IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, out bool aEliminateFlag,out double val1, out double val2, out	IAMemberSet aTuple)
+		internal void	GetFilterInfo(int	aFilterIndex, out global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, out bool aEliminateFlag,out double val1, out double val2, out	IAMemberSet aTuple)
 		{
 			// Out-of-range or unset indexes give FILTERTYPE_NONE with zero values instead of
 			// failing.
@@ -252,7 +252,7 @@ namespace IAEngine.IAUserCommand
 			}
 			else
 			{
-				aFilterType       = IAEngine.IAEngineEnum.IAFilterTypeConstants.FILTERTYPE_NONE;
+				aFilterType       = global::IAEngine.IAEngineEnum.IAFilterTypeConstants.FILTERTYPE_NONE;
 				aEliminateFlag    = false;
 				val1               = 0.0;
 				val2               = 0.0;
@@ -260,16 +260,16 @@ namespace IAEngine.IAUserCommand
 			}
 		}
 
-		public void	GetFilter1Info(out IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, out bool aEliminateFlag, out double val1, out double val2, out	IAMemberSet aTuple)
+		public void	GetFilter1Info(out global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, out bool aEliminateFlag, out double val1, out double val2, out	IAMemberSet aTuple)
 		{
 			this.GetFilterInfo(1, out aFilterType, out aEliminateFlag, out val1, out val2, out aTuple);
 		}
-		public void	GetFilter2Info(out	IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, out bool aEliminateFlag, out double val1, out double val2, out	IAMemberSet aTuple)
+		public void	GetFilter2Info(out	global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, out bool aEliminateFlag, out double val1, out double val2, out	IAMemberSet aTuple)
 		{
 			this.GetFilterInfo(2, out aFilterType, out aEliminateFlag, out val1, out val2, out aTuple);
 		}
 
-		public void  GetSortInfo(out	IAEngine.IAEngineEnum.IASortTypeConstants aSortType, out IAMemberSet aSortTuple)
+		public void  GetSortInfo(out	global::IAEngine.IAEngineEnum.IASortTypeConstants aSortType, out IAMemberSet aSortTuple)
 		{
 			aSortType     = _theSorter.SortType;
 			aSortTuple    = _theSorter.MemberSet;
@@ -317,21 +317,21 @@ namespace IAEngine.IAUserCommand
 			IAAxisFilter	theFilter	=(IAAxisFilter)_theFilters[aFilterIndex];
 			return theFilter.MemberSet;
 		}
-		public IAEngine.IAEngineEnum.IAFilterTypeConstants Filter1Type
+		public global::IAEngine.IAEngineEnum.IAFilterTypeConstants Filter1Type
 		{
 			get
 			{
 				return this.FilterType(1);
 			}
 		}
-		public IAEngine.IAEngineEnum.IAFilterTypeConstants Filter2Type
+		public global::IAEngine.IAEngineEnum.IAFilterTypeConstants Filter2Type
 		{
 			get
 			{
 				return this.FilterType(2);
 			}
 		}
-		internal IAEngine.IAEngineEnum.IAFilterTypeConstants FilterType(int aFilterIndex)
+		internal global::IAEngine.IAEngineEnum.IAFilterTypeConstants FilterType(int aFilterIndex)
 		{
 			IAAxisFilter	theFilter	=(IAAxisFilter)_theFilters[aFilterIndex];
 			return theFilter.FilterType;
@@ -382,7 +382,7 @@ namespace IAEngine.IAUserCommand
 				return _theSorter.MemberSet;
 			}
 		}
-		public IAEngine.IAEngineEnum.IASortTypeConstants SortType
+		public global::IAEngine.IAEngineEnum.IASortTypeConstants SortType
 		{
 			get
 			{
@@ -537,10 +537,10 @@ namespace IAEngine.IAUserCommand
 
 			switch(this.AxisConstant)
 			{
-				case IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS:
+				case global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS:
 					if(this._theDimSelections.Count == 0)
 					{
-						if(((IAAxes)this.Parent).FindDimensionInAxes("[MEASURES]") == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+						if(((IAAxes)this.Parent).FindDimensionInAxes("[MEASURES]") == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 						{
 							IADimensions		theDimensions = (IADimensions)myDimensions;
 							IAHierarchy			theHierarchy = theDimensions["MEASURES"].DefaultHierarchy;
@@ -557,7 +557,7 @@ namespace IAEngine.IAUserCommand
 								// one selection has been added.
 								if(this._theDimSelections.Count > 0)
 									break;
-								if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+								if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 								{
 									theDimSelection = this._theDimSelections.AddDimension(theDimension.DefaultHierarchy);
 									theDimSelection.isInQuery = true;
@@ -568,7 +568,7 @@ namespace IAEngine.IAUserCommand
 								foreach(IAHierarchy	theHierarchy in theDimension.Hierarchies)
 								
 								{
-									if(((IAAxes)this.Parent).FindDimSelectionInAxes(theHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+									if(((IAAxes)this.Parent).FindDimSelectionInAxes(theHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 									{
 										theDimSelection = this._theDimSelections.AddDimension(theHierarchy);
 										theDimSelection.isInQuery = true;
@@ -587,7 +587,7 @@ namespace IAEngine.IAUserCommand
 								if(this._theDimSelections.Count > 0)
 									break;
 
-								if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+								if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 								{
 									theDimSelection = this._theDimSelections.AddDimension(theDimension.DefaultHierarchy);
 									theDimSelection.isInQuery = true;
@@ -600,10 +600,10 @@ namespace IAEngine.IAUserCommand
 								{
 									// Last resort: the selection is removed from the filter axis
 									// before it is added here, so no hierarchy sits on two axes.
-									if(((IAAxes)this.Parent).FindHierarchyInAxes(theHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER)
+									if(((IAAxes)this.Parent).FindHierarchyInAxes(theHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER)
 									{
 										IADimSelections		theFilterSelections =
-											((IAAxes)this.myAxes)[IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER].DimSelections;
+											((IAAxes)this.myAxes)[global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER].DimSelections;
 										IADimSelection		foundDimSelection	= theFilterSelections[theHierarchy.UniqueName];
 
 										theFilterSelections.Remove(foundDimSelection);
@@ -616,7 +616,7 @@ namespace IAEngine.IAUserCommand
 						}
 					}
 					break;
-				case IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS:
+				case global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS:
 					if(this._theDimSelections.Count == 0)
 					{
 						IADimensions		theDimensions = (IADimensions)myDimensions;
@@ -624,7 +624,7 @@ namespace IAEngine.IAUserCommand
 						{
 							if(this._theDimSelections.Count > 0)
 								break;
-							if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+							if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 							{
 								theDimSelection = this._theDimSelections.AddDimension(theDimension.DefaultHierarchy);
 								theDimSelection.isInQuery = true;
@@ -635,7 +635,7 @@ namespace IAEngine.IAUserCommand
 							foreach(IAHierarchy	theHierarchy in theDimension.Hierarchies)
 
 							{
-								if(((IAAxes)this.Parent).FindDimSelectionInAxes(theHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+								if(((IAAxes)this.Parent).FindDimSelectionInAxes(theHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 								{
 									theDimSelection = this._theDimSelections.AddDimension(theHierarchy);
 									theDimSelection.isInQuery = true;
@@ -652,7 +652,7 @@ namespace IAEngine.IAUserCommand
 							if(this._theDimSelections.Count > 0)
 								break;
 
-							if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+							if(((IAAxes)this.Parent).FindDimSelectionInAxes(theDimension.DefaultHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 							{
 								theDimSelection = this._theDimSelections.AddDimension(theDimension.DefaultHierarchy);
 								theDimSelection.isInQuery = true;
@@ -663,10 +663,10 @@ namespace IAEngine.IAUserCommand
 							foreach(IAHierarchy	theHierarchy in theDimension.Hierarchies)
 
 							{
-								if(((IAAxes)this.Parent).FindHierarchyInAxes(theHierarchy.Name) == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER)
+								if(((IAAxes)this.Parent).FindHierarchyInAxes(theHierarchy.Name) == global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER)
 								{
 									IADimSelections		theFilterSelections =
-										((IAAxes)this.myAxes)[IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER].DimSelections;
+										((IAAxes)this.myAxes)[global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER].DimSelections;
 									IADimSelection		foundDimSelection	= theFilterSelections[theHierarchy.UniqueName];
 
 									theFilterSelections.Remove(foundDimSelection);
@@ -692,10 +692,10 @@ namespace IAEngine.IAUserCommand
 			// Assure Axes have enough dimensions!
 			switch(this.AxisConstant)
 			{	
-				case IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS:
+				case global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS:
 					break;
 
-				case IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS:
+				case global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS:
 					break;
 					
 				default:
@@ -705,8 +705,8 @@ namespace IAEngine.IAUserCommand
 					{
 						for(int	i=0 ; i < theDim.Hierarchies.Count ; i++)
 						{
-							IAEngine.IAEngineEnum.IAAxisConstants theAxisPosition = ((IAAxes)myAxes).FindHierarchyInAxes(theDim.Hierarchies[i].Name);
-							if(theAxisPosition == IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
+							global::IAEngine.IAEngineEnum.IAAxisConstants theAxisPosition = ((IAAxes)myAxes).FindHierarchyInAxes(theDim.Hierarchies[i].Name);
+							if(theAxisPosition == global::IAEngine.IAEngineEnum.IAAxisConstants.NO_AXIS)
 							{
 								theDimSelection = this._theDimSelections.AddDimension(theDim.Hierarchies[i]);
 								if(theDim.DefaultHierarchyName == theDimSelection.Hierarchy.Name)
@@ -736,7 +736,7 @@ namespace IAEngine.IAUserCommand
 
 			}
 		}
-		internal override IAEngine.IAEngineEnum.IAAxisConstants	onAxis
+		internal override global::IAEngine.IAEngineEnum.IAAxisConstants	onAxis
 		{
 			get
 			{
@@ -811,13 +811,13 @@ namespace IAEngine.IAUserCommand
 		public	bool isCalcOnFilterOrSort(IACalcMember calcMember)
 		{
 			IAAxis	otherAxis;
-			if(this.AxisConstant == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS)
+			if(this.AxisConstant == global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS)
 			{
-				otherAxis = ((IAAxes)this.myAxes)[IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS];
+				otherAxis = ((IAAxes)this.myAxes)[global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS];
 			}
 			else
 			{
-				otherAxis = ((IAAxes)this.myAxes)[IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS];
+				otherAxis = ((IAAxes)this.myAxes)[global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS];
 			}
 
 			if(otherAxis == null)
@@ -857,7 +857,7 @@ namespace IAEngine.IAUserCommand
 			bool isTupleSelectedOnAxis = false;
 			bool isValidSelectionOnOthers = true;
 
-			if (AxisConstant == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_SLICER)
+			if (AxisConstant == global::IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER)
 			{
 				return false;
 			}

@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 using IAEngine;
 using IAEngine.IAEngineMDX;
 using IAEngine.IAEngineEnum;
-using IAService;
+using IAServiceCore;
 
 namespace IAEngine.IAUserCommand
 {  

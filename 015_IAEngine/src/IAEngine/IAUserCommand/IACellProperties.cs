@@ -1,6 +1,6 @@
 using System.Runtime.InteropServices;
 using IAEngine.IAMetadata;
-using IAService;
+using IAServiceCore;
 
 
 /*

@@ -1,7 +1,6 @@
 using System;
 
 using IAEngine;
-using IAEngine.IAEngineNumber;
 using IAEngine.IAEngineMDX;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAMetadata;
@@ -201,7 +200,7 @@ namespace IAEngine.IAUserCommand
         {
             // The integer index is cast straight to an axis constant with no range check, so it
             // must match an IAAxisConstants value the Axes indexer accepts.
-            IAAxis axis1 = _theCommand.Axes[(IAEngine.IAEngineEnum.IAAxisConstants)anIndex];
+            IAAxis axis1 = _theCommand.Axes[(global::IAEngine.IAEngineEnum.IAAxisConstants)anIndex];
             axis1.Generate_Axis_SetClause_MDX(m);
         }
 

@@ -139,7 +139,7 @@ namespace IAEngine.IAUserCommand
 										}
 				}
 
-		internal void	Generate_Set_MDX(IAEngine.IAEngineMDX.IAEngineMDXGenerator m) {
+		internal void	Generate_Set_MDX(global::IAEngine.IAEngineMDX.IAEngineMDXGenerator m) {
 							foreach (IADimRule _dimRule in this) {
 								_dimRule.Generate_Set_MDX(m) ;
 							}
@@ -197,7 +197,7 @@ namespace IAEngine.IAUserCommand
 								{get {return _memberSet.Operation.GetSingleEntry ;}}
 
 
-		internal void	Generate_Set_MDX(IAEngine.IAEngineMDX.IAEngineMDXGenerator m) {
+		internal void	Generate_Set_MDX(global::IAEngine.IAEngineMDX.IAEngineMDXGenerator m) {
 							if (Enabled) {
 								MemberSet.Generate_Set_MDX(m) ;
 								// A list separator is emitted after each enabled rule's set, so

@@ -859,7 +859,7 @@ namespace IAEngine.IAUserCommand
             if (isInQuery)
             {
                 // NOT ok for slice
-                if (onAxis != IAAxis.COL_AXIS)
+                if (onAxis != IAAxisConstants.AXIS_COLUMNS)
                     return false;
                 if (_needsAggregateName())
                     return true;
@@ -983,7 +983,7 @@ namespace IAEngine.IAUserCommand
             isLegal = null;
             // Aggregate filters are generated only for selections on COL_AXIS; any other axis
             // returns false with isLegal left null.
-            if (onAxis != IAAxis.COL_AXIS)
+            if (onAxis != IAAxisConstants.AXIS_COLUMNS)
                 return false;
             if (_needsAggregateName())
             {

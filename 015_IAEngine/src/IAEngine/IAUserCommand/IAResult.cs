@@ -48,7 +48,7 @@ namespace IAEngine.IAUserCommand {
         /// <summary>
         /// Sets the value of a cell through the result grid.
         /// </summary>
-        public bool SetCellValue(IAEngine.IAUserSession.IAMemberSet aTuple, object aValue, IAEngineEnum.IAAllocationConstants anAlloc, string aMDX, object hint, out string error) {
+        public bool SetCellValue(global::IAEngine.IAUserSession.IAMemberSet aTuple, object aValue, IAEngineEnum.IAAllocationConstants anAlloc, string aMDX, object hint, out string error) {
             // Set first so the out parameter is assigned on the early return; SetValue overwrites
             // it otherwise.
             error = "Internal error - bad result structure";
@@ -105,7 +105,7 @@ namespace IAEngine.IAUserCommand {
             // Requires axes, so only valid after construction with _fetch_all true.
             _theAxes._postExecuteUpdate(forceIt);
         }
-        internal void _postExecute(Type aType, IAEngine.IABase.LoadDelegateObject byMethod) {
+        internal void _postExecute(Type aType, global::IAEngine.IABase.LoadDelegateObject byMethod) {
             // Exact type match only, so subclasses are passed on to the axes.
             if (this.GetType() == aType) {
                 byMethod(this);

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAUserSession;
-using IAEngine.IAUserCommand.IAResultSet;
 using IAEngine.IAEngineMDX;
 
 namespace IAEngine.IAUserCommand
@@ -133,7 +132,7 @@ namespace IAEngine.IAUserCommand
             {
                 foreach (IAResultDimension resDim in this._theDimensions)
                 {
-                    string hierName = resDim.Hierarchy;
+                    IAHierarchy hierName = resDim.Hierarchy;
                     IADimSelection newSel = aSels.AddDimension(hierName);
                     IAMemberSet resMemberSet = resDim.MemberSet;
                     // An empty member set is not assigned, so the new selection keeps whatever

@@ -2,7 +2,7 @@ using System.Runtime.InteropServices;
 using System.Collections;
 using IAEngine.IAMetadata;
 using IAEngine.IAUserSession;
-using IAService;
+using IAServiceCore;
 
 /*
  * Summary:

@@ -357,7 +357,7 @@ namespace IAEngine.IAUserSession
                     else
                     {
                         //ask hierarchyName from User
-                        DimensionBrowser _dimensionBrowser = new ValmeVex.Utility.DimensionBrowser(_theDimension);
+                        DimensionBrowser _dimensionBrowser = new DimensionBrowser(_theDimension);
                         _dimensionBrowser.Text = ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.TextPrompt, "Dim for Calc Member:- " + _v[1]);
                         // Blocks loading on a modal dialog whenever the dimension has more than
                         // one hierarchy.

@@ -165,7 +165,7 @@ namespace IAEngine.IAUserSession
         {
             foreach (IACalcMember aCalcMember in this)
             {
-                if (aCalcMember.Scope == IA_DDLScopeConstants.IA_SESSION_SCOPE)
+                if (aCalcMember.Scope == IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION)
                 {
                     // Only session-scoped members are emitted as "MEMBER name AS 'expr',
                     // SOLVE_ORDER=n"; _clause_end runs even when no clause was started.

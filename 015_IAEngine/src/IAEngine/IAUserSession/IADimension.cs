@@ -2,9 +2,8 @@ namespace IAEngine.IAUserSession
 {
     using System;
     using System.Runtime.InteropServices;
-    using IAEngine.IAEngineEnum;
-	using IAEngine.IAEngineCore;
-	using IAEngine.IAEngineRx;
+    using global::IAEngine.IAEngineEnum;
+	using global::IAEngine.IAEngineRx;
 
     /// <summary>
     /// Dimension exposed to COM clients; hierarchies load lazily on first access and the current

@@ -1,11 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
-using IAEngine.IAClient.IAMD;
 
 using IAEngine.IAEngineRx;
 using IAEngine.IAEngineEnum;
-using IAEngine.IAEngineExceptions;
-using IAEngine.IAServices;
 
 namespace IAEngine.IAUserSession
 {

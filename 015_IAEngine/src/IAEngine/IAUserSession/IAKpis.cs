@@ -12,7 +12,7 @@ namespace IAEngine.IAUserSession
     [ComVisible(true)]
     public class IAKpis : IARootCollection, IIAKpis
     {
-        public IAKpis() : base((global::IAEngine.IAUserSession.IARoot)null)
+        public IAKpis() : base((global::IAEngine.IARoot)null)
         {
         }
 
@@ -32,14 +32,14 @@ namespace IAEngine.IAUserSession
 
         internal void __delegate_load_Kpis(object[] a)
         {
-            Add(new IAEngine.IAUserSession.IAKpi((global::IAEngine.IAUserSession.IARoot)this, a));
+            Add(new global::IAEngine.IAUserSession.IAKpi((global::IAEngine.IARoot)this, a));
         }
 
         public new IAKpi this[object index]
         {
             get
             {
-                return (IAEngine.IAUserSession.IAKpi)base._get_this(index);
+                return (global::IAEngine.IAUserSession.IAKpi)base._get_this(index);
             }
         }
 

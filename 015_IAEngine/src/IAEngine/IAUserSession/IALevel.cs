@@ -4,7 +4,7 @@ namespace IAEngine.IAUserSession
 {
     [System.Runtime.InteropServices.ComVisible(true)]
     [System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.AutoDual)]
-    public class IALevel : IAEngine.IAUserSession.IARoot, IAEngine.IAUserSession.IIALevel
+    public class IALevel : global::IAEngine.IARoot, global::IAEngine.IAUserSession.IIALevel
     {
      
 
@@ -13,16 +13,16 @@ namespace IAEngine.IAUserSession
         int _theLevelCardinality;
         string _theDimensionName;
         string _theHierarchyName;
-        IAEngine.IAUserSession.IAMemberSet _theMemberSet;
-        IAEngine.IAUserSession.IAMemberSet _theTempMemberSet;
-        IAEngine.IAUserSession.IAProperties _theProperties;
-        IAEngine.IAUserSession.IAUserProperties _theUserProperties;
+        global::IAEngine.IAUserSession.IAMemberSet _theMemberSet;
+        global::IAEngine.IAUserSession.IAMemberSet _theTempMemberSet;
+        global::IAEngine.IAUserSession.IAProperties _theProperties;
+        global::IAEngine.IAUserSession.IAUserProperties _theUserProperties;
         System.Collections.ArrayList sortTemp;
 
         #region constructors 
-        public IALevel() : base((IAEngine.IAUserSession.IARoot)null) { }
+        public IALevel() : base((global::IAEngine.IARoot)null) { }
 
-        public IALevel(IAEngine.IAUserSession.IARoot sender, string aName)
+        public IALevel(global::IAEngine.IARoot sender, string aName)
             : base(sender, aName)
         {
         }
@@ -31,7 +31,7 @@ namespace IAEngine.IAUserSession
         /// Reads level number, type, dimension, hierarchy and cardinality from positions 4 to 8 of
         /// the row; DBNull becomes 0 or an empty string.
         /// </summary>
-        public IALevel(IAEngine.IAUserSession.IARoot sender, object[] a)
+        public IALevel(global::IAEngine.IARoot sender, object[] a)
             : base(sender, a)
 		{
 			try
@@ -64,16 +64,16 @@ namespace IAEngine.IAUserSession
         #endregion
 
         #region specialized exposed functions and properities
-        public IAEngine.IAUserSession.IAMemberSet GetMembers()
+        public global::IAEngine.IAUserSession.IAMemberSet GetMembers()
         {
             return GetMembers(-1, 0);
         }
 
-        public IAEngine.IAUserSession.IAMemberSet GetMembers(int from, int count)
+        public global::IAEngine.IAUserSession.IAMemberSet GetMembers(int from, int count)
         {
 			// Each call replaces the shared member set, so a set returned by an earlier call is no
 			// longer filled by later loads.
-			_theMemberSet = new IAEngine.IAUserSession.IAMemberSet(this);
+			_theMemberSet = new global::IAEngine.IAUserSession.IAMemberSet(this);
 			// Calculated members for the hierarchy are added first, so they come before the
 			// regular members in the returned set.
 			Session.CalcMembers.LoadForHierarchy(HierarchyName,new IABase.LoadDelegateObject(__delegate_load_calcs));
@@ -84,20 +84,20 @@ namespace IAEngine.IAUserSession
 				 // Regular members are collected in a temporary list so they can be sorted with
 				 // IARootCompare before being appended after the calculated members.
 				 sortTemp = new System.Collections.ArrayList();
-				     IAEngine.IAUserSession.IABaseMembers.GetMembers(baseSession,DimensionName,UniqueName,-1,0,new IAEngine.IAUserSession.IABase.LoadDelegate(__delegate_load_tosort));
-            	 sortTemp.Sort(new IAEngine.IAUserSession.IARoot.IARootCompare());
-				foreach (IAEngine.IAUserSession.IAMember m in sortTemp)
+				     global::IAEngine.IABaseMembers.GetMembers(baseSession,DimensionName,UniqueName,-1,0,new global::IAEngine.IABase.LoadDelegate(__delegate_load_tosort));
+            	 sortTemp.Sort(new global::IAEngine.IARoot.IARootCompare());
+				foreach (global::IAEngine.IAUserSession.IAMember m in sortTemp)
 					_theMemberSet.Add(m);
 				// Dropping the list makes a late call to __delegate_load_tosort fail instead of
 				// adding to a stale list.
 				sortTemp = null;
 			 	// KPIs are loaded only on the full-load path and are appended after the sorted
 			 	// members.
-			 	Session.Kpis.LoadKpis(DimensionName,HierarchyName,new IAEngine.IAUserSession.IABase.LoadDelegateObject(__delegate_load_kpis));
+			 	Session.Kpis.LoadKpis(DimensionName,HierarchyName,new global::IAEngine.IABase.LoadDelegateObject(__delegate_load_kpis));
 			}
 			else
 			{
-			 	  IAEngine.IAUserSession.IABaseMembers.GetMembers(baseSession,DimensionName,UniqueName,from,count,new IAEngine.IAUserSession.IABase.LoadDelegate(__delegate_load_subset));
+			 	  global::IAEngine.IABaseMembers.GetMembers(baseSession,DimensionName,UniqueName,from,count,new global::IAEngine.IABase.LoadDelegate(__delegate_load_subset));
 			} 
 			return _theMemberSet;
 		}
@@ -108,7 +108,7 @@ namespace IAEngine.IAUserSession
 		/// </summary>
 		public IAMemberSet GetCalcMembersforMeasures()
 		{
-			_theMemberSet = new IAEngine.IAUserSession.IAMemberSet(this);
+			_theMemberSet = new global::IAEngine.IAUserSession.IAMemberSet(this);
 			Session.CalcMembers.LoadForDimension("[Measures]",new IABase.LoadDelegateObject(__delegate_load_calcs));
 			return _theMemberSet;
 		}
@@ -157,34 +157,34 @@ namespace IAEngine.IAUserSession
             {
                 if (_theProperties == null)
                 {
-                    _theProperties = new IAEngine.IAUserSession.IAProperties(this);
+                    _theProperties = new global::IAEngine.IAUserSession.IAProperties(this);
                 }
                 return _theProperties;
             }
         }
 
-        public IAEngine.IAUserSession.IAUserProperties UserProperties
+        public global::IAEngine.IAUserSession.IAUserProperties UserProperties
         {
             get
             {
 				if (_theUserProperties == null)
-					_theUserProperties = new IAEngine.IAUserSession.IAUserProperties(this);
+					_theUserProperties = new global::IAEngine.IAUserSession.IAUserProperties(this);
                 return _theUserProperties;
             }
         }
 
 	    public string[] GetPropertyValues (string aPropName,int from,int count)
         {
-			return IAEngine.IAUserSession.IABaseMembers.PropertyValues(baseSession,DimensionName,HierarchyName,UniqueName,aPropName,from,count);
+			return global::IAEngine.IABaseMembers.PropertyValues(baseSession,DimensionName,HierarchyName,UniqueName,aPropName,from,count);
 		}
 
         /// <summary>
         /// Uses its own temporary set, so a search does not disturb the set returned by GetMembers.
         /// </summary>
-        public IAEngine.IAUserSession.IAMemberSet FindMembersByPropertyValue(string aPropName, string aPropValue, int from, int count)
+        public global::IAEngine.IAUserSession.IAMemberSet FindMembersByPropertyValue(string aPropName, string aPropValue, int from, int count)
         {
-			_theTempMemberSet = new IAEngine.IAUserSession.IAMemberSet(this);
-			IAEngine.IAUserSession.IABaseMembers.LoadMembersByProperty(baseSession, DimensionName, HierarchyName, UniqueName, aPropName, aPropValue, from, count, new IAEngine.IAUserSession.IABase.LoadDelegate(__delegate_load_property_subset));
+			_theTempMemberSet = new global::IAEngine.IAUserSession.IAMemberSet(this);
+			global::IAEngine.IABaseMembers.LoadMembersByProperty(baseSession, DimensionName, HierarchyName, UniqueName, aPropName, aPropValue, from, count, new global::IAEngine.IABase.LoadDelegate(__delegate_load_property_subset));
             return _theTempMemberSet;
         }
 
@@ -196,11 +196,11 @@ namespace IAEngine.IAUserSession
             }
         }
 
-        public IAEngine.IAUserSession.IADimension Dimension
+        public global::IAEngine.IAUserSession.IADimension Dimension
         {
             get
             {
-                return (IAEngine.IAUserSession.IADimension)myDimension;
+                return (global::IAEngine.IAUserSession.IADimension)myDimension;
             }
         }
 
@@ -212,11 +212,11 @@ namespace IAEngine.IAUserSession
             }
         }
 
-        public IAEngine.IAUserSession.IAHierarchy Hierarchy
+        public global::IAEngine.IAUserSession.IAHierarchy Hierarchy
         {
             get
             {
-                return (IAEngine.IAUserSession.IAHierarchy)myHierarchy;
+                return (global::IAEngine.IAUserSession.IAHierarchy)myHierarchy;
             }
         }
 
@@ -259,11 +259,11 @@ namespace IAEngine.IAUserSession
 		#region load delegates
 		internal void __delegate_load(object[] a)
 		{
-			_theMemberSet.Add(new IAEngine.IAUserSession.IAMember(this, a));
+			_theMemberSet.Add(new global::IAEngine.IAUserSession.IAMember(this, a));
 		}
 		internal void __delegate_load_subset(System.Object[] a)
 		{
-			_theMemberSet.Add(new IAEngine.IAUserSession.IAMember(this, a));
+			_theMemberSet.Add(new global::IAEngine.IAUserSession.IAMember(this, a));
 		}
 		/// <summary>
 		/// Calculated members and KPIs arrive already built and are added as they are, unlike the
@@ -271,26 +271,26 @@ namespace IAEngine.IAUserSession
 		/// </summary>
 		internal void __delegate_load_calcs(System.Object a)
 		{
-			_theMemberSet.Add((IAEngine.IAUserSession.IAMember)a);
+			_theMemberSet.Add((global::IAEngine.IAUserSession.IAMember)a);
 		}
 		internal void __delegate_load_tosort(System.Object[] a)
 		{
-		  sortTemp.Add(new IAEngine.IAUserSession.IAMember(this, a));
+		  sortTemp.Add(new global::IAEngine.IAUserSession.IAMember(this, a));
 		}
 		internal void __delegate_load_kpis(System.Object a)
 		{
-			_theMemberSet.Add((IAEngine.IAUserSession.IAMember)a);
+			_theMemberSet.Add((global::IAEngine.IAUserSession.IAMember)a);
 		}
 		internal void __delegate_load_property_subset(System.Object[] a)
 		{
-			_theTempMemberSet.Add(new IAEngine.IAUserSession.IAMember(this, a));
+			_theTempMemberSet.Add(new global::IAEngine.IAUserSession.IAMember(this, a));
 		}
 		#endregion
 
         /// <summary>
         /// Returns null when no member with that name is found in this level.
         /// </summary>
-        public IAEngine.IAUserSession.IAMember FindMemberByName(string aName)
+        public global::IAEngine.IAUserSession.IAMember FindMemberByName(string aName)
         {
             object[] memberValues;
             if (IABaseMember.FindMemberByName(this.baseSession, this.myDimensionName, this.myHierarchyName, this.myLevelName, aName, out memberValues))

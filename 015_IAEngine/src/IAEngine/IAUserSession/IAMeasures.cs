@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 using IAEngine.IAUserCommand;
-using IAService;
+using IAServiceCore;
 
 namespace IAEngine.IAUserSession
 {

@@ -298,7 +298,7 @@ namespace IAEngine.IAUserSession
             if (_theFirstChild != null) return _theFirstChild;
             if (_theChildCount > 0)
             {
-                _theFirstChild = new IAMember(this, this.baseSession.GetFirstChild(_theDimensionName, UniqueName));
+                _theFirstChild = new IAMember(this, IABaseMembers.GetFirstChild(this.baseSession, _theDimensionName, UniqueName));
                 return _theFirstChild;
             }
             else
@@ -315,7 +315,7 @@ namespace IAEngine.IAUserSession
             _theChildrenSubSetCount = count;
             _theChildrenSubSet = new IAMemberSet(this);
 
-            baseSession.GetChildren(_theDimensionName, UniqueName, from, count, new IABase.LoadDelegate(__delegate_load_children_subset));
+            IABaseMembers.GetChildren(baseSession, _theDimensionName, UniqueName, from, count, new IABase.LoadDelegate(__delegate_load_children_subset));
         }
 
         private void _getParent()
@@ -330,7 +330,7 @@ namespace IAEngine.IAUserSession
                 if (_theParentName == null) _theParentName = "";
                 // Level 0 members are treated as having no parent.
                 if (_theLevelNumber == 0) return;
-                baseSession.GetParent(_theDimensionName, UniqueName, new IABase.LoadDelegate(__delegate_load_parent));
+                IABaseMembers.GetParent(baseSession, _theDimensionName, UniqueName, new IABase.LoadDelegate(__delegate_load_parent));
             }
         }
 
@@ -339,7 +339,7 @@ namespace IAEngine.IAUserSession
             // The lookup runs at most once per instance, whatever it returns.
             if (!__details_lock)
             {
-                baseSession.LookupMember(myDimensionName, myHierarchyName, UniqueName, new IABase.LoadDelegate(__delegate_load_self));
+                IABaseMembers.LookupMember(baseSession, myDimensionName, myHierarchyName, UniqueName, new IABase.LoadDelegate(__delegate_load_self));
                 __details_lock = true;
             }
         }
@@ -481,7 +481,7 @@ namespace IAEngine.IAUserSession
         {
             if (_ascendants == null)
             {
-                _ascendants = baseSession.GetAscendants(_theDimensionName, UniqueName);
+                _ascendants = IABaseMembers.GetAscendants(baseSession, _theDimensionName, UniqueName);
                 for (int i = 0; i < _ascendants.Count; i++)
                 {
                     _ascendants[i] = new IAMember(this, (object[])_ascendants[i]);
@@ -495,7 +495,7 @@ namespace IAEngine.IAUserSession
             // A count of 0, for example from a loaded row, is trusted without querying the
             // session.
             if (_childrenCounted || _theChildCount == 0) return (_theChildCount);
-            _theChildCount = baseSession.GetChildCount(_theDimensionName, UniqueName);
+            _theChildCount = IABaseMembers.GetChildCount(baseSession, _theDimensionName, UniqueName);
             _childrenCounted = true;
             return (_theChildCount);
         }
@@ -521,7 +521,7 @@ namespace IAEngine.IAUserSession
                 }
             }
             // The session receives a null level name when the count is for all levels.
-            int a = baseSession.GetDescCount(_theDimensionName, atLevel != null ? atLevel.UniqueName : null, UniqueName);
+            int a = IABaseMembers.GetDescCount(baseSession, _theDimensionName, atLevel != null ? atLevel.UniqueName : null, UniqueName);
             if (atLevel != null)
             {
                 if (_theDescCounts == null)
@@ -545,7 +545,7 @@ namespace IAEngine.IAUserSession
                 return (_theLeafCount);
             }
 
-            _theLeafCount = baseSession.GetLeafCount(_theDimensionName, UniqueName);
+            _theLeafCount = IABaseMembers.GetLeafCount(baseSession, _theDimensionName, UniqueName);
             return (_theLeafCount);
         }
 
@@ -662,7 +662,7 @@ namespace IAEngine.IAUserSession
                     // number only when no name is found.
                     if (_theLevelName == null)
                     {
-                        _theLevelName = baseSession.GetLevelName(myDimensionName, UniqueName);
+                        _theLevelName = IABaseMembers.GetLevelName(baseSession, myDimensionName, UniqueName);
                     }
                 }
 
@@ -715,7 +715,7 @@ namespace IAEngine.IAUserSession
                     {
                         try
                         {
-                            _theHierarchyName = baseSession.GetHierarchyName(myDimensionName, myLevelName, UniqueName);
+                            _theHierarchyName = IABaseMembers.GetHierarchyName(baseSession, myDimensionName, myLevelName, UniqueName);
                         }
                         catch
                         {
@@ -804,7 +804,7 @@ namespace IAEngine.IAUserSession
                         _theHierarchy = (IAHierarchy)myHierarchy;
                     }
                 }
-                IAEngine.IAEngineRx.IABracketNameRx brkpatt = new IAEngine.IAEngineRx.IABracketNameRx();
+                global::IAEngine.IAEngineRx.IABracketNameRx brkpatt = new global::IAEngine.IAEngineRx.IABracketNameRx();
                 string[] _splitdetails = brkpatt.Split(_theHierarchyName);
                 // A name without a dot-separated part is qualified with the dimension, e.g.
                 // "[Time]" becomes "[Date].[Time]" for dimension "[Date]".

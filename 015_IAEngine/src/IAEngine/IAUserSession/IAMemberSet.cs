@@ -2,9 +2,8 @@ using System;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAEngineMDX;
 using IAEngine.IAUserCommand;
-using IAEngine.IAUserCommand.IAMemberExtension;
 using IAEngine.IAUserSession;
-using IAEngineRegex;
+using IAEngine.IAEngineRx;
 
 using DrameVo;
  

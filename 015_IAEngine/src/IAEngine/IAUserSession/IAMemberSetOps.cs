@@ -3,10 +3,9 @@ namespace IAEngine.IAUserSession
 
     using 	System;
     using	System.Collections;
-    using	IAService.IAException;
 
-    using IAEngine.IAEngineMDX;
-    using IAEngine.IAEngineEnum;
+    using global::IAEngine.IAEngineMDX;
+    using global::IAEngine.IAEngineEnum;
 
 	[System.Runtime.InteropServices.ComVisible(true)]
 	[System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.AutoDual)]

@@ -472,7 +472,7 @@ namespace IAEngine.IAUserSession
 					else
 					{	//let the user pick the hierarchy
 						DimensionBrowser _browser = new DimensionBrowser(_theDimension);
-						_browser.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Title, "Dim for Set:- " + p[1]);
+						_browser.Text = TerminologyManager._MSG_(TerminologyManager.TextType.TITLE, "Dim for Set:- " + p[1]);
 						_browser.ShowDialog();
 						p[8] = _browser.SelectedHierarchy;
 					}

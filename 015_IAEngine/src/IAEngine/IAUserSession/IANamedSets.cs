@@ -79,7 +79,7 @@ namespace IAEngine.IAUserSession
 			{
 				// Only session-scoped sets are emitted as WITH SET clauses; sets of other scopes
 				// are skipped.
-				if (set.Scope == IA_DDLScopeConstants.IA_DDL_Scope_Session)
+				if (set.Scope == IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION)
 				{
 					if (m.M._clause_start("SET"))
 					{

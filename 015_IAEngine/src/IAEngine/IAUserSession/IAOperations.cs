@@ -1,5 +1,4 @@
 using IAEngine.IAUserCommand;
-using IAEngine.IAUserCommand.IAMemberExtension;
 
 namespace IAEngine.IAUserSession
 {

@@ -794,7 +794,7 @@ namespace IAEngine.IAUserSession
             }
         }
 
-        internal override object baseSession
+        internal override IABaseSession baseSession
         {
             get
             {
@@ -810,7 +810,7 @@ namespace IAEngine.IAUserSession
             }
         }
 
-        internal override object mySession
+        internal override IASession mySession
         {
             get
             {

@@ -4,19 +4,10 @@ using System.Windows.Forms;
 using System.Data;
 using Microsoft.AnalysisServices.AdomdClient;
 using IAEngine;
-using IAEngine.IAEngineUtils;
-using IAEngine.IAEngineCsvUtils;
-using IDEBackup;
 using ValmeVex.Utility;
 using System.Web.Services.Protocols;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAEngineMDX;
-using IAEngine.IAEngineAnalytics;
-using IAEngine.IAEngineOLAP;
-using IAEngine.IAEngineImpl;
-using IAEngine.IAEngineImpl.Utilities;
-using IAEngine.IAEngineImpl.Constants;
-using IAEngine.IAEngineImpl.ClientProxies;
 
 
 namespace IAEngine.IAUserSession
