@@ -183,13 +183,13 @@ namespace Sage.Web.Services.BusinessLogic
             ERPTransactionResult result = entity.Delete(dataChange);
 
             //SAND:115291 - Check if CRM is trying to delete a customer that's been deleted manually in the Sage 200.
-            if (result.Status == ERPTransactionStatusEnum.OK_WITH_WARNING && result.Message == "Entity cannot be found.")
+            if (result.Status == ERPTransactionStatusEnum.RecoverableError && result.Message == "Entity cannot be found.")
             {
                 //Don't raise a fault in CRM when the customer doesn't exist in Sage 200. (Which can happen, if a customer has been manually deleted in the Sage 200)
                 result.Message = "Entity cannot be found.";
                 // An account already gone from the accounting system counts as deleted, so the CRM
                 // sees success rather than a fault.
-                result.Status = ERPTransactionStatusEnum.OK;
+                result.Status = ERPTransactionStatusEnum.Success;
             }
 
             Logger.Debug("Sage.Web.Services.BusinessLogic.Account.Delete called sucessfully.");

@@ -83,7 +83,7 @@ namespace Sage.Web.Services.BusinessLogic
 		{
 			// Debug is the change type for read-only results, and the key is empty. The object is
 			// built before the argument check, but it is only used once the check passes.
-			ERPData data = new ERPData(string.Empty, ERPChangeTypeEnum.Debug);
+			ERPData data = new ERPData(string.Empty, ERPChangeTypeEnum.Read);
             if (reference == null || reference == string.Empty)
             {
                 // An empty string is rejected with the same exception as null.
@@ -100,14 +100,14 @@ namespace Sage.Web.Services.BusinessLogic
 
 		public override ERPData GetInformation(string reference)
 		{
-			ERPData data = new ERPData(string.Empty, ERPChangeTypeEnum.Debug);
+			ERPData data = new ERPData(string.Empty, ERPChangeTypeEnum.Read);
 			// Only exact account-number matches are fetched, and no sort order is applied.
 			IDataView view = DataViewFactory.Factory.GetView("CustomerDataView");            
 			List<OrderBy> sortBy = new List<OrderBy>();
 			List<FilterBy> RestrictBy = new List<FilterBy>();
 			FilterBy f = new FilterBy();
 			f.Name = "CustomerAccountNumber";
-			f.Operator = FilterOperator.EqualTo;
+			f.Operator = FilterOperator.Equal;
 			f.Value = reference;            
 			RestrictBy.Add(f);
 			ERPDataList dataList = view.FetchData(sortBy, RestrictBy);

@@ -8,8 +8,6 @@ using System.Collections.Generic;
 using CalbeLor.SAA.Client;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.DataObjects;
-using Sage.Web.Services.CardProcessing.DataObjects;
-using Sage.Web.Services.CardProcessing.Adapter;
 #endregion
 namespace Sage.Web.Services.BusinessLogic
 {

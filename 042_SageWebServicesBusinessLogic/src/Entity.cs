@@ -120,7 +120,7 @@ namespace Sage.Web.Services.BusinessLogic
     
             switch (change.ChangeType)
             {
-                case ERPTransactionActionEnum.Create:
+                case ERPTransactionActionEnum.Created:
                     // A Create needs the foreign id under CHANGES_FOREIGNID. Without it the change
                     // fails, and that ends the whole batch in ExecuteTransactions.
                     if (!change.ChangeList.ContainsKey(CyraliaDataWrapper.CHANGES_FOREIGNID))
@@ -130,10 +130,10 @@ namespace Sage.Web.Services.BusinessLogic
                     string foreignId = change.ChangeList[CyraliaDataWrapper.CHANGES_FOREIGNID].ToString();
                     result = Create(change, foreignId);
                     break;
-                case ERPTransactionActionEnum.Update:
+                case ERPTransactionActionEnum.Updated:
                     result = Update(change);
                     break;
-                case ERPTransactionActionEnum.Delete:
+                case ERPTransactionActionEnum.Deleted:
                     result = Delete(change);
                     break;
                 default:

@@ -78,7 +78,7 @@ namespace Sage.Web.Services.BusinessLogic
 	            SOPOrder sopOrderDAO = new SOPOrder();
 			    ERPTransactionResult result = sopOrderDAO.Create(dataChange, foreignID);
 		
-		        ERPTransactionActionFlag status = result.Status;
+		        ERPTransactionStatusEnum status = result.Status;
 			    
 		        Logger.Debug(String.Format("{0} called successfully.", methodName));
 	
@@ -118,7 +118,7 @@ namespace Sage.Web.Services.BusinessLogic
                 SOPOrder sopOrderDAO = new SOPOrder();
                 ERPTransactionResult result = sopOrderDAO.Update(dataChange);
 
-                ERPTransactionActionFlag status = result.Status;
+                ERPTransactionStatusEnum status = result.Status;
 
                 Logger.Debug(String.Format("{0} called successfully.", methodName));
 

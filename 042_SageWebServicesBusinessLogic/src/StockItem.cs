@@ -96,7 +96,7 @@ namespace Sage.Web.Services.BusinessLogic
 
             // The result has an empty key and holds a single entry named "StockItem" with the data
             // found for the reference.
-            ERPData theData = new Sage.Web.Services.Framework.ERPData(String.Empty, ERPChangeTypeEnum.GetInformation);
+            ERPData theData = new Sage.Web.Services.Framework.ERPData(String.Empty, ERPChangeTypeEnum.Read);
             Sage.Web.Services.DataObjects.StockItem stockItemDAO = new Sage.Web.Services.DataObjects.StockItem();
             theData.DataList.Add("StockItem", stockItemDAO.GetStockItemData(reference));
             

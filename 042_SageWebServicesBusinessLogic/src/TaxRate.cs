@@ -5,8 +5,6 @@ using System;
 using CalbeLor.SAA.Client;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.DataObjects;
-using Sage.Web.Services.CardProcessing.DataObjects;
-using Sage.Web.Services.CardProcessing.Adapter;
 #endregion
 namespace Sage.Web.Services.BusinessLogic
 {

@@ -88,7 +88,7 @@ namespace Sage.Web.Services.BusinessLogic
             {
                 // The identity "0,0,0,0,0,0,0,1" is greater than the all-zero start, so the next
                 // call goes past the check and returns nothing.
-                ERPData dat = new ERPData("0,0,0,0,0,0,0,1", ERPChangeTypeEnum.Insert);
+                ERPData dat = new ERPData("0,0,0,0,0,0,0,1", ERPChangeTypeEnum.ChangeCreateUpdate);
                 // StockItem's primary-key field name is reused as the key, set to "DEFAULT".
                 dat.DataList.Add(DataObjects.StockItem.CHANGE_PRIMARYKEY, DEFAULT_UOMFAMILY);
                 dataList.DataList.Add(dat);

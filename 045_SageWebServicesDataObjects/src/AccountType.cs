@@ -1,12 +1,10 @@
 using System;
 using System.Collections.Generic;
 using Sage.Accounting.TradeLedger;
-using Sage.Accounting.System;
 using Sage.ObjectStore.Builder;
 using Sage.Common.DataAccess;
 using Sage.ObjectStore;
 using Sage.Web.Services.Framework;
-using Sage.Data;
 using Sage.Accounting;
 using Sage.Common.Helper;
 using Sage.Accounting.Integration.CRM;
@@ -85,7 +83,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 string name = value.ToString();
                 string primarykey = ((int)value).ToString();
-                var output = new ERPData(primarykey, ERPChangeTypeEnum.UPDATE);
+                var output = new ERPData(primarykey, ERPChangeTypeEnum.ChangeCreateUpdate);
                 ((Dictionary<string, object>)output.DataList).Add(AccountType.CHANGE_NAME, name);
                 ((Dictionary<string, object>)output.DataList).Add(AccountType.CHANGE_PRIMARYKEY, primarykey);
                 foundData.DataList.Add(output);

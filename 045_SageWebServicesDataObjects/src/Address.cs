@@ -106,7 +106,7 @@ namespace Sage.Web.Services.DataObjects
             // fax, e-mail, postal name and type keys are declared.
             return new ERPData(
                 token,
-                ERPChangeTypeEnum.UPDATE)
+                ERPChangeTypeEnum.ChangeCreateUpdate)
             {
                 DataList =
                 {

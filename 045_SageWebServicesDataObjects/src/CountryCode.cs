@@ -5,17 +5,9 @@ namespace Sage.Web.Services.DataObjects
     using System.Xml.Serialization;
     using Sage.ObjectStore;
     using Sage.Accounting.Stock;
-    using Sage.Accounting.Company;
-    using Sage.Accounting.Nominal;
-    using Sage.Accounting.Orders;
-    using Sage.Accounting.Purchase;
-    using Sage.Accounting.ForeignCurrency;
     using Sage.Accounting.SystemManager;
-    using Sage.Accounting.Assets;
-    using Sage.Accounting.NominalCategory;
     using Sage.Accounting.Integration.CRM;
     using Sage.Accounting.PriceBook;
-    using Sage.Accounting.ReferenceData;
     using Sage.Web.Services.Framework;
 
     using SysManager = Sage.Accounting.SystemManager;
@@ -173,7 +165,7 @@ namespace Sage.Web.Services.DataObjects
                 SysManager.CountryCode CountryCode = (entity as SysManager.CountryCode);
 
                 String Identity = ConversionHelper.ByteArrayToString(CountryCode.OpLock);
-                ERPData data = new ERPData(Identity, ERPChangeTypeEnum.Insert);
+                ERPData data = new ERPData(Identity, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 data.DataList.Add(CHANGE_PRIMARYKEY, CountryCode.PrimaryKey.Value.ToString());
                 // Code and Name are added as they are, without a null check.

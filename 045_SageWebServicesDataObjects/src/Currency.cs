@@ -5,17 +5,9 @@ namespace Sage.Web.Services.DataObjects
     using System.Xml.Serialization;
     using Sage.ObjectStore;
     using Sage.Accounting.Stock;
-    using Sage.Accounting.Company;
-    using Sage.Accounting.Nominal;
-    using Sage.Accounting.Orders;
-    using Sage.Accounting.Purchase;
-    using Sage.Accounting.ForeignCurrency;
     using Sage.Accounting.SystemManager;
-    using Sage.Accounting.Assets;
-    using Sage.Accounting.NominalCategory;
     using Sage.Accounting.Integration.CRM;
     using Sage.Accounting.PriceBook;
-    using Sage.Accounting.ReferenceData;
     using Sage.Web.Services.Framework;
 
     using SysManager = Sage.Accounting.SystemManager;
@@ -103,7 +95,7 @@ namespace Sage.Web.Services.DataObjects
                 // The record's OpLock, as a string, is the token used as the paging cursor for the
                 // next request.
                 String Identity = ConversionHelper.ByteArrayToString(Currency.OpLock);
-                ERPData data = new ERPData(Identity, ERPChangeTypeEnum.Insert);
+                ERPData data = new ERPData(Identity, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 data.DataList.Add(CHANGE_PRIMARYKEY, Currency.PrimaryKey.Value.ToString());
                 // The rate and the euro-zone flag are sent as their ToString text, so the format

@@ -3,6 +3,7 @@ using Sage.Common.Data;
 using Sage.Common.DataAccess;
 using Sage.ObjectStore;
 using Sage.ObjectStore.Builder;
+using Sage.Common.Expressions;
 
 namespace Sage.Web.Services.DataObjects
 {

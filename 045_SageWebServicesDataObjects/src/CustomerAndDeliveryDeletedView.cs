@@ -4,8 +4,8 @@ namespace Sage.Web.Services.DataObjects
     using Sage.Common.DataAccess;
     using Sage.ObjectStore;
     using Sage.ObjectStore.Builder;
+    using Sage.Common.Expressions;
     using Sage.Accounting.SalesLedger;
-    using Sage.Accounting.SystemFacilities;
 
     /// <summary>
     /// View rooted on SLCustomerAccount. The DeleteLog columns come in through the join defined on

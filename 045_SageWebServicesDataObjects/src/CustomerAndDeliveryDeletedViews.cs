@@ -6,7 +6,6 @@ namespace Sage.Web.Services.DataObjects
     using Sage.ObjectStore;
     using Sage.ObjectStore.Builder;
     using Sage.Accounting.SalesLedger;
-    using Sage.Accounting.SystemFacilities;
 
     /// <summary>
     /// Collection of CustomerAndDeliveryDeletedView rows. The query owner and the join are both set

@@ -47,7 +47,7 @@ namespace Sage.Web.Services.DataObjects
         /// </summary>
         public ERPData ProcessEntity(CustDeliveryAddress address, string token)
         {
-            return new ERPData(token, ERPChangeTypeEnum.ChangesPending)
+            return new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate)
             {
                 DataList =
                     {
@@ -184,7 +184,7 @@ namespace Sage.Web.Services.DataObjects
                 token = ConversionHelper.ByteArrayToString(deletion.OpLock);
 
                 //Create an object to hold the data for the changed entity and the token that represents it
-                erpData = new ERPData(token, ERPChangeTypeEnum.NoChange);
+                erpData = new ERPData(token, ERPChangeTypeEnum.ChangeDelete);
                 erpData.DataList.Add(ERPData.FOREIGN_ID, deletion.ForeignID);
                 Logger.Debug(COMPLETE);
                 return erpData;

@@ -10,6 +10,7 @@ using Sage.Web.Services.Framework;
 using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.Exceptions;
 using Sage.Common.Data;
+using FilterOperator = Sage.Common.Data.FilterOperator;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -175,7 +176,7 @@ namespace Sage.Web.Services.DataObjects
                     entityOpLock = ConversionHelper.ByteArrayToString(theEntity.OpLock);
                 }
 
-                ERPData result = new ERPData(entityOpLock, ERPChangeTypeEnum.ChangedIDWithOpLock);
+                ERPData result = new ERPData(entityOpLock, ERPChangeTypeEnum.ChangeCreateUpdate);
                 // The constructed value is discarded; the result returned by processEntity
                 // replaces it, so any fields it sets must come from processEntity itself.
                 result = this.processEntity(theEntity, entityOpLock);
@@ -321,7 +322,7 @@ namespace Sage.Web.Services.DataObjects
         /// </summary>
         /// <param name="trader">the trader.</param>
         /// <returns>The trader contacts.</returns>
-        protected override TraderContacts GetTraderContacts(Trader trader)
+        protected override Sage.Accounting.TradeLedger.TraderContacts GetTraderContacts(Trader trader)
         {
             if (trader == null)
             {
@@ -331,7 +332,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 throw new ArgumentOutOfRangeException("trader", "Specified Trader must be of type Sage.Accounting.SalesLedger.Customer.");
             }
-            TraderContacts result = null;
+            Sage.Accounting.TradeLedger.TraderContacts result = null;
             Customer customer = null;
 
             customer = trader as Customer;
@@ -362,11 +363,11 @@ namespace Sage.Web.Services.DataObjects
             Customer customer = null;
 
             // Change types other than Create, Update and Delete fall through and return null.
-            if (dataChange.ChangeType == ERPTransactionActionEnum.Create)
+            if (dataChange.ChangeType == ERPTransactionActionEnum.Created)
             {
                 customer = CustomerFactory.Factory.CreateNew();
             }
-            else if (dataChange.ChangeType == ERPTransactionActionEnum.Update || dataChange.ChangeType == ERPTransactionActionEnum.Delete)
+            else if (dataChange.ChangeType == ERPTransactionActionEnum.Updated || dataChange.ChangeType == ERPTransactionActionEnum.Deleted)
             {
                 // LocalID must hold a numeric database key; Convert.ToInt64 throws otherwise.
                 customer = (Customer)this.GetTrader(Convert.ToInt64(dataChange.LocalID));

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using Sage.Accounting.SystemFacilities;
 using Sage.Accounting;
 using Sage.Web.Services.Framework;
 

@@ -8,6 +8,7 @@ using Sage.ObjectStore;
 using Sage.Common.Data;
 using Sage.Common.DataAccess;
 using Sage.Accounting.Integration.CRM;
+using FilterOperator = Sage.Common.Data.FilterOperator;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -80,7 +81,7 @@ namespace Sage.Web.Services.DataObjects
             try
             {
                 string identity = ConversionHelper.ByteArrayToString(deletion.OpLock);
-                var changes = new ERPData(identity, ERPChangeTypeEnum.deleted);
+                var changes = new ERPData(identity, ERPChangeTypeEnum.ChangeDelete);
                 changes.DataList.Add(ERPData.FOREIGN_ID, deletion.ForeignID);
                 Logger.Debug(String.Format("{0} complete.", logString));
                 return changes;

@@ -2,7 +2,6 @@ using System;
 using Sage.Web.Services.Framework;
 using Sage.Common.Data;
 using Sage.Common.DataAccess;
-using Sage.Accounting.Financials;
 using Sage.Accounting.Common;
 using Sage.ObjectStore;
 using Sage.ObjectStore.Builder;

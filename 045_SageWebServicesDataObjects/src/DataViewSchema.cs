@@ -1,6 +1,5 @@
 using System;
 using System.Xml;
-using Sage.Db;
 using Sage.Web.Services.Framework;
 
 namespace Sage.Web.Services.DataObjects

@@ -1,23 +1,13 @@
 using System;
 using Sage.Web.Services.Framework;
 using Sage.Common.Data;
-using Sage.Factories;
 using Sage.ObjectStore;
 using Sage.Accounting.PriceBook;
-using Sage.Accounting.AccountingEntity;
-using Sage.Extensibility.AddIn;
-using Sage.Extensibility.Data;
 using Sage.Accounting.SalesLedger;
-using Sage.Accounting.Financials;
-using Sage.Accounting.Exceptions.Financials;
-using Sage.Accounting.Exceptions.Commercials;
 using Sage.Accounting.Stock;
-using Sage.Accounting.Exceptions.Stock;
-using Sage.Utils;
 using Sage.Accounting.Integration.CRM;
-using Sage.Accounting.Financials.Tax;
 using Sage.Web.Services.DataObjects;
-using Microsoft.Practices.Unity;
+using Unity;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -155,7 +145,7 @@ namespace Sage.Web.Services.DataObjects
 
                 // The OpLock, converted to a string, is the record's change identity. Every record
                 // is reported as Changed, never as created or deleted.
-                ERPData dataList = new ERPData(strChangeOpLock, ERPChangeTypeEnum.Changed);
+                ERPData dataList = new ERPData(strChangeOpLock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 // add Create or Update specific data items
                 dataList.DataList.Add(CHANGE_PRIMARYKEY, _productGroup.CustomerDiscountGroup.ToString());

@@ -182,7 +182,7 @@ namespace Sage.Web.Services.DataObjects
                 {
                     // All six settings are sent whenever any one source has changed, not only the
                     // one that moved.
-                    message = new ERPData(oplock, ERPChangeTypeEnum.ChangesPending);
+                    message = new ERPData(oplock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                     message.DataList.Add(CHANGE_SOPSETTINGID, SOPSetting.PrimaryKey.Value.ToString());
                     message.DataList.Add(CHANGE_ALLOWPROSPECTQUOTES, SOPSetting.AllowProspectQuotes);

@@ -4,10 +4,8 @@ using System.Xml;
 using Sage.Web.Services.Framework;
 using Sage.ObjectStore;
 using System.Reflection;
-using Sage.ObjectStore.Query;
-using Sage.Data.Schema;
 using Sage.Accounting.Integration.CRM;
-using Microsoft.Practices.Unity;
+using Unity;
 
 
 namespace Sage.Web.Services.DataObjects

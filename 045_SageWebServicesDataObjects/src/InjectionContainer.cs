@@ -1,8 +1,8 @@
 namespace Sage.Web.Services.DataObjects
 {
-    using Microsoft.Practices.Unity;
-    using Microsoft.Practices.Unity.Configuration;
+    using System;
     using System.Configuration;
+    using Unity;
 
     /// <summary>
     /// The entry point for unity to resolve all of it's dependancies
@@ -24,11 +24,7 @@ namespace Sage.Web.Services.DataObjects
             // build and configure a container, and one of them would be kept.
             if (_container == null)
             {
-                UnityConfigurationSection section = (UnityConfigurationSection)ConfigurationManager.GetSection("unity");
-                _container = new UnityContainer();
-                // Registrations come only from the default container in the config section. If the
-                // section is missing, the cast gives null and this line throws.
-                section.Containers.Default.Configure(_container);
+                _container = Configure();
             }
 
             return _container.Resolve<T>();
@@ -44,14 +40,30 @@ namespace Sage.Web.Services.DataObjects
         {
             if (_container == null)
             {
-                UnityConfigurationSection section = (UnityConfigurationSection)ConfigurationManager.GetSection("unity");
-                _container = new UnityContainer();
-                section.Containers.Default.Configure(_container);
+                _container = Configure();
             }
 
             // Resolves the registration under the given name, separate from the default unnamed
             // one.
             return _container.Resolve<T>(Name);
+        }
+
+        /// <summary>
+        /// Registrations come from the appSettings "unity:{type}:{name}" = "{mapped type}"
+        /// (assembly-qualified type names; an empty name registers the default).
+        /// </summary>
+        private static IUnityContainer Configure()
+        {
+            IUnityContainer container = new UnityContainer();
+            foreach (string key in ConfigurationManager.AppSettings.AllKeys)
+            {
+                string[] parts = key.Split(':');
+                if (parts.Length == 3 && parts[0] == "unity")
+                {
+                    container.RegisterType(Type.GetType(parts[1], true), Type.GetType(ConfigurationManager.AppSettings[key], true), parts[2].Length == 0 ? null : parts[2]);
+                }
+            }
+            return container;
         }
 
     }

@@ -327,7 +327,7 @@ namespace Sage.Web.Services.DataObjects
                 header.DiscountOrSurchargeType = DiscountOrSurchargeTypeEnum.AmountValue;
                 header.DocumentDiscountPercentValue = orderDetail.DiscountPC;
 
-                Accounting.SalesLedger.Customer customer = Accounting.SalesLedger.CustomerFactory.Factory.Fetch(orderDetail.AccountId);
+                Accounting.SalesLedger.Customer customer = Accounting.SalesLedger.CustomerFactory.Factory.Fetch(new Sage.Common.Data.DbKey(Convert.ToInt64(orderDetail.AccountId)));
 
                 // This is inside the try, so an unknown account reaches the caller wrapped in a
                 // plain Exception.

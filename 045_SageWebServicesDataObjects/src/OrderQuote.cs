@@ -1,14 +1,10 @@
 using System.Collections.Generic;
-using Sage.Accounting.Exceptions.Commercials;
 using Sage.Accounting.Integration.CRM;
-using Sage.Accounting.Integration.CRM.Biz;
 using Sage.Accounting.SOP;
 using Sage.Common.Data;
 using Sage.ObjectStore;
 using Sage.Web.Services.Framework;
 using Sage.Accounting.POP;
-using Sage.Accounting.PersistentObjects;
-using Sage.Accounting.SOP.Biz;
 using Sage.Accounting;
 
 namespace Sage.Web.Services.DataObjects

@@ -1,28 +1,20 @@
-using Microsoft.Practices.Unity;
+using Unity;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using System.Web.Services;
 
-using Sage.Accounting.Banking;
 using System.Data;
-using Sage.Web.Services.Client;
 using Sage.Accounting.Common;
 
 using Sage.Accounting.SOP;
 using Sage.Web.Services.Framework;
-using Sage.Accounting.Financials;
 using Sage.Accounting.PriceBook;
-using Sage.Common.Utility;
 using Sage.Common.Data;
 using Sage.Accounting.Reporting;
 using Sage.ObjectStore;
-using Sage.Accounting.Common.Exceptions;
 using Sage.Common;
-using Sage.Common.Validation;
-using Sage.Accounting.ValidationDoctors;
-using Sage.Accounting.ValidationDoctors.Exceptions;
 using Sage.Accounting.Stock;
 using Sage.Accounting.OrderProcessing;
 using Sage.Accounting.SystemManager;
@@ -85,7 +77,7 @@ namespace Sage.Web.Services.DataObjects
 
             //initialize data objects.
             SOPOrderConversionResult _conversionResult = null;
-            SOPQuote _newOrder = null;
+            Sage.Accounting.SOP.SOPQuote _newOrder = null;
             string _warehouseCode = null;
             Sage.Accounting.Common.ActiveLock _lock = null;
 
@@ -94,9 +86,9 @@ namespace Sage.Web.Services.DataObjects
             try
             {
                 erpResult = new ERPTransactionResult();
-                erpResult.Action = ERPTransactionActionEnum.Create;
+                erpResult.Action = ERPTransactionActionEnum.Created;
 
-                _newOrder = new SOPQuote();
+                _newOrder = new Sage.Accounting.SOP.SOPQuote();
 
                 DbKey customerCode = erpData.DataList[SOPOrderQuote.CHANGE_CUSTOMERDBKEY].ToString();
                 using (Sage.Accounting.SalesLedger.Customers customers = Sage.Accounting.SalesLedger.CustomersFactory.Factory.CreateNew())
@@ -210,7 +202,7 @@ namespace Sage.Web.Services.DataObjects
                         string errorStr = string.Format("Error in {0}: Unable to create Quote. {1}", _methodName, ex.Message);
                         Logger.Error(errorStr, ex);
                         erpResult.Message = ex.Message;
-                        erpResult.Status = ERPTransactionStatusEnum.ProcessingFailed;
+                        erpResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                         return erpResult;
                     }
 
@@ -234,7 +226,7 @@ namespace Sage.Web.Services.DataObjects
                         string errorStr = string.Format("Error in {0}: Unable to process Quote line items. {1}", _methodName, nex.Message);
                         Logger.Error(errorStr, nex);
                         erpResult.Message = nex.Message;
-                        erpResult.Status = ERPTransactionStatusEnum.ProcessingFailed;
+                        erpResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                         return erpResult;
                     }
                     catch (Sage.Web.Services.Framework.Exceptions.AlteredTaxRateException ax)
@@ -242,7 +234,7 @@ namespace Sage.Web.Services.DataObjects
                         string errorStr = string.Format("Error in {0}: Unable to process Quote line items. {1}", _methodName, ax.Message);
                         Logger.Error(errorStr, ax);
                         erpResult.Message = ax.Message;
-                        erpResult.Status = ERPTransactionStatusEnum.ProcessingFailed;
+                        erpResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                         return erpResult;
                     }
 
@@ -307,7 +299,7 @@ namespace Sage.Web.Services.DataObjects
                         catch (Exception ex)
                         {
                             erpResult.Message = ex.Message;
-                            erpResult.Status = ERPTransactionStatusEnum.ProcessingFailed;
+                            erpResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                             Logger.GetLogger().Error(ex.Message);
                             throw;
                         }
@@ -331,7 +323,7 @@ namespace Sage.Web.Services.DataObjects
                             }
 
                             erpResult.Message = sb.ToString();
-                            erpResult.Status = ERPTransactionStatusEnum.ProcessingFailed;
+                            erpResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                         }
                     }
                     // The commit is reached only on paths that do not return or throw. The early
@@ -378,7 +370,7 @@ namespace Sage.Web.Services.DataObjects
             catch (Exception ex)
             {
                 erpResult.Message = ex.Message;
-                erpResult.Status = ERPTransactionStatusEnum.ProcessingFailed;
+                erpResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                 Logger.GetLogger().Error(ex.Message);
             }
             finally
@@ -406,7 +398,7 @@ namespace Sage.Web.Services.DataObjects
         /// </summary>
         /// <param name="erpData">The erp data representing the order or quote.</param>
         /// <param name="oQuote">The SOP Quote.</param>
-        private static void ProcessBillingAddress(ERPData erpData, SOPQuote oQuote)
+        private static void ProcessBillingAddress(ERPData erpData, Sage.Accounting.SOP.SOPQuote oQuote)
         {
             const string _methodName = "Sage.Web.Services.DataObjects.OrderQuoteUtilities.ProcessBillingAddress";
             Logger.Debug(string.Format("{0}({1}, {2})", _methodName, erpData, oQuote));
@@ -538,7 +530,7 @@ namespace Sage.Web.Services.DataObjects
         /// <param name="data">The erp data with the information.</param>
         /// <returns>A list of order lines.</returns>
         private static List<SOPOrderReturnLine> ProcessLineItems(
-            SOPQuote oQuote,
+            Sage.Accounting.SOP.SOPQuote oQuote,
             Dictionary<string, object> data,
             string _defaultWarehouse, string orderQuoteType, bool overrideFulfilmentMethod, bool bIsOrder, Sage.Accounting.SalesLedger.Customer oCustomer, Sage.Accounting.SystemManager.FinancialCurrency currency)
         {
@@ -667,7 +659,7 @@ namespace Sage.Web.Services.DataObjects
         /// <param name="oQuote">The order quote.</param>
         /// <param name="oOrderQuoteLine">The order quote line.</param>
         /// <returns>SOP order line.</returns>
-        private static SOPStandardItemLine ProcessStandardItemLine(SOPQuote oQuote, DataChange oOrderQuoteLine, string _defaultWarehouse, string orderQuoteType, bool overrideFulfilmentMethod, Sage.Accounting.SalesLedger.Customer oCustomer, Sage.Accounting.SystemManager.FinancialCurrency currency)
+        private static SOPStandardItemLine ProcessStandardItemLine(Sage.Accounting.SOP.SOPQuote oQuote, DataChange oOrderQuoteLine, string _defaultWarehouse, string orderQuoteType, bool overrideFulfilmentMethod, Sage.Accounting.SalesLedger.Customer oCustomer, Sage.Accounting.SystemManager.FinancialCurrency currency)
         {
             const string _methodName = "Sage.Web.Services.DataObjects.OrderQuoteUtilities.ProcessStandardItemLine";
             Logger.Debug(string.Format("{0}({1})", _methodName, oOrderQuoteLine));
@@ -729,7 +721,7 @@ namespace Sage.Web.Services.DataObjects
         /// <param name="oQuote">The order quote.</param>
         /// <param name="oOrderQuoteLine">The specified order quote information.</param>
         /// <returns>SOP free text line.</returns>
-        private static SOPFreeTextLine ProcessFreeTextItemLine(SOPQuote oQuote, DataChange oOrderQuoteLine, Sage.Accounting.SalesLedger.Customer oCustomer)
+        private static SOPFreeTextLine ProcessFreeTextItemLine(Sage.Accounting.SOP.SOPQuote oQuote, DataChange oOrderQuoteLine, Sage.Accounting.SalesLedger.Customer oCustomer)
         {
             const string _methodName = "Sage.Web.Services.DataObjects.OrderQuoteUtilities.ProcessLineItemFreeText";
             Logger.Debug(string.Format("{0}({1})", _methodName, oOrderQuoteLine));
@@ -784,7 +776,7 @@ namespace Sage.Web.Services.DataObjects
         /// </summary>
         /// <param name="oOrderQuoteLine">The specified order information.</param>
         /// <returns></returns>
-        private static SOPCommentLine ProcessCommentLine(SOPQuote oQuote, DataChange oOrderQuoteLine)
+        private static SOPCommentLine ProcessCommentLine(Sage.Accounting.SOP.SOPQuote oQuote, DataChange oOrderQuoteLine)
         {
             const string _methodName = "Sage.Web.Services.DataObjects.OrderQuoteUtilities.ProcessLineItemComment";
             Logger.Debug(string.Format("{0}({1})", _methodName, oOrderQuoteLine));
@@ -1329,7 +1321,7 @@ namespace Sage.Web.Services.DataObjects
         /// Returns a status message rather than throwing for print failures. The spool-success text
         /// is returned only when the report actually ran.
         /// </summary>
-        private static string RunPickingListReport(SOPOrder oOrder)
+        private static string RunPickingListReport(Sage.Accounting.SOP.SOPOrder oOrder)
         {
             if (oOrder == null)
             {

@@ -5,10 +5,10 @@ using Sage.Web.Services.Framework;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.TradeLedger;
-using Sage.Accounting.PriceSelect;
 using Sage.Accounting.Common;
 using Sage.Common.Data;
 using Sage.ObjectStore;
+using FilterOperator = Sage.Common.Data.FilterOperator;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -62,7 +62,7 @@ namespace Sage.Web.Services.DataObjects
                 var oplockString = ConversionHelper.ByteArrayToString(deletion.OpLock);
 
                 // create change record...
-                ERPData changes = new ERPData(oplockString, ERPChangeTypeEnum.Delete);
+                ERPData changes = new ERPData(oplockString, ERPChangeTypeEnum.ChangeDelete);
 
                 // Only the foreign ID is sent for a deletion, since the ERP record no longer
                 // exists and the CRM finds its own record by this ID.
@@ -139,7 +139,7 @@ namespace Sage.Web.Services.DataObjects
             ERPData erpData = null;
             if (contactValue != null)
             {
-                erpData = new ERPData(token, ERPChangeTypeEnum.CreateOrUpdate);
+                erpData = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
                 erpData.DataList.Add(CHANGE_PRIMARYKEY, contactValue.PrimaryKey.Value);
 
                 // Phone types are split into country code, area code and subscriber number, and
@@ -208,7 +208,7 @@ namespace Sage.Web.Services.DataObjects
             try
             {
                 TraderContact person = entity as TraderContact;
-                ERPData erpData = new ERPData(token, ERPChangeTypeEnum.CreateOrUpdate);
+                ERPData erpData = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
                 erpData.DataList.Add(CHANGE_CONTACTNAME, person.ContactName);
                 // This reads Salutation.Code without a null check, so a contact without a
                 // salutation ends in the catch block below.

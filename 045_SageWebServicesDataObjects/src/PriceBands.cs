@@ -3,7 +3,6 @@ using Sage.ObjectStore;
 using Sage.Common.Data;
 using Sage.Accounting.Integration.CRM;
 using Sage.Web.Services.Framework;
-using Sage.Accounting.Financials;
 using Sage.Common.DataAccess;
 using Sage.Accounting.PriceBook;
 
@@ -118,7 +117,7 @@ namespace Sage.Web.Services.DataObjects
                 // The record's OpLock becomes its change token, so a client passes back the
                 // highest token it has seen to resume the sync.
                 string identity = ConversionHelper.ByteArrayToString(priceBand.OpLock);
-                ERPData changes = new ERPData(identity, ERPChangeTypeEnum.modified);
+                ERPData changes = new ERPData(identity, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 changes.DataList.Add(CHANGE_PRIMARYKEY, priceBand.PrimaryKey.Value);
                 changes.DataList.Add(CHANGE_NAME, priceBand.Name);

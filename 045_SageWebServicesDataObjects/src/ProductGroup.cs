@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using log4net;
 using Sage.Accounting.Stock;
 using Sage.ObjectStore;
+using Sage.Accounting.Integration.CRM;
 using Sage.Web.Services.Framework;
 
 namespace Sage.Web.Services.DataObjects
@@ -172,7 +173,7 @@ namespace Sage.Web.Services.DataObjects
                 {
 
                     var opLock = ConversionHelper.ByteArrayToString(proGroup.OpLock);
-                    addItem = new ERPData(opLock, ERPChangeTypeEnum.None);
+                    addItem = new ERPData(opLock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                     addItem.DataList.Add(CHANGE_ID, proGroup.PrimaryKey.Value);
                     addItem.DataList.Add(CHANGE_PRIMARYKEY, proGroup.ProductGroup);

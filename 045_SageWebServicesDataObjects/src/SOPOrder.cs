@@ -1,20 +1,12 @@
 using System;
 using System.Collections.Generic;
 using Sage.ObjectStore;
-using Sage.Data;
 using Ext = Sage.Web.Services.Framework;
 using Sage.Accounting.SOP;
-using Sage.Database;
-using Sage.Accounting.PersistentObjects;
 using Sage.Web.Services.Framework;
-using Sage.CommonUI;
 using Sage.Common;
 using Sage.Accounting.Stock;
-using Sage.Accounting.Commercials;
-using Sage.Accounting.Financials;
 using Sage.Common.Data;
-using Sage.Accounting.Exceptions.Financials;
-using Sage.Accounting.Exceptions.Commercials;
 using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.TaxModule;
 
@@ -131,7 +123,7 @@ namespace Sage.Web.Services.DataObjects
                     // The OpLock bytes become the change token for this order, so an unchanged
                     // order yields the same token on every sync.
                     string opLock = ConversionHelper.ByteArrayToString(order.OpLock);
-                    changeList = new ERPData(opLock, ERPChangeTypeEnum.Unknown);
+                    changeList = new ERPData(opLock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                     // Add all of the changes from the entity
                     AddChangesToChangeList(order, changeList, lastIdentity);
@@ -346,7 +338,7 @@ namespace Sage.Web.Services.DataObjects
                         {
                             Sage.Accounting.SOP.SOPOrderReturnLine line = orderObject.Lines[i];
                             ERPTransactionResult item = new ERPTransactionResult();
-                            item.Action = ERPTransactionActionEnum.Create;
+                            item.Action = ERPTransactionActionEnum.Created;
                             item.ForeignID = lineItems[i].ForeignID;                            
                             item.ERPID = line.PrimaryKey.Value.ToString();
                             item.Message = line.LineDescription;
@@ -369,7 +361,7 @@ namespace Sage.Web.Services.DataObjects
                 if (createResult != null)
                 {
                     //transaction has failed to happen, let's set the result object
-                    createResult.Status = ERPTransactionStatusEnum.Failed;
+                    createResult.Status = ERPTransactionStatusEnum.UnrecoverableError;
                     createResult.Message = ex.Message;
                     return createResult;
                 }

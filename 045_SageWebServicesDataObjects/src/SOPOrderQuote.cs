@@ -5,12 +5,9 @@ using System.Data.SqlClient;
 
 using Sage.Accounting.Common;
 using Sage.Accounting.OrderProcessing;
-using Sage.Accounting.PaymentProcessing;
-using Sage.Accounting.PaymentProcessing.Payment;
 using Sage.Accounting.SOP;
 using Sage.Accounting.TradeLedger;
 using Sage.Common;
-using Sage.Common.Syndication;
 using Sage.ObjectStore;
 
 using Sage.Web.Services.Framework;

@@ -1,12 +1,10 @@
 using System;
 using Sage.ObjectStore;
 using Sage.Accounting.Common;
-using Sage.Accounting.Outbound;
 using Sage.Accounting.SystemManager;
 using Sage.Accounting.SalesLedger;
 using Sage.Accounting.TradeLedger;
 using Sage.Accounting.PriceBook;
-using Sage.Accounting.Generic;
 using Sage.Accounting;
 using Sage.Accounting.SOP;
 using Sage.Accounting.OrderProcessing;
@@ -236,7 +234,7 @@ namespace Sage.Web.Services.DataObjects
 			}
 			try
 			{
-				ERPData data = new ERPData(token, ERPChangeTypeEnum.ALL_FIELDS);
+				ERPData data = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
 				// The cast exposes the generated key field of the persistent base type, which
 				// becomes the line's identity for the client.
 				data.DataList.Add(CHANGE_PRIMARYKEY, ((Sage.Accounting.PersistentSOPOrderReturnLine)line).SOPOrderReturnLine);
@@ -382,7 +380,7 @@ namespace Sage.Web.Services.DataObjects
 		{
 			// Only valid for standard lines; a null item or selling unit gives a
 			// NullReferenceException further down.
-			StockItem stockItem = line.SOPStandardItemLink.Item as StockItem;
+			Sage.Accounting.Stock.StockItem stockItem = line.SOPStandardItemLink.Item as Sage.Accounting.Stock.StockItem;
 			StockItemUnit sellingUnit = line.SOPStandardItemLink.SellingUnit as StockItemUnit;
 			Customer customer = line.SOPOrderReturn.Customer;
 			decimal lineQuantity = line.LineQuantity;

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using Sage.ObjectStore;
 
 using Sage.Accounting.OrderProcessing;
-using Sage.Accounting.PaymentProcessing;
 using Sage.Accounting.SOP;
 using Sage.Accounting.TradeLedger;
 
@@ -229,7 +228,7 @@ namespace Sage.Web.Services.DataObjects
 
                     // The oplock string goes with the data so a later write can detect that the
                     // quote has changed since it was read.
-                    myERPData = new ERPData(oplock, ERPChangeTypeEnum.Change);
+                    myERPData = new ERPData(oplock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                     // Add all relevant changes for the quote to the ERPData object
                     AddChangesToChangeList(ns, myERPData, lastIdentity);

@@ -1,24 +1,14 @@
 using System;
 using Sage.Web.Services.Framework;
 using Sage.Common.Data;
-using Sage.Factories;
 using Sage.ObjectStore;
 using Sage.Accounting.PriceBook;
-using Sage.Accounting.AccountingEntity;
-using Sage.Extensibility.AddIn;
-using Sage.Extensibility.Data;
 using System.Collections.Generic;
 using Sage.Accounting.SalesLedger;
-using Sage.Accounting.Financials;
-using Sage.Accounting.Exceptions.Financials;
-using Sage.Accounting.Exceptions.Commercials;
 using Sage.Accounting.Stock;
-using Sage.Accounting.Exceptions.Stock;
-using Sage.Utils;
 using Sage.Accounting.Integration.CRM;
-using Sage.Accounting.Financials.Tax;
 using Sage.Web.Services.DataObjects;
-using Microsoft.Practices.Unity;
+using Unity;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -273,7 +263,7 @@ namespace Sage.Web.Services.DataObjects
                 {
                     // Year 1 is DateTime.MinValue, meaning no inactive date is set. Any other date
                     // marks the item inactive.
-                    dataList = new ERPData(strChangeOpLock, ERPChangeTypeEnum.Changed);
+                    dataList = new ERPData(strChangeOpLock, ERPChangeTypeEnum.ChangeCreateUpdate);
                     //to stop sending Inactive product to Ewar360
                     if (stockItem.InactiveDate.Year != 1) { isActive = false; }
                     //to stop sending of products that don't allow sales orders
@@ -294,7 +284,7 @@ namespace Sage.Web.Services.DataObjects
                     // True only for the Serial traceable type, so batch-traced items report false.
                     dataList.DataList.Add(CHANGE_ISSERIALNUMBER, (stockItem.TraceableType == Sage.Accounting.Stock.TraceableTypeEnum.Serial));
                     dataList.DataList.Add(CHANGE_SINGLEBATCH, stockItem.SaleFromSingleBatch);
-                    ProductGroup pg = stockItem.ProductGroup;
+                    Sage.Accounting.Stock.ProductGroup pg = stockItem.ProductGroup;
                     dataList.DataList.Add(CHANGE_SELLQTYUSEMULTI, pg.SellQuantsUseMultUnits);
                     dataList.DataList.Add(CHANGE_SELLPRICEUSEMULTI, pg.SellPricesUseMultUnits);
                     base.ProcessAdditionalFields(stockItem, dataList, EntityName);

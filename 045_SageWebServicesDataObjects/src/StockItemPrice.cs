@@ -5,10 +5,7 @@ namespace Sage.Web.Services.DataObjects
     using Sage.ObjectStore;
     using Sage.Web.Services.Framework;
     using Sage.Accounting.Stock;
-    using Sage.Accounting.ReferenceData;
     using Sage.Accounting.Integration.CRM;
-    using Sage.Accounting.Assets;
-    using Sage.Common.Utilities;
     using Sage.Accounting.PriceBook;
     using System.Web.Services;
 
@@ -165,7 +162,7 @@ namespace Sage.Web.Services.DataObjects
                     identity = lastIdentity;
                 }
                 
-                data = new ERPData(identity, ERPChangeTypeEnum.Insert);
+                data = new ERPData(identity, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 // Without a stock item or a units collection, the UOMID field stays an empty
                 // string.
@@ -262,11 +259,11 @@ namespace Sage.Web.Services.DataObjects
             {
                 return;
             }
-            PriceBands priceBands = new PriceBands();
+            Sage.Accounting.PriceBook.PriceBands priceBands = new Sage.Accounting.PriceBook.PriceBands();
             priceBands.Find();
 
             StockItems stockItems = new StockItems();
-            foreach (ProductGroup productGroup in productGroups)
+            foreach (Sage.Accounting.Stock.ProductGroup productGroup in productGroups)
             {
                 long productGroupIndex = productGroup.ProductGroup;
                 // The filters are reset on every loop pass. Otherwise the product group filter
@@ -279,7 +276,7 @@ namespace Sage.Web.Services.DataObjects
                 // placeholder is sent only when its stock item has changed.
                 stockItems.Query.Filters.Add(new Filter("OpLock", Sage.Common.Data.FilterOperator.GreaterThan, ConversionHelper.StringToByteArray(lastIdentity)));
                 stockItems.Find();
-                foreach (StockItem sItem in stockItems)
+                foreach (Sage.Accounting.Stock.StockItem sItem in stockItems)
                 {
                     wantedWarningType = typeof(Sage.Accounting.Exceptions.CannotChangeStockItemPriceException);
                     // Allows this warning type for the item, so that reading the item's prices

@@ -151,7 +151,7 @@ namespace Sage.Web.Services.DataObjects
                 StockItemUnit stockItemUnit = entity as StockItemUnit;
 
                 string opLock = ConversionHelper.ByteArrayToString(stockItemUnit.OpLock);
-                ERPData data = new ERPData(opLock, ERPChangeTypeEnum.Unknown);
+                ERPData data = new ERPData(opLock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 // The default flag is always false; it is never read from the unit.
                 data.DataList.Add(CHANGE_DEFAULTVALUE, false);

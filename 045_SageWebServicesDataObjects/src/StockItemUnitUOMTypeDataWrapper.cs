@@ -1,6 +1,5 @@
 using System;
 using Sage.ObjectStore;
-using Sage.Accounting.Outbound;
 using Sage.Accounting.Stock;
 using Sage.Web.Services.Framework;
 
@@ -55,7 +54,7 @@ namespace Sage.Web.Services.DataObjects
 			Sage.Accounting.Stock.StockItemUnitUOMType uomType = null;
 			string opLock = string.Empty;
 			ERPData data = null;
-			StockItem stockItem = null;
+			Sage.Accounting.Stock.StockItem stockItem = null;
 
 			try
 			{
@@ -63,7 +62,7 @@ namespace Sage.Web.Services.DataObjects
 				// The entity's OpLock, as a string, becomes the change token so the client can
 				// spot later edits.
 				opLock = Sage.Web.Services.Framework.ConversionHelper.ByteArrayToString(uomType.OpLock);
-				data = new ERPData(opLock, ERPChangeTypeEnum.ALL_FIELDS);
+				data = new ERPData(opLock, ERPChangeTypeEnum.ChangeCreateUpdate);
 				stockItem = uomType.StockItem;
 
 				// Returns null, meaning no record, for any unit that is not a selling-quantity

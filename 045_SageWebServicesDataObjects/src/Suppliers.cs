@@ -118,7 +118,7 @@ namespace Sage.Web.Services.DataObjects
       }
     }
 
-    protected override TraderContacts GetTraderContacts(Trader trader)
+    protected override Sage.Accounting.TradeLedger.TraderContacts GetTraderContacts(Trader trader)
     {
       if (trader == null)
       {
@@ -128,7 +128,7 @@ namespace Sage.Web.Services.DataObjects
       {
         throw new ArgumentOutOfRangeException("trader", "Specified Trader must be of type Sage.Accounting.PurchaseLedger.Supplier.");
       }
-      TraderContacts returnValue = null;
+      Sage.Accounting.TradeLedger.TraderContacts returnValue = null;
       Supplier supplier;
       supplier = trader as Supplier;
       returnValue = supplier.Contacts;
@@ -152,11 +152,11 @@ namespace Sage.Web.Services.DataObjects
       SupplierBO retVal = null;
       // Add builds a new unsaved supplier; Update and Upsert load the one named by LocalID. Any
       // other change type returns null.
-      if (dataChange.ChangeType == ERPTransactionActionEnum.Add)
+      if (dataChange.ChangeType == ERPTransactionActionEnum.Created)
       {
         retVal = SupplierFactory.Factory.CreateNew();
       }
-      else if (dataChange.ChangeType == ERPTransactionActionEnum.Update || dataChange.ChangeType == ERPTransactionActionEnum.Upsert)
+      else if (dataChange.ChangeType == ERPTransactionActionEnum.Updated || dataChange.ChangeType == ERPTransactionActionEnum.Updated)
       {
         // LocalID must convert to a 64-bit key; a value that does not parse throws before any
         // fetch is attempted.
@@ -216,7 +216,7 @@ namespace Sage.Web.Services.DataObjects
 
         string serializedLock = Sage.Web.Services.Framework.ConversionHelper.ByteArrayToString(supplier.OpLock);
 
-        ERPData dataObject = new ERPData(serializedLock, ERPChangeTypeEnum.Current);
+        ERPData dataObject = new ERPData(serializedLock, ERPChangeTypeEnum.ChangeCreateUpdate);
         // This replaces the object built on the line above, so the change type passed there is not
         // what reaches the caller.
         dataObject = this.processEntity(supplier, serializedLock);

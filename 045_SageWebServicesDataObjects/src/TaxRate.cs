@@ -1,11 +1,8 @@
 using System;
 using Sage.ObjectStore;
-using Sage.Accounting.Exceptions.Commercials;
+using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.TaxModule;
-using Sage.Collections;
 using Sage.Common.DataAccess;
-using Sage.Common.Resources;
-using Sage.Database;
 using Sage.Web.Services.Framework;
 
 namespace Sage.Web.Services.DataObjects
@@ -178,7 +175,7 @@ namespace Sage.Web.Services.DataObjects
                 TaxCode taxCode = entity as TaxCode;
                 
                 string opLock = ConversionHelper.ByteArrayToString(taxCode.OpLock);
-                ERPData data = new ERPData(opLock, ERPChangeTypeEnum.Unknown);
+                ERPData data = new ERPData(opLock, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 // The primary key sent out is the code's SYSTaxRate value rather than the key of
                 // the tax code record, so two codes sharing one rate also share this key.

@@ -7,15 +7,13 @@ using Sage.Web.Services.Framework;
 // Sage specifics
 using Sage.Accounting.Common;
 using Sage.Accounting.SalesLedger;
-using Sage.Accounting.Exceptions.Commercials;
 using Sage.Accounting.PurchaseLedger;
 using Sage.ObjectStore;
 using Sage.Common.Data;
 using Sage.Accounting.SystemManager;
 using Sage.Accounting.TaxModule;
-using Sage.Accounting.PersistentObjects;
-using Sage.Accounting.Exceptions.Financials;
 using Sage.Accounting.TradeLedger;
+using FilterOperator = Sage.Common.Data.FilterOperator;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -105,7 +103,7 @@ namespace Sage.Web.Services.DataObjects
         /// </summary>
         /// <param name="trader"></param>
         /// <returns>TraderContacts</returns>
-        protected abstract TraderContacts GetTraderContacts(Trader trader);
+        protected abstract Sage.Accounting.TradeLedger.TraderContacts GetTraderContacts(Trader trader);
 
         protected abstract string GetTraderPrimaryKey(Trader trader);
 
@@ -214,7 +212,7 @@ namespace Sage.Web.Services.DataObjects
         /// <param name="oAddressChange"></param>
         /// <param name="defaultCountryCode"></param>
         /// <returns></returns>
-        private AddressData GetAddressData(DataChange oAddressChange, CountryCode defaultCountryCode)
+        private AddressData GetAddressData(DataChange oAddressChange, Sage.Accounting.SystemManager.CountryCode defaultCountryCode)
         {
             Logger.GetLogger().Debug("Entering method...");
 
@@ -242,7 +240,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 Logger.GetLogger().Info("Using segmented addresses");
 
-                CountryCode countryCode = null;
+                Sage.Accounting.SystemManager.CountryCode countryCode = null;
                 value = Utilities.GetNamedValue(Sage.Web.Services.DataObjects.Address.CHANGE_ADDRESSCOUNTRY, oAddressChange.ChangeList);
                 if (value == null)
                 {
@@ -289,7 +287,7 @@ namespace Sage.Web.Services.DataObjects
                 throw new ArgumentNullException("changes");
             }
 
-            TraderContacts contacts = GetTraderContacts(_entity);
+            Sage.Accounting.TradeLedger.TraderContacts contacts = GetTraderContacts(_entity);
             bool assignedContact = false;
             List<ERPTransactionResult> retResults = new List<ERPTransactionResult>();
 
@@ -315,7 +313,7 @@ namespace Sage.Web.Services.DataObjects
                     ERPTransactionResult[] subResults = null;
                     switch (person.ChangeType)
                     {
-                        case ERPTransactionActionEnum.Create:
+                        case ERPTransactionActionEnum.Created:
                             TraderContact contact = null;
                             if (_entity is Sage.Accounting.SalesLedger.Customer)
                             {
@@ -351,7 +349,7 @@ namespace Sage.Web.Services.DataObjects
                             results.Message = contactNameCreateMessage;
 
                             break;
-                        case ERPTransactionActionEnum.Update:
+                        case ERPTransactionActionEnum.Updated:
                             if (string.IsNullOrEmpty(person.LocalID))
                             {
                                 throw new ArgumentOutOfRangeException("LocalID");
@@ -370,7 +368,7 @@ namespace Sage.Web.Services.DataObjects
                                 }
                             }
                             break;
-                        case ERPTransactionActionEnum.Delete:
+                        case ERPTransactionActionEnum.Deleted:
                             if (string.IsNullOrEmpty(person.LocalID))
                             {
                                 throw new ArgumentOutOfRangeException("LocalID");
@@ -506,7 +504,7 @@ namespace Sage.Web.Services.DataObjects
                     areaCode = string.Empty;
                     number = string.Empty;
 
-                    if (phone.ChangeType != ERPTransactionActionEnum.Delete)
+                    if (phone.ChangeType != ERPTransactionActionEnum.Deleted)
                     {
                         value = Utilities.GetNamedValue(CHANGE_PHONE_COUNTRYCODE, phone.ChangeList);
                         countryCode = value != null ? value.ToString() : string.Empty;
@@ -595,11 +593,11 @@ namespace Sage.Web.Services.DataObjects
                         string emailaddress = string.Empty;
                         switch (email.ChangeType)
                         {
-                            case ERPTransactionActionEnum.Delete:
+                            case ERPTransactionActionEnum.Deleted:
                                 emailaddress = string.Empty;
                                 break;
-                            case ERPTransactionActionEnum.Create:
-                            case ERPTransactionActionEnum.Update:
+                            case ERPTransactionActionEnum.Created:
+                            case ERPTransactionActionEnum.Updated:
                                 try
                                 {
                                     // An email address must be present on create or update. A
@@ -733,7 +731,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 throw new ArgumentNullException("dataChange");
             }
-            if ((dataChange.ChangeType == ERPTransactionActionEnum.Update) || (dataChange.ChangeType == ERPTransactionActionEnum.Delete))
+            if ((dataChange.ChangeType == ERPTransactionActionEnum.Updated) || (dataChange.ChangeType == ERPTransactionActionEnum.Deleted))
             {
                 if (string.IsNullOrEmpty(dataChange.LocalID))
                 {
@@ -853,7 +851,7 @@ namespace Sage.Web.Services.DataObjects
 
                 if (retContacts != null)
                 {
-                    TraderContacts contacts = GetTraderContacts(_entity);
+                    Sage.Accounting.TradeLedger.TraderContacts contacts = GetTraderContacts(_entity);
                     foreach (ERPTransactionResult result in retContacts)
                     {
                         int ret;
@@ -960,7 +958,7 @@ namespace Sage.Web.Services.DataObjects
 
             try
             {
-                ERPChangeTypeEnum changeType = ERPChangeTypeEnum.CreateUpdate;
+                ERPChangeTypeEnum changeType = ERPChangeTypeEnum.ChangeCreateUpdate;
 
                 ERPData retCustomer = new ERPData(token, changeType);
                 retCustomer.DataList.Add(CHANGE_ACCOUNTNAME, entity.Name);
@@ -994,14 +992,14 @@ namespace Sage.Web.Services.DataObjects
                 {
                     pd = new List<ERPData>();
                 }
-                ERPData erpd = new ERPData(token, ERPChangeTypeEnum.CreateUpdate);
+                ERPData erpd = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
                 erpd.DataList.Add("type", "Business");
                 erpd.DataList.Add(CHANGE_PHONE_COUNTRYCODE, entity.MainTelephoneCountryCode);
                 erpd.DataList.Add(CHANGE_PHONE_AREACODE, entity.MainTelephoneAreaCode);
                 erpd.DataList.Add(CHANGE_PHONE_NUMBER, entity.MainTelephoneSubscriberNumber);
                 pd.Add(erpd);
 
-                erpd = new ERPData(token, ERPChangeTypeEnum.CreateUpdate);
+                erpd = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
                 erpd.DataList.Add("type", "Fax");
                 erpd.DataList.Add(CHANGE_PHONE_COUNTRYCODE, entity.MainFaxCountryCode);
                 erpd.DataList.Add(CHANGE_PHONE_AREACODE, entity.MainFaxAreaCode);
@@ -1051,7 +1049,7 @@ namespace Sage.Web.Services.DataObjects
             string oplock = Sage.Web.Services.Framework.ConversionHelper.ByteArrayToString(deletion.OpLock);
 
             //// add a new ERPdata object on the response set
-            ERPData response = new ERPData(oplock, ERPChangeTypeEnum.Delete);
+            ERPData response = new ERPData(oplock, ERPChangeTypeEnum.ChangeDelete);
             response.DataList.Add(ERPData.FOREIGN_ID, deletion.ForeignID);
             // The foreign ID is also given as the primary key in the delete record.
             response.DataList.Add(CHANGE_PRIMARYKEY, deletion.ForeignID);
@@ -1160,8 +1158,8 @@ namespace Sage.Web.Services.DataObjects
                 AddressData oAddressData = new AddressData();
                 switch (oAddressChange.ChangeType)
                 {
-                    case ERPTransactionActionEnum.Create:
-                    case ERPTransactionActionEnum.Update:
+                    case ERPTransactionActionEnum.Created:
+                    case ERPTransactionActionEnum.Updated:
                         oAddressData = GetAddressData(oAddressChange, trader.CountryCode);
                         // Process a Main Trader Address
                         if (oAddressChange.ChangeList.ContainsKey("PrimaryAddress") && Convert.ToBoolean(oAddressChange.ChangeList["PrimaryAddress"]))
@@ -1212,7 +1210,7 @@ namespace Sage.Web.Services.DataObjects
                                     oCustDeliveryAddresses.Query.Filters.Clear();
                                     oCustDeliveryAddresses.Query.Filters.Add(new Sage.ObjectStore.Filter("Description", addressDescription));
                                     oCustDeliveryAddresses.Query.Filters.Add(new Sage.ObjectStore.Filter("CustomerDbKey", trader.PrimaryKey));
-                                    oCustDeliveryAddresses.Query.Find();
+                                    oCustDeliveryAddresses.Find();
 
                                     if (oCustDeliveryAddresses.IsEmpty)
                                     {
@@ -1249,7 +1247,7 @@ namespace Sage.Web.Services.DataObjects
                                     ret.ERPID = string.IsNullOrEmpty(oAddressChange.LocalID) ? System.Guid.NewGuid().ToString() : oAddressChange.LocalID;
                                     ret.Message = strMessage;
                                     ret.Name = oAddressChange.Entity;
-                                    ret.Status = ERPTransactionStatusEnum.Warning;
+                                    ret.Status = ERPTransactionStatusEnum.RecoverableError;
                                 }
                                 else
                                 {
@@ -1298,10 +1296,10 @@ namespace Sage.Web.Services.DataObjects
                             ret.ERPID = !string.IsNullOrEmpty(oAddressChange.LocalID) ? oAddressChange.LocalID : System.Guid.NewGuid().ToString();
                             ret.Message = "Address not processed: Only the address marked as the Primary Address will be processed.";
                             ret.Name = oAddressChange.Entity;
-                            ret.Status = ERPTransactionStatusEnum.Warning; ////This is a warning so the user can see why the address as been ignored and save the e-mail change which is returned
+                            ret.Status = ERPTransactionStatusEnum.RecoverableError; ////This is a warning so the user can see why the address as been ignored and save the e-mail change which is returned
                         }
                         break;
-                    case ERPTransactionActionEnum.Delete:
+                    case ERPTransactionActionEnum.Deleted:
                         // The main address is cleared only when the local ID is its key. Either
                         // way, a success result carrying the main address key is returned.
                         if (trader.MainAddress.PrimaryKey.GetDbKey() == Convert.ToInt64(oAddressChange.ChangeList[CyraliaDataWrapper.CHANGES_LOCALID].ToString()))
@@ -1382,8 +1380,8 @@ namespace Sage.Web.Services.DataObjects
                     ERPTransactionResult result = null;
                     switch (phone.ChangeType)
                     {
-                        case ERPTransactionActionEnum.Create:
-                        case ERPTransactionActionEnum.Update:
+                        case ERPTransactionActionEnum.Created:
+                        case ERPTransactionActionEnum.Updated:
                             value = Utilities.GetNamedValue("type", phone.ChangeList);
                             if (value != null)
                             {
@@ -1421,7 +1419,7 @@ namespace Sage.Web.Services.DataObjects
                                 retResults.Add(result);
                             }
                             break;
-                        case ERPTransactionActionEnum.Delete:
+                        case ERPTransactionActionEnum.Deleted:
                             value = Utilities.GetNamedValue("type", phone.ChangeList);
                             if (value != null)
                             {
@@ -1498,7 +1496,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 // The short name is set only when the account is created, and it is cut to 8
                 // characters.
-                if (change.ChangeType == ERPTransactionActionEnum.Create)
+                if (change.ChangeType == ERPTransactionActionEnum.Created)
                 {
                     shortName = change.ChangeList[CHANGE_SHORTNAME].ToString();
                     if (shortName.Length > 8)
@@ -1513,7 +1511,7 @@ namespace Sage.Web.Services.DataObjects
             tradeLedger = GetTradeLedger();
 
             ////Only need to process if the interface is creating the reference, the user should not be able to change it on an update - U2 in Sage
-            if (change.ChangeType == ERPTransactionActionEnum.Create)
+            if (change.ChangeType == ERPTransactionActionEnum.Created)
             {
                 if (!tradeLedger.GenerateAccountReference)
                 {
@@ -1636,7 +1634,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 // The country value is read as a database key, not as a code.
                 DbKey ck = (DbKey)(Convert.ToInt64(change.ChangeList[CHANGE_COUNTRYCODE].ToString()));
-                CountryCode countryCode = CountryCodeFactory.Factory.Fetch(ck);
+                Sage.Accounting.SystemManager.CountryCode countryCode = CountryCodeFactory.Factory.Fetch(ck);
                 entity.CountryCode = countryCode;
             }
 
@@ -1757,7 +1755,7 @@ namespace Sage.Web.Services.DataObjects
                 results.ERPID = string.Empty;
                 results.Message = ex.Message;
                 results.Name = dataChange.Entity;
-                results.Status = ERPTransactionStatusEnum.Error;
+                results.Status = ERPTransactionStatusEnum.UnrecoverableError;
                 Logger.Debug("Sage.Web.Services.DataObjects.Traders.Create failed", ex);
             }
 
@@ -1797,7 +1795,7 @@ namespace Sage.Web.Services.DataObjects
                 results.ERPID = string.Empty;
                 results.Message = ex.Message;
                 results.Name = dataChange.Entity;
-                results.Status = ERPTransactionStatusEnum.Error;
+                results.Status = ERPTransactionStatusEnum.UnrecoverableError;
                 Logger.Error("Sage.Web.Services.DataObjects.Trader.Update() failed.", ex);
             }
 
@@ -1852,7 +1850,7 @@ namespace Sage.Web.Services.DataObjects
             {
                 // A failed delete is reported as a Warning result and is not thrown.
                 results.Message = ex.Message;
-                results.Status = ERPTransactionStatusEnum.Warning;
+                results.Status = ERPTransactionStatusEnum.RecoverableError;
                 Logger.Error("Sage.Web.Services.DataObjects.Trader.Delete failed. ", ex);
             }
 

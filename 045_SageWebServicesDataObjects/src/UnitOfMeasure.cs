@@ -1,12 +1,10 @@
 using System;
-using Sage.Accounting.Exceptions.Financials;
 using Sage.Common.Data;
 using Sage.ObjectStore;
 using Sage.Web.Services.Framework;
 using Sage.Accounting;
 using Sage.Accounting.Stock;
 using Sage.Accounting.Integration.CRM;
-using Sage.Accounting.Financials.Common;
 
 namespace Sage.Web.Services.DataObjects
 {
@@ -159,7 +157,7 @@ namespace Sage.Web.Services.DataObjects
                 String opLock = ConversionHelper.ByteArrayToString(uom.OpLock);
                 // Every unit is sent as a Create; the receiving side is left to treat repeats as
                 // updates.
-                ERPData data = new ERPData(opLock, ERPChangeTypeEnum.Create);
+                ERPData data = new ERPData(opLock, ERPChangeTypeEnum.ChangeCreateUpdate);
                 data.DataList.Add(UnitOfMeasure.CHANGE_PRIMARYKEY, uom.Unit);
                 data.DataList.Add(UnitOfMeasure.CHANGE_MULTIPLEOFBASEUNIT, uom.MultipleOfBaseUnit);
                 data.DataList.Add(UnitOfMeasure.CHANGE_NAME, uom.Name);
@@ -311,7 +309,7 @@ namespace Sage.Web.Services.DataObjects
                 // The display text comes from EnumUtilities.EnumToText, not from the enum member
                 // name.
                 String strEnumDescription = GetEnumDescription((int)enumValue);
-                ERPData enumData = new ERPData(strEnumValue, ERPChangeTypeEnum.Create);
+                ERPData enumData = new ERPData(strEnumValue, ERPChangeTypeEnum.ChangeCreateUpdate);
                 enumData.DataList.Add(PaymentTermsBasis.CHANGE_PRIMARYKEY, strEnumValue);
                 enumData.DataList.Add(PaymentTermsBasis.CHANGE_NAME, strEnumDescription);
                 dataToReturn.DataList.Add(enumData);

@@ -5,7 +5,6 @@ using Sage.Common.Data;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.TradeLedger;
-using Sage.Accounting.PriceSelect;
 using Sage.Accounting.Common;
 
 namespace Sage.Web.Services.DataObjects
@@ -137,7 +136,7 @@ namespace Sage.Web.Services.DataObjects
                 // side can ask for changes made after the last token it saw.
                 string token = ConversionHelper.ByteArrayToString(discount.OpLock);
 
-                ERPData erpData = new ERPData(token, ERPChangeTypeEnum.CreateOrUpdate);
+                ERPData erpData = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 // The discount's key is sent as the primary key, its Name as the code and its
                 // Description as the name, so the CRM code field holds the short name.

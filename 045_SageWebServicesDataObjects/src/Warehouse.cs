@@ -163,7 +163,7 @@ namespace Sage.Web.Services.DataObjects
                 string opLock = ConversionHelper.ByteArrayToString(warehouse.OpLock);
                 ERPData foundData = new ERPData(
                     opLock,
-                    ERPChangeTypeEnum.UPDATE);
+                    ERPChangeTypeEnum.ChangeCreateUpdate);
 
                 string warehousetype = EnumHelper.EnumToText(warehouse.WarehouseType);
                 

@@ -33,6 +33,8 @@ namespace Sage.Common.Data
         public DbKey(long value) { _value = value; }
         public long Value { get { return _value; } }
         public static implicit operator long(DbKey key) { return key._value; }
+        public static implicit operator DbKey(long value) { return new DbKey(value); }
+        public static implicit operator DbKey(string value) { return new DbKey(long.Parse(value)); }
         public override string ToString() { return _value.ToString(); }
         public override bool Equals(object obj) { return obj is DbKey && ((DbKey)obj)._value == _value; }
         public override int GetHashCode() { return _value.GetHashCode(); }

@@ -31,3 +31,17 @@ namespace Sage.Common.Expressions
         public BinaryExpressionOperator Operator { get; set; }
     }
 }
+
+namespace Sage.Common.Expressions
+{
+    public enum AggregateFunction { Max, Min, Sum, Count }
+
+    /// <summary>A part of an expression that aggregates another part over the grouped rows.</summary>
+    [AttributeUsage(AttributeTargets.Property, AllowMultiple = true)]
+    public class AggregateExpressionAttribute : Attribute
+    {
+        public string ID { get; set; }
+        public string ParameterID { get; set; }
+        public AggregateFunction AggregateFunction { get; set; }
+    }
+}

@@ -67,6 +67,13 @@ namespace Sage.ObjectStore
         public override string ToString() { return GetString(); }
     }
 
+    /// <summary>A counter field; AbsoluteValue sets its stored value outright.</summary>
+    public class DeltaField : Field
+    {
+        public DeltaField(string name) : base(name) { }
+        public object AbsoluteValue { get { return ValueRaw; } set { ValueRaw = value; } }
+    }
+
     /// <summary>The fields of a persistent object by name.</summary>
     public class Fields : IEnumerable<Field>
     {
@@ -87,7 +94,7 @@ namespace Sage.ObjectStore
 
         public bool ContainsKey(string name) { return _fields.ContainsKey(name); }
         public int Count { get { return _fields.Count; } }
-        internal void Add(Field field) { _fields[field.Name] = field; }
+        public void Add(Field field) { _fields[field.Name] = field; }
         public IEnumerator<Field> GetEnumerator() { return _fields.Values.GetEnumerator(); }
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
@@ -111,6 +118,16 @@ namespace Sage.ObjectStore
         }
 
         public Fields Fields { get { return _fields; } }
+
+        /// <summary>The key field: the column named after the table with "ID".</summary>
+        public virtual Field PrimaryKey
+        {
+            get
+            {
+                string key = Mapping.For(GetType()).TableName + "ID";
+                return _fields.ContainsKey(key) ? _fields[key] : null;
+            }
+        }
     }
 
     /// <summary>A join of the owner's query: table1.column1 = table2.column2.</summary>
@@ -202,7 +219,10 @@ namespace Sage.ObjectStore
         public List<Filter> Filters { get { return _filters; } }
         public List<Sort> Sorts { get { return _sorts; } }
         public int Max { get; set; }
+        public AllowPagingType AllowPaging { get; set; }
     }
+
+    public enum AllowPagingType { None, Forwards }
 
     /// <summary>A collection of persistent objects filled by Find from its query.</summary>
     public class PersistentObjectCollection : IEnumerable
@@ -210,6 +230,9 @@ namespace Sage.ObjectStore
         private readonly Query _query = new Query();
         private readonly Joins _joins = new Joins();
         private readonly List<PersistentObject> _items = new List<PersistentObject>();
+
+        /// <summary>The objects the last Find returned; a business-object collection fills them from its own table.</summary>
+        protected List<PersistentObject> Items { get { return _items; } }
 
         public Query Query { get { return _query; } }
 
@@ -233,7 +256,7 @@ namespace Sage.ObjectStore
         public IEnumerator GetEnumerator() { return _items.GetEnumerator(); }
 
         /// <summary>Runs the query and replaces the items with the rows it returns.</summary>
-        public void Find()
+        public virtual void Find()
         {
             PersistentObject owner = Owner;
             if (owner == null)
@@ -313,5 +336,15 @@ namespace Sage.ObjectStore.Builder
         public bool IsTransient { get; set; }
         public bool IsExpression { get; set; }
         public int Precision { get; set; }
+    }
+}
+
+namespace Sage.ObjectStore
+{
+    /// <summary>Groups writes; each write of this stand-in is stored at once, so Commit has nothing left to do.</summary>
+    public class PersistentObjectTransaction : IDisposable
+    {
+        public void Commit() { }
+        public void Dispose() { }
     }
 }
