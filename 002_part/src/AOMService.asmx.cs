@@ -3,10 +3,8 @@ using System.Web;
 using System.Web.Services;
 using Sage.MMSAdmin.DBLayer;
 using System.Web.Services.Protocols;
-using Sage.MMSAdmin.DBSchema.WebDApps;
 using Sage.MMSAdmin.DBSchema.Others;
 using Sage.MMSAdmin.DBLayer.AOM;
-using Sage.MMSAdmin.AddOns.AOM;
 
 
 [WebService(Namespace = "http://vendor.example/Suite/AOM")]

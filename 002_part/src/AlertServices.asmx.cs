@@ -3,16 +3,12 @@ using System.Web.Services;
 using System.Collections.Generic;
 using Sage.MMSAdmin.Util;
 using Sage.MMSAdmin.AdminAPI;
-using Sage.MMSAdmin.DBSchema.Monitor;
-using Sage.MMSAdmin.DBSchema.Subscribers;
 using Sage.MMSAdmin.DBSchema.Others;
 using Sage.MMSAdmin.DBLayer;
 using Sage.MMSAdmin.ManifestSchema;
 using Sage.MMSAdmin.ManifestSchema.Common;
 using System.Web.Services.Protocols;
-using Sage.MMSAdmin.ManifestSchema.Modules;
 using Sage.MMSAdmin.Extensibility;
-using Sage.MMSAdmin.Util.Logging;
 
 /// <summary>
 /// This contract shares its namespace with the SAA service, so method names must not clash between

@@ -9,7 +9,6 @@ using Sage.MMSAdmin.DBLayer;
 using Sage.MMSAdmin.Util;
 using Sage.MMSAdmin.Extensibility;
 using Sage.MMSAdmin.DBSchema.Others;
-using Sage.MMSAdmin.Crypto;
 
 [WebService(Namespace = "http://vendor.example/Accounts200/SAA")]
 [WebServiceBinding(ConformsTo = WsiProfiles.BasicProfile1_1)]

@@ -2,16 +2,12 @@ using System.Web;
 using System.Web.Services;
 using Sage.MMSAdmin.Util;
 using Sage.MMSAdmin.AdminAPI;
-using Sage.MMSAdmin.DBSchema.Monitor;
-using Sage.MMSAdmin.DBSchema.Subscribers;
 using Sage.MMSAdmin.DBSchema.Others;
 using Sage.MMSAdmin.DBLayer;
 using Sage.MMSAdmin.ManifestSchema;
 using Sage.MMSAdmin.ManifestSchema.Common;
 using System.Web.Services.Protocols;
-using Sage.MMSAdmin.ManifestSchema.Modules;
 using Sage.MMSAdmin.Extensibility;
-using Sage.MMSAdmin.DBSchema.ReportTools;
 
 public class ClientInformation : SoapHeader
 {

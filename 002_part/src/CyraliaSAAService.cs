@@ -20,7 +20,6 @@ using Sage.MMSAdmin.AddOnPackager;
 using Sage.MMSAdmin.AdminAPI;
 using Sage.MMSAdmin.Extensibility;
 using Sage.MMSAdmin.DBSchema.Users;
-using Sage.MMSAdmin.DBLayer.Lookups;
 
 
 /// <summary>
@@ -733,8 +732,9 @@ public class CyraliaSAAService : ICyraliaSAAService, ICyraliaAOMService
     }
 
     /// <summary>
-    /// Returns the request path up to and including its last '/'. For example,
-    /// "/Site/Services/CyraliaSAAService.asmx" gives "/Site/Services/". A path with no '/' gives an
+    /// Returns the request path up to and including its last '/', without the leading '/' (the site
+    /// root it is appended to ends with one). For example,
+    /// "/Site/Services/CyraliaSAAService.asmx" gives "Site/Services/". A path with no '/' gives an
     /// empty string, because LastIndexOf returns -1 and Substring(0, 0) is empty.
     /// </summary>
     private string GetCurrentBaseURL()
@@ -743,7 +743,7 @@ public class CyraliaSAAService : ICyraliaSAAService, ICyraliaAOMService
         // Appending a null server variable adds nothing, so the builder never holds null.
         linkUrl.Append(HttpContext.Current.Request.ServerVariables["URL"]);
         string linkString = linkUrl.ToString();
-        linkString = linkString.Substring(0, linkString.LastIndexOf('/') + 1);
+        linkString = linkString.Substring(0, linkString.LastIndexOf('/') + 1).TrimStart('/');
         return linkString;
     }
 

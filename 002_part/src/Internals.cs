@@ -101,13 +101,11 @@ internal static class Internals {
         _savedDbName = System.Configuration.ConfigurationManager.AppSettings["ConfigurationDatabaseName"];
         _savedDbServer = System.Configuration.ConfigurationManager.AppSettings["ConfigurationSQLServerName"];
 
-        System.Configuration.ConfigurationManager.AppSettings["ConfigurationDatabaseName"] = newDBName;
-        System.Configuration.ConfigurationManager.AppSettings["ConfigurationSQLServerName"] = newDBServer;
+        ConfigDBParamsSavePriv(newDBServer, newDBName);
     }
 
     private static void PopDBConnectionInfo() {
-        System.Configuration.ConfigurationManager.AppSettings["ConfigurationDatabaseName"] = _savedDbName;
-        System.Configuration.ConfigurationManager.AppSettings["ConfigurationSQLServerName"] = _savedDbServer;
+        ConfigDBParamsSavePriv(_savedDbServer, _savedDbName);
     }
 
     public static void CompanyDBCreateThread(object args) {

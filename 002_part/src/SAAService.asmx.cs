@@ -3,19 +3,13 @@ using System.Web.Security;
 using System.Web.Services;
 using System.Web.Services.Protocols;
 using Sage.MMSAdmin.Util;
-using Sage.MMSAdmin.DBSchema.SAA;
 using Sage.MMSAdmin.AdminAPI;
 using Sage.MMSAdmin.DBLayer;
 using System.Collections.Generic;
-using Sage.MMSAdmin.DBSchema.Monitor;
-using Sage.MMSAdmin.DBSchema.Subscribers;
 using Sage.MMSAdmin.DBSchema.Others;
-using Sage.MMSAdmin.ManifestSchema.Modules;
 using Sage.MMSAdmin.Extensibility;
 using Sage.MMSAdmin.ManifestSchema;
 using Sage.MMSAdmin.ManifestSchema.Common;
-using Sage.MMSAdmin.DBSchema.ReportTools;
-using Sage.MMSAdmin.Util.Encryption;
 using Sage.MMSAdmin;
 
 

@@ -6,10 +6,7 @@ using System.Web.Services;
 using System.Web.Services.Protocols;
 using System.Security.Principal;
 using System.ServiceProcess;
-using Sage.MMSAdmin.AdminProducts;
 
-using Sage.MMSAdmin.AddOnPackager.Extractor;
-using Sage.MMSAdmin.AddOnPackager.Analysis;
 using Sage.MMSAdmin.ManifestSchema;
 using Sage.MMSAdmin.AdminAPI;
 using Sage.MMSAdmin.DBSchema;
@@ -21,8 +18,6 @@ using System.Security.Cryptography.X509Certificates;
 using System.Security.Cryptography;
 using Sage.MMSAdmin.DBLayer;
 using Sage.MMSAdmin.DBEngine.SQL;
-using Sage.ISA.Notify.Load;
-using Sage.ISA.Notify.IO;
 using Sage.MMSAdmin.DBEngine;
 using Sage.MMSAdmin.AddOns;
 
@@ -620,7 +615,7 @@ public partial class Service : System.Web.Services.WebService
             DBConnectionData data = new DBConnectionData(server, database, "MMSAdmin", password);
 
             IDatabaseMaintenance dbm = Internals.NewSAADatabaseMaintenance(ServerConfigHelper.CyraliaSite);
-            LoadStatus ls = dbm.TestDatabase(data);
+            string ls = dbm.TestDatabase(data);
 
             return ProductVersion.CreateProductVersionStringLine100Compatible(ls);
         }
@@ -644,7 +639,7 @@ public partial class Service : System.Web.Services.WebService
             string password = SvnTools.GetPassword("MMSAdmin");
             DBConnectionData data = new DBConnectionData(server, database, "MMSAdmin", password);
             IDatabaseMaintenance dbm = Internals.NewSAADatabaseMaintenance(ServerConfigHelper.CyraliaSite);
-            LoadStatus status = dbm.GetDBVersion(data);
+            string status = dbm.GetDBVersion(data);
 
             return ProductVersion.CreateProductVersionStringLine100Compatible( status );
         }

@@ -7,7 +7,6 @@ using Sage.MMSAdmin.AdminAPI;
 using Sage.MMSAdmin.AddOns;
 using Sage.MMSAdmin.DBLayer;
 using Sage.MMSAdmin.DBSchema.InformationManagement;
-using Sage.MMSAdmin.DBSchema.InformationManagement.ModelListTableAdapters;
 using Sage.MMSAdmin.DBSchema.Others;
 using Sage.MMSAdmin.Packager;
 using Sage.MMSAdmin.Util;

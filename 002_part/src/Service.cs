@@ -19,17 +19,6 @@ public partial class Service : System.Web.Services.WebService
 {
     public LogonInfo LogonInfoHeader;
     private Sage.MMSAdmin.AdminAPI.ResultInfo _ResultInfoHeader;
-    public Sage.MMSAdmin.AdminAPI.ResultInfo ResultInfoHeader
-    {
-        get
-        {
-            return _ResultInfoHeader;
-        }
-        set
-        {
-            _ResultInfoHeader = value;
-        }
-    }
 
     #region Users
 

@@ -1,4 +1,5 @@
 using System;
+using Sage.Web.Services.CardProcessing.Common;
 
 namespace Sage.MMSAdmin.OnlinePayment.Protx
 {

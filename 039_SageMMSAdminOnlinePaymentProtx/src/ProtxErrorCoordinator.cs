@@ -1,4 +1,5 @@
 using System;
+using Sage.Web.Services.CardProcessing.Common;
 using System.Collections.Generic;
 using System.Linq;
 

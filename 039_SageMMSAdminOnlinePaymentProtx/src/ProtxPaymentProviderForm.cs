@@ -7,6 +7,7 @@ namespace Sage.MMSAdmin.OnlinePayment.Protx
     using Sage.MMSAdmin.Extensibility;
     using Sage.MMSAdmin.Util;
     using System.Diagnostics;
+    using Sage.Web.Services.CardProcessing.Common;
 
     public class ProtxPaymentProviderForm : BasePropertyForm
     {

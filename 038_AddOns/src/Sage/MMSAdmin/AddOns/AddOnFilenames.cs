@@ -3,6 +3,7 @@ using System.Diagnostics;
 using System.IO;
 
 using Sage.MMSAdmin.ManifestSchema;
+using File = Sage.MMSAdmin.ManifestSchema.File;
 
 namespace Sage.MMSAdmin.AddOns
 {
