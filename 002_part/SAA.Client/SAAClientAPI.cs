@@ -31,9 +31,12 @@ namespace CalbeLor.SAA.Client
 
     public static class SAAClientAPI
     {
+        // Read once: under Mono a later read in a second AppDomain can come back empty once System.Web is loaded.
+        static readonly string ServiceUrl = ConfigurationManager.AppSettings["CyraliaSAAServiceUrl"];
+
         static WebService.SAAService Service()
         {
-            string url = ConfigurationManager.AppSettings["CyraliaSAAServiceUrl"];
+            string url = ServiceUrl;
             if (string.IsNullOrEmpty(url))
                 throw new InvalidOperationException("The site-access service address is not configured (appSetting CyraliaSAAServiceUrl).");
             return new WebService.SAAService { Url = url };

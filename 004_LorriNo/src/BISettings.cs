@@ -7,9 +7,6 @@ using System.Diagnostics;
 using System.Collections.Generic;
 using System.Text;
 using CalbeLor.SAA.Client;
-using Sage.Accounting.Financials;
-using Sage.Accounting.Financials.Business.Classes;
-using Sage.Accounting.Financials.Data.Types;
 
 namespace LorriNo
 {
@@ -1126,8 +1123,8 @@ namespace LorriNo
         #endregion
 
         #region Private Attributes
-        public static readonly string OldSettingsFile = Sage.Accounting.Application.RootPath + @"\Databases\settings.xml";
-        public static readonly string NewSettingsFile = Sage.Accounting.Application.RootPath + @"\Databases\BISettings.xml";
+        public static readonly string OldSettingsFile = Path.Combine(Sage.Accounting.Application.RootPath, "Databases", "settings.xml");
+        public static readonly string NewSettingsFile = Path.Combine(Sage.Accounting.Application.RootPath, "Databases", "BISettings.xml");
 
         private string sCyraliaConnectionString = "";
         private string sCyraliaDBName = "";

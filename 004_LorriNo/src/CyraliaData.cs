@@ -29,8 +29,10 @@ namespace LorriNo
 
 
         private string sConnectionString = "";
-        private System.Data.OleDb.OleDbConnection oConnection = new OleDbConnection();
-        private System.Data.OleDb.OleDbCommand oCommand = new OleDbCommand();
+        // Made in Connect: where OLE DB is missing (Mono) making them throws, and that counts as a
+        // failed connection.
+        private System.Data.OleDb.OleDbConnection oConnection;
+        private System.Data.OleDb.OleDbCommand oCommand;
 
         public CyraliaData(string ConnectionString)
         {
@@ -88,6 +90,8 @@ namespace LorriNo
             bool result = true;
             try
             {
+                oConnection = new OleDbConnection();
+                oCommand = new OleDbCommand();
                 oConnection.ConnectionString = sConnectionString;
                 oConnection.Open();
             }

@@ -11,11 +11,8 @@ namespace CalbeLor.BILauncher
     using System.Windows.Forms;
 
     using Sage.Accounting;
-    using Sage.Accounting.DBObjects;
     using Sage.Accounting.SystemManager;
     using Sage.Common.UI;
-    using Sage.Common.CustomAttributes;
-    using Sage.Common.Localisation;
     using LorriNo;
 
     using Microsoft.AnalysisServices;
@@ -220,7 +217,7 @@ namespace CalbeLor.BILauncher
             // For example, "Sales" gives RootPath\Reports\Business Intelligence\Sales.xls. Whether
             // the file exists is checked only after the connection files are written and the cube
             // is queried.
-            string strFilePath = Sage.Accounting.Application.RootPath + "\\Reports\\Business Intelligence\\" + strName + ".xls";
+            string strFilePath = Path.Combine(Sage.Accounting.Application.RootPath, "Reports", "Business Intelligence", strName + ".xls");
                                  
             //Check the prerequisites and whether the Excel report is already opened.
             if (PrerequisiteCheck(strFilePath) == false)

@@ -57,11 +57,10 @@ namespace ScheduledUpdateCubes
             // log file; an unmatched number or name, or no arguments, leaves the name empty.
             System.Diagnostics.Trace.Assert(sCompanyName != "", "Could not locate the company name.");
 
-            // The file time makes each run's log name unique, and the leading backslash joins it
-            // onto the documents folder path.
-            string sLogFile = string.Format(@"\{0}_{1}_Log.txt", sCompanyName,
+            // The file time makes each run's log name unique; it is put in the documents folder.
+            string sLogFile = string.Format(@"{0}_{1}_Log.txt", sCompanyName,
                                                     DateTime.Now.ToFileTime().ToString());
-            string sLogFilePath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) + sLogFile;
+            string sLogFilePath = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal), sLogFile);
                                     
             StreamWriter sw = new StreamWriter(sLogFilePath);
             // Flushes each entry immediately because the writer is never closed before the process

@@ -7,6 +7,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Data.Common;
 using System.Linq;
+using System.Xml;
 using OlapStandIn;
 
 namespace Microsoft.AnalysisServices
@@ -86,14 +87,29 @@ namespace Microsoft.AnalysisServices
         }
 
         /// <summary>
-        /// Runs an XMLA script. The stand-in runs none: the result carries an error, as AMO
-        /// reports a failed command.
+        /// Runs an XMLA script. The stand-in runs one kind: a Create command whose object is a
+        /// database, which adds an empty database of that name. Any other command, or a database
+        /// that exists already, gives a result carrying an error, as AMO reports a failed command.
         /// </summary>
         public XmlaResultCollection Execute(string command)
         {
             Check();
             XmlaResult r = new XmlaResult();
-            r.Messages.Add(new XmlaError("XMLA scripts are not run by the stand-in OLAP server; process databases and cubes instead."));
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(command);
+            XmlNamespaceManager ns = new XmlNamespaceManager(doc.NameTable);
+            ns.AddNamespace("ddl", "http://schemas.microsoft.com/analysisservices/2003/engine");
+            XmlNode name = doc.SelectSingleNode("/ddl:Create/ddl:ObjectDefinition/ddl:Database/ddl:Name", ns);
+            if (name == null)
+                r.Messages.Add(new XmlaError("Only a Create command for a database is run by the stand-in OLAP server; process databases and cubes instead."));
+            else if (olap.FindCatalog(name.InnerText) != null)
+                r.Messages.Add(new XmlaError("The database '" + name.InnerText + "' already exists."));
+            else
+            {
+                XmlNode description = name.ParentNode.SelectSingleNode("ddl:Description", ns);
+                olap.Catalogs.Add(new OlapCatalog { Name = name.InnerText, Description = description == null ? null : description.InnerText });
+                Refresh();
+            }
             XmlaResultCollection results = new XmlaResultCollection();
             results.Add(r);
             return results;

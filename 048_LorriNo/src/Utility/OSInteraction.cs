@@ -9,8 +9,8 @@ namespace LorriNo.Utility {
     public static class OSInteraction {
         
         /// <summary>
-        /// Every path is resolved once here. If SYSTEMROOT is unset, Path.Combine throws and the
-        /// class fails to initialize on first use.
+        /// Every path is resolved once here. Without SYSTEMROOT (not Windows) the Windows folder,
+        /// empty there, stands in, so the class still initializes.
         /// </summary>
         static OSInteraction() {
             OperatingSystem os = Environment.OSVersion;
@@ -32,7 +32,7 @@ namespace LorriNo.Utility {
                 Group = OperatingSystemGroup.Other;
             }
 
-            string sysroot = Environment.GetEnvironmentVariable("SYSTEMROOT");
+            string sysroot = Environment.GetEnvironmentVariable("SYSTEMROOT") ?? Environment.GetFolderPath(Environment.SpecialFolder.Windows);
 
             TasksFolderPath = Path.Combine(sysroot, "Tasks");
             SchedulerPath = Path.Combine(sysroot, @"System32\taskschd.msc");
@@ -77,7 +77,7 @@ namespace LorriNo.Utility {
                 Process.Start(path);
             }
             catch (Exception e) {
-                String.Format("Could not launch task scheduler:{0}{1}", Environment.NewLine, e);
+                MessageBox.Show(String.Format("Could not launch task scheduler:{0}{1}", Environment.NewLine, e));
             }
         }
 

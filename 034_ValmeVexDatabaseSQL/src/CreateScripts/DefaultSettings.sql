@@ -1,0 +1,2 @@
+-- Default settings of a new warehouse: none beyond the version row that DBSetup writes after
+-- this script.

@@ -1,0 +1,1 @@
+-- Changes made to the warehouse since the last numbered update script: none.
