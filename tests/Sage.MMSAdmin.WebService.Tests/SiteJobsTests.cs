@@ -176,10 +176,7 @@ namespace Sage.MMSAdmin.WebService.Tests
             string plugins = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "bin", "Plugins");
             Directory.CreateDirectory(plugins);
             System.IO.File.Copy(typeof(Sage.MMSAdmin.OnlinePayment.Protx.ProtxPaymentProviderPlugin).Assembly.Location, Path.Combine(plugins, "Sage.MMSAdmin.OnlinePayment.Protx.dll"), true);
-            // The plugin's own settings; the test domain has already loaded the plugin from its own folder.
-            foreach (string folder in new[] { plugins, AppDomain.CurrentDomain.BaseDirectory })
-                System.IO.File.WriteAllText(Path.Combine(folder, "Sage.MMSAdmin.OnlinePayment.Protx.dll.config"),
-                    "<configuration><appSettings><add key=\"ProtxTestGatewayURL\" value=\"http://127.0.0.1:9/gateway\" /></appSettings></configuration>");
+            // The plugin's own settings (Sage.MMSAdmin.OnlinePayment.Protx.dll.config) ship beside it and in bin/Plugins.
             Assert.Contains("Protx", admin.PaymentsGetTypes());
             Assert.Equal("http://127.0.0.1:9/gateway", provider.GetPaymentURLByTransactionType(companyId, "REFUND").ServiceURL);
             Assert.Equal(8, provider.GetPaymentProviderURLs(companyId).VendorURLs.Length);
