@@ -491,10 +491,10 @@ namespace IAStore
 			
 			colName.Text = TerminologyManager._MSG_(TerminologyManager.TextType.General, "Name");
 
-			pumFileDelete.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Menu, "&Delete");
-			pumFileRename.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Menu, "&Rename");
-			pumFolderDelete.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Menu, "&Delete");
-			pumFolderRename.Text = TerminologyManager._MSG_(TerminologyManager.TextType.Menu, "&Rename");
+			pumFileDelete.Text = TerminologyManager._MSG_(TerminologyManager.TextType.MENU, "&Delete");
+			pumFileRename.Text = TerminologyManager._MSG_(TerminologyManager.TextType.MENU, "&Rename");
+			pumFolderDelete.Text = TerminologyManager._MSG_(TerminologyManager.TextType.MENU, "&Delete");
+			pumFolderRename.Text = TerminologyManager._MSG_(TerminologyManager.TextType.MENU, "&Rename");
 
 			lblTargetSubDir.Text = TerminologyManager._MSG_(TerminologyManager.TextType.General, "Target Directory");
 			
