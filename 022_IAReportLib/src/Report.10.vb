@@ -270,7 +270,7 @@ Partial Public NotInheritable Class Report
                     MyMemberSet.AsOperations.AddMember(newMember)
                     ' The slicer selection is replaced by a set holding only the new member. It is
                     ' keyed by the hierarchy name of the member currently in the cell.
-                    thisSub.Command_Renamed.Axes(IAEngineEnum.IAAxisConstants.eSlicerAxis).DimSelections(sliceMember.Hierarchy.Name).MemberSet = MyMemberSet
+                    thisSub.Command_Renamed.Axes(IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections(sliceMember.Hierarchy.Name).MemberSet = MyMemberSet
                     iareporter.DoChangeSlice(thisSub)
                     SliceMemberChange = True
                 Else

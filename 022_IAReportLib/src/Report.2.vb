@@ -350,7 +350,7 @@ Partial Public NotInheritable Class Report
             Dim args(5) As Object
             args(0) = E
             args(1) = Me
-            args(2) = IAEngine.IAEngineEnum.IAExceptionCodes.iaExceptionThrown
+            args(2) = IAEngine.IAEngineEnum.IAExceptionCodes.IA_TXT_EX_REPORTER
             args(3) = "Report.vb"
             args(4) = "OnConnection"
             args(5) = True
@@ -391,7 +391,7 @@ Partial Public NotInheritable Class Report
             Thread.CurrentThread.CurrentCulture = iareporter.OldCulture
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(iareporter.TheApplication)
+        If System.Runtime.InteropServices.Marshal.IsComObject(iareporter.TheApplication) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(iareporter.TheApplication)
         iareporter.TheApplication = Nothing
 
         ' Collecting and then waiting for finalizers releases the remaining COM wrappers, so

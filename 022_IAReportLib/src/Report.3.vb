@@ -241,7 +241,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     ' Main toolbar click handlers
-    Private Sub tbbNew_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbNew_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbNew.Click
         ' While iareporter reports an edit in progress, the click is refused with a message. The
         ' other navigation handlers below use the same guard.
         If iareporter.InEditMode Then
@@ -253,7 +253,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'Navigate Down
-    Private Sub tbbDown_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbDown_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbDown.Click
         Dim member As IAUserSession.IAMember
         Dim memberSet As IAUserSession.IAMemberSet
         Dim r As clsSubReport
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class Report
                 'Adds the child to a set
                 memberSet.Add(member)
                 'Changes the selection
-                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.XL_COMMAND_AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                 iareporter.DoChangeSlice(r)
             Else
                 MessageBox.Show(My.Resources.ReportResources.SliceNavigationNoChild, My.Resources.ReportResources.SliceMemberNavigation, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -290,7 +290,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'Navigate in next position on this level
-    Private Sub tbbNext_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbNext_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbNext.Click
         Dim member As IAUserSession.IAMember
         Dim newMember As IAUserSession.IAMember
         Dim memberSet As IAUserSession.IAMemberSet
@@ -319,7 +319,7 @@ Partial Public NotInheritable Class Report
                     ' DoChangeSlice applies it.
                     iareporter.CallBeforeSliceChange(r)
                     'Changes the selection
-                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.XL_COMMAND_AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                     iareporter.DoChangeSlice(r)
                     ' Sibling moves refresh the paging buttons after DoChangeSlice.
                     iareporter.SetupPagingButtons()
@@ -333,7 +333,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'Navigate in previous position on this level
-    Private Sub tbbPrevious_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbPrevious_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbPrevious.Click
         Dim member As IAUserSession.IAMember
         Dim newMember As IAUserSession.IAMember
         Dim memberSet As IAUserSession.IAMemberSet
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class Report
                     memberSet = r.session.CreateMemberSet()
                     memberSet.Add(newMember)
                     iareporter.CallBeforeSliceChange(r)
-                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.XL_COMMAND_AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                     iareporter.DoChangeSlice(r)
                     iareporter.SetupPagingButtons()
                 End If
@@ -368,7 +368,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'Navigate Up
-    Private Sub tbbUp_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbUp_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbUp.Click
         Dim member As IAUserSession.IAMember
         Dim memberSet As IAUserSession.IAMemberSet
         Dim r As clsSubReport
@@ -390,7 +390,7 @@ Partial Public NotInheritable Class Report
                 member = member.ParentMember
                 memberSet = r.session.CreateMemberSet()
                 memberSet.Add(member)
-                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.XL_COMMAND_AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                 iareporter.DoChangeSlice(r)
             Else
                 MessageBox.Show(My.Resources.ReportResources.SliceNavigationNoParent, My.Resources.ReportResources.SliceMemberNavigation, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -401,7 +401,7 @@ Partial Public NotInheritable Class Report
 #Region "SubSet Navigation commands"
 
     'First Page Click
-    Private Sub tbbFirstSubSet_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbFirstSubSet_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbFirstSubSet.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.TT5_MESSAGE, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.TT4_ERROR, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation) 'CAI00000101
             Exit Sub
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'Next Page Click
-    Private Sub tbbNextSubSet_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbNextSubSet_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbNextSubSet.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.TT5_MESSAGE, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.TT4_ERROR, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation) 'CAI00000101
             Exit Sub
@@ -425,7 +425,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'Previous Page Click
-    Private Sub tbbPreviousSubSet_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbPreviousSubSet_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbPreviousSubSet.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.TT5_MESSAGE, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.TT4_ERROR, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation) 'CAI00000101
             Exit Sub
@@ -438,7 +438,7 @@ Partial Public NotInheritable Class Report
 #End Region
 
     'Slice Toolbar
-    Private Sub tbbSliceName_Change(ByVal Ctrl As CommandBarComboBox)
+    Private Sub tbbSliceName_Change(ByVal Ctrl As CommandBarComboBox) Handles tbbSliceName.Change
         ' Empty text is ignored. The box is cleared only when SliceMemberChange returns True; on
         ' False the typed text stays.
         If tbbSliceName.Text = "" Then Exit Sub 'do nothing
@@ -448,7 +448,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     'New Column Combobox Handlers
-    Private Sub tbbRowColPage_Change(ByVal Ctrl As CommandBarComboBox)
+    Private Sub tbbRowColPage_Change(ByVal Ctrl As CommandBarComboBox) Handles tbbRowColPage.Change
 
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.TT5_MESSAGE, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.TT4_ERROR, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation) 'CAI00000101

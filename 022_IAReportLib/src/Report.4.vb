@@ -13,7 +13,7 @@ Partial Public NotInheritable Class Report
 
 #Region " EVENT HANDLERS:  Toolbars "
 
-    Private Sub tbbRowColWhat_Change(ByVal Ctrl As Microsoft.Office.Core.CommandBarComboBox)
+    Private Sub tbbRowColWhat_Change(ByVal Ctrl As Microsoft.Office.Core.CommandBarComboBox) Handles tbbRowColWhat.Change
         ' ListIndex on an Office combo box counts from 1, so 1 is the first list entry and selects
         ' row paging. Any other entry, or 0 when nothing from the list is chosen, means column
         ' paging.
@@ -26,7 +26,7 @@ Partial Public NotInheritable Class Report
         iareporter.SetupPagingButtons()
     End Sub
 
-    Private Sub tbbLayout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbLayout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbLayout.Click
         ' The layout is refused while the report is in edit mode. The message text comes from
         ' EditMessage.
         If iareporter.InEditMode Then
@@ -40,11 +40,11 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 
-    Private Sub tbbWizard_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbWizard_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbWizard.Click
         ShowLayoutWizard()
     End Sub
 
-    Private Sub tbbFirst_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub tbbFirst_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles tbbFirst.Click
         'Set the rowcol to the first page
         If (iareporter.MainReport Is Nothing) = False Then
 
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class Report
         iareporter.popupMenuItems.Add(pumInsertColumn)
     End Sub
 
-    Private Sub pumDrillToDetail_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumDrillToDetail_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillToDetail.Click
         Dim frmDrillToDetail As New IAReportClasses.frmDrillThru
         ' The sync check runs before any cell test. The form object above has already been created
         ' even when the handler leaves here.
@@ -242,9 +242,9 @@ Partial Public NotInheritable Class Report
                                 ' Every column-axis selection that takes part in the query may
                                 ' hold at most one member. Two or more members in any of them stop
                                 ' the drill.
-                                For tCounter = 0 To theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.iaColumnAxis).DimSelections.Count - 1
-                                    If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.iaColumnAxis).DimSelections.Item(tCounter).isInQuery = True Then
-                                        If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.iaColumnAxis).DimSelections.Item(tCounter).MemberSet.Count > 1 Then
+                                For tCounter = 0 To theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Count - 1
+                                    If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(tCounter).isInQuery = True Then
+                                        If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(tCounter).MemberSet.Count > 1 Then
                                             MessageBox.Show(_MSG_(TerminologyManager.TextType.errors, "Drilling to detail is not possible when multiple members are selected in a page dimension"), _MSG_(TerminologyManager.TextType.captions, "Drill Through"), _
                                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                             Exit Sub
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class Report
 
     End Sub
 
-    Private Sub pumDrillModeExpand_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumDrillModeExpand_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillModeExpand.Click
         ' Any error while setting the mode is swallowed. The button states and the message after
         ' it are then skipped.
         Try
@@ -307,7 +307,7 @@ Partial Public NotInheritable Class Report
         End Try
     End Sub
 
-    Private Sub pumDrillModeParent_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumDrillModeParent_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillModeParent.Click
         Try
             setDrillMode(IAReportClasses.clsSubReport.eDrillModes.eParentOnly)
             pumDrillModeParent.State = MsoButtonState.msoButtonDown
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class Report
 
 
 
-    Private Sub pumReportLayout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumReportLayout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumReportLayout.Click
         If iareporter.InEditMode Then
             MessageBox.Show(_MSG_(TerminologyManager.TextType.errors, iareporter.EditMessage), _MSG_(TerminologyManager.TextType.captions, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Else
@@ -336,23 +336,23 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 
-    Private Sub pumReportStyles_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumReportStyles_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumReportStyles.Click
         ' Opens Excel's built-in Style dialog for the current selection.
         iareporter.TheApplication.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogApplyStyle).Show()
 
     End Sub
 
-    Private Sub pumApplyUserFormat_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumApplyUserFormat_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumApplyUserFormat.Click
         iareporter.ApplyUserFormat()
     End Sub
 
-    Private Sub pumCubeBasedFormat_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumCubeBasedFormat_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumCubeBasedFormat.Click
         ' Calls the menu handler directly, with Nothing for the control and True for
         ' CancelDefault.
         mnuIAEditReportFormatCubeBasedFormatting_Click(Nothing, True)
     End Sub
 
-    Private Sub pumAction_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumAction_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumAction.Click
         Dim ReportName As String
         Dim theReport As IAReportClasses.clsSubReport
         ReportName = iareporter.GetReportAtCell(Nothing)
@@ -368,12 +368,12 @@ Partial Public NotInheritable Class Report
     End Sub
 
 
-    Private Sub pumDrillInto_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumDrillInto_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillInto.Click
         Dim frmdrillinto As New IAReportClasses.frmDrillInto
         frmdrillinto.ShowDialog()
     End Sub
 
-    Private Sub pumDrillAcross_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumDrillAcross_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillAcross.Click
         Dim frmdrillacross As New IAReportClasses.frmDrillAcross
         frmdrillacross.ShowDialog()
     End Sub

@@ -15,11 +15,11 @@ Partial Public NotInheritable Class Report
     
 #Region "Command Event"
 
-    Private Sub pumViewFormats_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumViewFormats_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumViewFormats.Click
         iareporter.MnuViewUserFormats()
     End Sub
 
-    Private Sub pumDrillCollapseParent_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumDrillCollapseParent_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillCollapseParent.Click
         Dim sFormula As String
         Dim sPrefix As String
         Dim sCodePrefix As String
@@ -153,19 +153,19 @@ Partial Public NotInheritable Class Report
     ''' <summary>
     ''' The button for the type now in force is disabled, leaving only the other type on offer.
     ''' </summary>
-    Private Sub pumReportTypeDynamic_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumReportTypeDynamic_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumReportTypeDynamic.Click
         setReportType(True)
         pumReportTypeDynamic.Enabled = False
         pumReportTypeSatic.Enabled = True
     End Sub
 
-    Private Sub pumReportTypeSatic_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumReportTypeSatic_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumReportTypeSatic.Click
         setReportType(False)
         pumReportTypeDynamic.Enabled = True
         pumReportTypeSatic.Enabled = False
     End Sub
 
-    Private Sub pumInsertRow_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumInsertRow_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumInsertRow.Click
         Dim dlg As frmInsertTuple
         Dim currentSubReport As clsSubReport
         Dim sOrigName As String
@@ -201,7 +201,7 @@ Partial Public NotInheritable Class Report
             End If
         End If
     End Sub
-    Private Sub pumInsertColumn_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub pumInsertColumn_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumInsertColumn.Click
         Dim dlg As frmInsertTuple
         Dim currentSubReport As clsSubReport
         Dim sOrigName As String

@@ -141,7 +141,7 @@ Partial Public NotInheritable Class Report
     ''' Refuses to start a new query while an edit is in progress and shows the current EditMessage
     ''' instead. Otherwise it connects with False, which is the report-query case.
     ''' </summary>
-    Private Sub mnuIANewReportQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIANewReportQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIANewReportQuery.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -155,7 +155,7 @@ Partial Public NotInheritable Class Report
     ''' Same guard as the report-query handler. The only difference is the True passed to
     ''' PIAConnect, which selects a data query.
     ''' </summary>
-    Private Sub mnuIANewDataQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIANewDataQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIANewDataQuery.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -164,11 +164,11 @@ Partial Public NotInheritable Class Report
         iareporter.PIAConnect(True)
     End Sub
 
-    Private Sub mnuIANewCube_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIANewCube_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIANewCube.Click
         MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, "No Action"))
     End Sub
 
-    Private Sub mnuIANewDataLoadingProfile_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIANewDataLoadingProfile_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIANewDataLoadingProfile.Click
         MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, "No Action"))
     End Sub
 
@@ -176,7 +176,7 @@ Partial Public NotInheritable Class Report
     ''' The toolbar is refreshed only after OpenIAReportQuery returns, so it reflects the report
     ''' that was just opened.
     ''' </summary>
-    Private Sub mnuIAOpenReportQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIAOpenReportQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOpenReportQuery.Click
         OpenIAReportQuery()
         UpdateToolbaronReportOpen()
     End Sub

@@ -30,7 +30,7 @@ Partial Public NotInheritable Class Report
 
     'Excel application
 
-    Private Sub mnuIAEditReportOptions_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIAEditReportOptions_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportOptions.Click
         ' While a report is in edit mode the options form is not opened.
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_, iareporter.EditMessage), _
@@ -76,10 +76,10 @@ OpenDialog:
         aFrmRepOptions.ShowDialog()
     End Sub
 
-    Private Sub mnuWizard_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuWizard_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuWizard.Click
         Call ShowLayoutWizard()
     End Sub
-    Private Sub mnuIANewWebServicesReport_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIANewWebServicesReport_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIANewWebServicesReport.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_, iareporter.EditMessage), _
                             TerminologyManager._MSG_(TerminologyManager.TextType.LABELS_, "Error"), _
@@ -88,7 +88,7 @@ OpenDialog:
         End If
         Call NewWebServicesReport()
     End Sub
-    Private Sub mnuIAHelpRegister_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIAHelpRegister_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAHelpRegister.Click
         Dim regProc As System.Diagnostics.Process
         Dim pageAddress As String
         ' A blank or whitespace-only registry value launches nothing.
@@ -101,7 +101,7 @@ OpenDialog:
 
 #Region "Edit menu"
 
-    Private Sub mnuIAEditReportQueryLinksIAToRSLinks_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIAEditReportQueryLinksIAToRSLinks_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryLinksIAToRSLinks.Click
         If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_, iareporter.EditMessage), _
                             TerminologyManager._MSG_(TerminologyManager.TextType.LABELS_, "Error"), _
@@ -112,7 +112,7 @@ OpenDialog:
         linksFrm.ShowDialog()
     End Sub
 
-    Private Sub mnuIAEditWRSReports_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIAEditWRSReports_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditWRSReports.Click
         Dim frmPage As New frmWRSProperties
         frmPage.ShowDialog()
     End Sub
@@ -143,11 +143,11 @@ OpenDialog:
                 ' PAGEVALUE and DIMENSIONNAME both return the first member selected for that
                 ' dimension on the pages axis; any other function returns Nothing.
                 If funcName = "PAGEVALUE" AndAlso dimName <> "" Then
-                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.iaAxisPages).DimSelections(dimName).MemberSet(0)
+                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.AXIS_PAGES).DimSelections(dimName).MemberSet(0)
                     getSliceMemberFromCell = sliceMember
                 End If
                 If funcName = "DIMENSIONNAME" AndAlso dimName <> "" Then
-                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.iaAxisPages).DimSelections(dimName).MemberSet(0)
+                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.AXIS_PAGES).DimSelections(dimName).MemberSet(0)
                     getSliceMemberFromCell = sliceMember
                 End If
             End If

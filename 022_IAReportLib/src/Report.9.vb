@@ -12,9 +12,6 @@ Partial Public NotInheritable Class Report
     Inherits ValmeVex.Client.AddInBase
 
 
-#Region "Load CINI dll"
-    Private Declare Function LoadLibraryEx Lib "kernel32.dll" (ByVal lpFileName As String, ByVal hFile As IntPtr, ByVal dwFlags As UInt32) As IntPtr
-#End Region
 
     Private Sub OpenIAReportQuery()
 

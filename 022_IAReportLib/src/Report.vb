@@ -21,11 +21,11 @@ Imports ValmeVex.Branding
 Imports ValmeVex.Client.Utility
 Imports ValmeVex.Utility
 Imports ValmeVex.Client.DataSources
-Imports DrameVo = DrameVo.iaLogger
+Imports DrameVo
 Imports IAReportClasses.iAMessageBox
 
 
-<ProgId("IAReportLib.Report")>
+<ProgId("IAReportLib.Report"), ComVisible(True)>
 Partial Public NotInheritable Class Report
     Inherits AddInBase
     Implements IDTExtensibility2, IRibbonExtensibility, ICustomTaskPaneConsumer

@@ -13,15 +13,15 @@ Partial Public NotInheritable Class Report
                           ICustomTaskPaneConsumer
 
 	
-	Private Sub mnuIAOpenCube_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAOpenCube_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOpenCube.Click
 		MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "No Action"))
 	End Sub
 	
-	Private Sub mnuIAOpenDataLoadingProfile_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAOpenDataLoadingProfile_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOpenDataLoadingProfile.Click
         MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "No Action"))
     End Sub
 	
-	Private Sub mnuIAEditReportQueryDelete_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryDelete_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryDelete.Click
 		
 		Dim frmDeleteReport As IAReportClasses.frmDeleteReport
 		
@@ -42,7 +42,7 @@ Partial Public NotInheritable Class Report
         End If
 	End Sub
 	
-	Private Sub mnuIAEditReportQueryRename_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryRename_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryRename.Click
 		
 		Dim currSheet As Object
 		Dim numRepsSh As Object
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class Report
 		
 	End Sub
 	
-	Private Sub mnuIAEditReportQueryRefresh_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryRefresh_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryRefresh.Click
 		
 		Dim theR As IAReportClasses.clsSubReport
 		Dim numRepsSh As Object
@@ -179,7 +179,7 @@ Partial Public NotInheritable Class Report
 		
 	End Sub
 	
-	Private Sub mnuIAEditReportQueryRecreate_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryRecreate_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryRecreate.Click
 		
 		Dim theR As IAReportClasses.clsSubReport
 		Dim activeRange As String
@@ -245,7 +245,7 @@ Partial Public NotInheritable Class Report
 		
 	End Sub
 	
-	Private Sub mnuIAEditReportQueryActivate_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryActivate_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryActivate.Click
 		'check if not in edit mode
 		If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -264,7 +264,7 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 	
-	Private Sub mnuIAEditReportLayout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportLayout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportLayout.Click
 		'check if not in edit mode
         If iareporter.InEditMode = True Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -277,7 +277,7 @@ Partial Public NotInheritable Class Report
         iareporter.ShowAdhocForm(-1) 'Show adhocToolbar
     End Sub
 	
-	Private Sub mnuIAEditReportQueryLinksQueryLinks_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryLinksQueryLinks_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryLinksQueryLinks.Click
 		'check if not in edit mode
 		If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class Report
         iareporter.querylinks()
     End Sub
 	
-	Private Sub mnuIAEditReportQueryLinksMainQuery_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportQueryLinksMainQuery_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryLinksMainQuery.Click
 		'check if not in edit mode
 		If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class Report
         frmSetMain.ShowDialog()
     End Sub
 	
-	Private Sub mnuIAEditReportSetDefinition_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportSetDefinition_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportSetDefinition.Click
 		Dim frmC As IAReportClasses.frmReportGeneration
 		Dim pFilter As Boolean
 		Dim pDim As IAEngine.IAUserCommand.IADimSelection
@@ -345,7 +345,7 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 	
-	Private Sub mnuIAEditReportSetOutputOptions_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportSetOutputOptions_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportSetOutputOptions.Click
 		Dim frmO As IAReportClasses.frmOutputOptions
 		
 		'check if not in edit mode
@@ -362,7 +362,7 @@ Partial Public NotInheritable Class Report
         End If
 	End Sub
 	
-	Private Sub mnuIAEditReportSetReportNames_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportSetReportNames_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportSetReportNames.Click
 		
 		Dim frmN As IAReportClasses.frmNaming
 		Dim ax As IAEngine.IAUserCommand.IAAxis
@@ -394,19 +394,19 @@ Partial Public NotInheritable Class Report
 		iareporter.MnuViewUserFormats()
 	End Sub
 	
-	Private Sub mnuIAEditReportFormatReportStyles_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportFormatReportStyles_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportFormatReportStyles.Click
 		iareporter.TheApplication.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogApplyStyle).Show()
 	End Sub
 	
-	Private Sub mnuIAEditReportFormatUserDefinedFormatsApplyUserFormat_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportFormatUserDefinedFormatsApplyUserFormat_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportFormatUserDefinedFormatsApplyUserFormat.Click
 		iareporter.ApplyUserFormat()
 	End Sub
 	
-	Private Sub mnuIAEditReportFormatUserDefinedFormatsViewUserFormats_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportFormatUserDefinedFormatsViewUserFormats_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportFormatUserDefinedFormatsViewUserFormats.Click
 		iareporter.MnuViewUserFormats()
 	End Sub
 	
-	Private Sub mnuIAEditReportFormatCubeBasedFormatting_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAEditReportFormatCubeBasedFormatting_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportFormatCubeBasedFormatting.Click
 		If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -433,7 +433,7 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 	
-	Private Sub mnuIASave_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIASave_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIASave.Click
 		'check if not in edit mode
 		If iareporter.InEditMode Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -448,7 +448,7 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 	
-	Private Sub mnuIASaveIPAD_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIASaveIPAD_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIASaveIPAD.Click
 		Dim strForIPAD As String
         Dim fegSaveRep As String
         Dim fileIPAD As System.IO.StreamWriter
@@ -484,7 +484,7 @@ Partial Public NotInheritable Class Report
         End If
     End Sub
 	
-	Private Sub mnuIARunLocalReportSet_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIARunLocalReportSet_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIARunLocalReportSet.Click
 		'check if not in edit mode
 		If iareporter.InEditMode = True Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -494,7 +494,7 @@ Partial Public NotInheritable Class Report
         iareporter.RunReport()
     End Sub
 	
-    Private Sub mnuIARunServerReportSet_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+    Private Sub mnuIARunServerReportSet_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIARunServerReportSet.Click
 
         ' mouseWait is paired with mouseNormal at the end, and that runs whether or not the
         ' servers respond.
@@ -521,7 +521,7 @@ Partial Public NotInheritable Class Report
             today = today.Replace(" PM", "")
             today = today.Replace("/", "_")
             today = today.Replace(":", "_")
-            theStore.showStore("Reports", "*.xls", TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Please Select Report To Run"), IAStore.eActions.eRead, today)
+            theStore.showStore("Reports", "*.xls", TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Please Select Report To Run"), IAStore.eActions.RunReport, today)
             iareporter.TheApplication.Cursor = Microsoft.Office.Interop.Excel.XlMousePointer.xlDefault
         End If
 
@@ -529,29 +529,29 @@ Partial Public NotInheritable Class Report
 
     End Sub
 	
-	Private Sub mnuIAOpenPortal_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAOpenPortal_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOpenPortal.Click
 		Dim fPl As IAReportClasses.frmPortal
 		fPl = New IAReportClasses.frmPortal
 		fPl.ShowDialog()
 	End Sub
 	
-	Private Sub mnuPersonalise_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuPersonalise_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAPersonalise.Click
 		Dim fP As IAReportClasses.frmPersonalise
 		fP = New IAReportClasses.frmPersonalise
         fP.ShowDialog()
 
     End Sub
 	
-	Private Sub mnuIAOrganiseLibraries_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAOrganiseLibraries_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOrganiseLibraries.Click
 		Dim theStore As IAStore.IAStore
 		
 		theStore = New IAStore.IAStore
         ' An empty location and "*.*" open the store in operate mode over all files rather than
         ' for one read.
-        theStore.showStore("", "*.*", TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Organize Local and Central Libraries"), IAStore.eActions.eOperate, "")
+        theStore.showStore("", "*.*", TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Organize Local and Central Libraries"), IAStore.eActions.Administration, "")
 	End Sub
 	
-	Private Sub mnuIAOrganiseConnections_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAOrganiseConnections_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOrganiseConnections.Click
 		Dim frmConn As IAReportClasses.frmConnectionManager
 		frmConn = New IAReportClasses.frmConnectionManager
 		' forEdit is set before ShowDialog so the manager opens for editing.
@@ -559,11 +559,11 @@ Partial Public NotInheritable Class Report
         frmConn.ShowDialog()
     End Sub
 	
-	Private Sub mnuIAHelpContents_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAHelpContents_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAHelpContents.Click
 		iareporter.InvokeHelp()
 	End Sub
 	
-	Private Sub mnuIAHelpAbout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
+	Private Sub mnuIAHelpAbout_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAHelpAbout.Click
 		Dim frmH As ValmeVex.Client.UI.HelpAboutForm
         ' The about form receives the licence state flags, the registry key and the form list from
         ' the reporter.
