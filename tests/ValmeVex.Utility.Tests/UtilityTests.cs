@@ -95,5 +95,16 @@ namespace ValmeVex.Utility.Tests
             InteropServicesHelper.ReleaseComObject(new object());
             InteropServicesHelper.ReleaseComObject(null);
         }
+
+        [Fact]
+        public void ToolbarImagesBecomePicturesAndBack()
+        {
+            using (System.Drawing.Bitmap image = new System.Drawing.Bitmap(16, 16))
+            {
+                stdole.IPictureDisp picture = ImageAxHost.ImageToPictureDisp(image);
+                Assert.Equal(16 * 2540 / 96, picture.Width);
+                Assert.Same(image, ImageAxHost.PictureDispToImage(picture));
+            }
+        }
     }
 }
