@@ -5,7 +5,6 @@ using IAEngine;
 using IAEngine.IAUserSession;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAUserCommand;//command
-using IAEngine.IAFormatStructures;
 
 namespace IA35Compatibility
 {
@@ -112,7 +111,7 @@ namespace IA35Compatibility
                             {
                                 try
                                 {
-                                    ns = ses.NamedSets.CreateNamedSetFromSet(nsCap, ms, IA_DDLScopeConstants.IA_DSH, nsName, null);
+                                    ns = ses.NamedSets.CreateNamedSetFromSet(nsCap, ms, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, nsName, null);
                                     ns.DimensionNames = ms[0].Dimension.Name;
                                     v35DebugMsg(logFile, "Set OK " + ns.Name);
                                 }
@@ -138,7 +137,7 @@ namespace IA35Compatibility
                         // member-set parse below is only used to take the dimension name from the
                         // first member, and a failure there leaves DimensionNames unset without
                         // undoing the named set.
-                        ns = ses.NamedSets.CreateNamedSetFromString(nsCap, theMDX, IA_DDLScopeConstants.IA_DSH, nsName, null);
+                        ns = ses.NamedSets.CreateNamedSetFromString(nsCap, theMDX, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, nsName, null);
                         try
                         {
                             ms = ses.CreateMemberSetFromString(theMDX);
@@ -237,7 +236,7 @@ namespace IA35Compatibility
                                 try
                                 {
                                     IACalcMember theCalcMem;
-                                    theCalcMem = ses.CalcMembers.CreateCalcMemberFromString(ses.Dimensions[theDimName], pMem, theCap, theMDX, "", theSolveOrder, IA_DDLScopeConstants.IA_DSH, true, memName, null);
+                                    theCalcMem = ses.CalcMembers.CreateCalcMemberFromString(ses.Dimensions[theDimName], pMem, theCap, theMDX, "", theSolveOrder, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, true, memName, null);
                                     v35DebugMsg(logFile, "CM Calc Mem OK " + theCalcMem.Name);
                                 }
                                 catch (Exception x)
@@ -295,7 +294,7 @@ namespace IA35Compatibility
                         try
                         {
                             IACalcMember theCalcMem;
-                            theCalcMem = ses.CalcMembers.CreateCalcMemberFromString(ses.Dimensions[theDimName], pMem, theCap, theMDX, "", theSolveOrder, IA_DDLScopeConstants.IA_DSH, true, memName, null);
+                            theCalcMem = ses.CalcMembers.CreateCalcMemberFromString(ses.Dimensions[theDimName], pMem, theCap, theMDX, "", theSolveOrder, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, true, memName, null);
                         }
                         catch (Exception x)
                         {
@@ -324,7 +323,7 @@ namespace IA35Compatibility
                     v35DebugMsg(logFile, "dimName is " + dimName);
                     // As on the other axes, ct counts every child node, so the position includes
                     // non-Dimension siblings.
-                    com.MoveDimension(dimName, IAAxisConstants.IA_Background, ct);
+                    com.MoveDimension(dimName, IAAxisConstants.AXIS_FILTER, ct);
                     
 
                     node = getElement(topDDL, "MemberSet", 1);
@@ -343,22 +342,25 @@ namespace IA35Compatibility
                     
                     // This relies on MoveDimension above having placed dimName on the background
                     // axis. The member set is assigned even when it is empty.
-                    IADimSelect ds = com.Axes[IAAxisConstants.IA_Background].DimSelections[dimName];
+                    IADimSelection ds = com.Axes[IAAxisConstants.AXIS_FILTER].DimSelections[dimName];
 
                     ds.MemberSet = ms;
+                    // A 3.5 definition has no in-query flag: as in query files before version 5,
+                    // every selection it fills is in the query.
+                    ds.isInQuery = true;
                 }
             }
             
             v35DebugMsg(logFile, "setting up columns");
             // Columns and rows are built only after every named set and calculated member exists,
             // because member sets in the layout may refer to them by name.
-            setUpDimension(com, XDoc, IAAxisConstants.IA_Columns, logFile);
+            setUpDimension(com, XDoc, IAAxisConstants.AXIS_COLUMNS, logFile);
             // This is applied after setUpDimension so that the DSH-level NonEmptyCrossJoin flag is
             // set on both axes, independently of each axis's EliminateEmpty attribute.
-            com.Axes[IAAxisConstants.IA_Columns].NonEmptyCrossJoin = nonEmptyXJ;
+            com.Axes[IAAxisConstants.AXIS_COLUMNS].NonEmptyCrossJoin = nonEmptyXJ;
             v35DebugMsg(logFile, "setting up rows");
-            setUpDimension(com, XDoc, IAAxisConstants.IA_Rows, logFile);
-            com.Axes[IAAxisConstants.IA_Rows].NonEmptyCrossJoin = nonEmptyXJ;
+            setUpDimension(com, XDoc, IAAxisConstants.AXIS_ROWS, logFile);
+            com.Axes[IAAxisConstants.AXIS_ROWS].NonEmptyCrossJoin = nonEmptyXJ;
             
             
             v35DebugMsg(logFile, "applying subtotals");
@@ -370,16 +372,16 @@ namespace IA35Compatibility
                 // other value leaves subtotals off.
                 if (theSubtotals == "2" || theSubtotals == "3")
                 {
-                    for (ct = 0; ct < com.Axes[IAAxisConstants.IA_Rows].DimSelections.Count; ct++)
+                    for (ct = 0; ct < com.Axes[IAAxisConstants.AXIS_ROWS].DimSelections.Count; ct++)
                     {
-                        com.Axes[IAAxisConstants.IA_Rows].DimSelections[ct].SubtotalOn = true;
+                        com.Axes[IAAxisConstants.AXIS_ROWS].DimSelections[ct].SubtotalOn = true;
                     }
                 }
                 if (theSubtotals == "1" || theSubtotals == "3")
                 {
-                    for (ct = 0; ct < com.Axes[IAAxisConstants.IA_Columns].DimSelections.Count; ct++)
+                    for (ct = 0; ct < com.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections.Count; ct++)
                     {
-                        com.Axes[IAAxisConstants.IA_Columns].DimSelections[ct].SubtotalOn = true;
+                        com.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections[ct].SubtotalOn = true;
                     }
                 }
             }
@@ -409,7 +411,7 @@ namespace IA35Compatibility
             topCmd = getElement(topCmd, "DSH", 1);
             topCmd = getElement(topCmd, "Axes", 1);
 
-            if (theAx == IAAxisConstants.IA_Columns)
+            if (theAx == IAAxisConstants.AXIS_COLUMNS)
             {
                 topCmd = getElement(topCmd, "Columns", 1);
                 if (topCmd == null)
@@ -546,6 +548,7 @@ namespace IA35Compatibility
                         v35DebugMsg(logFile, "Memset is defined");
                     }
                     com.Axes[theAx].DimSelections[theDimName].MemberSet = theMemSet;
+                    com.Axes[theAx].DimSelections[theDimName].isInQuery = true;
                 }
             }
 
@@ -573,25 +576,25 @@ namespace IA35Compatibility
                     v35DebugMsg(logFile, "sort tuple is defined");
                 }
 
-                IASortTypeConstants theSType = IASortTypeConstants.IA_None;
+                IASortTypeConstants theSType = IASortTypeConstants.SORTTYPE_NONE;
                 // An unrecognised sort type leaves IA_None, which is still passed to SetSortInfo.
                 switch (theSortType)
                 {
                     case "Ascending":
-                        theSType = IASortTypeConstants.IA_Ascending;
+                        theSType = IASortTypeConstants.SORTTYPE_ASC;
                         v35DebugMsg(logFile, "will set Ascending");
                         break;
                     case "Descending":
-                        theSType = IASortTypeConstants.IA_Descending;
+                        theSType = IASortTypeConstants.SORTTYPE_DESC;
                         v35DebugMsg(logFile, "will set Descending");
                         break;
                     case "AscWithPeerGrouping":
-                        theSType = IASortTypeConstants.IA_AscWithPeerGrouping;
+                        theSType = IASortTypeConstants.SORTTYPE_BASC;
                         v35DebugMsg(logFile, "will set AscWithPeerGrouping");
                         break;
                     case "DescWithPeerGrouping":
                         v35DebugMsg(logFile, "will set DescWithPeerGrouping");
-                        theSType = IASortTypeConstants.IA_DescWithPeerGrouping;
+                        theSType = IASortTypeConstants.SORTTYPE_BDESC;
                         break;
                 }
                 try
@@ -610,7 +613,7 @@ namespace IA35Compatibility
             {
                 v35DebugMsg(logFile, "Setting filter 1");
                 IAFilterTypeConstants theFType = getFilterType(theFilt1Type);
-                if (theFType != IAFilterTypeConstants.IA_FilterNone)
+                if (theFType != IAFilterTypeConstants.FILTERTYPE_NONE)
                 {
                     // Filter 1 always uses the first FilterTuple under the axis element.
                     topNod = getElement(topCmd, "FilterTuple", 1);
@@ -650,7 +653,7 @@ namespace IA35Compatibility
             {
                 v35DebugMsg(logFile, "Setting filter 2");
                 IAFilterTypeConstants theFType = getFilterType(theFilt2Type);
-                if (theFType != IAFilterTypeConstants.IA_FilterNone)
+                if (theFType != IAFilterTypeConstants.FILTERTYPE_NONE)
                 {
                     // Filter 2 reads the second FilterTuple element, so the file must list filter
                     // 1's tuple before filter 2's. If only one FilterTuple exists, this yields
@@ -697,25 +700,25 @@ namespace IA35Compatibility
             switch (ft)
             {
                 case "TopCount":
-                    return IAFilterTypeConstants.IA_TopCount;
+                    return IAFilterTypeConstants.FILTERTYPE_TOPCOUNT;
                 case "BottomCount":
-                    return IAFilterTypeConstants.IA_BottomCount;
+                    return IAFilterTypeConstants.FILTERTYPE_BOTTOMCOUNT;
                 case "TopPercent":
-                    return IAFilterTypeConstants.IA_TopPercent;
+                    return IAFilterTypeConstants.FILTERTYPE_TOPPERCENT;
                 case "BottomPercent":
-                    return IAFilterTypeConstants.IA_BottomPercent;
+                    return IAFilterTypeConstants.FILTERTYPE_BOTTOMPERCENT;
                 case "TopSum":
-                    return IAFilterTypeConstants.IA_TopSum;
+                    return IAFilterTypeConstants.FILTERTYPE_TOPSUM;
                 case "BottomSum":
-                    return IAFilterTypeConstants.IA_BottomSum;
+                    return IAFilterTypeConstants.FILTERTYPE_BOTTOMSUM;
                 case "AboveInclusive":
-                    return IAFilterTypeConstants.IA_AboveInclusive;
+                    return IAFilterTypeConstants.FILTERTYPE_ABOVE_INCL;
                 case "BelowInclusive":
-                    return IAFilterTypeConstants.IA_BelowInclusive;
+                    return IAFilterTypeConstants.FILTERTYPE_BELOW_INCL;
                 case "BetweenInclusive":
-                    return IAFilterTypeConstants.IA_BetweenInclusive;
+                    return IAFilterTypeConstants.FILTERTYPE_BETWEEN_INCL;
                 default:
-                    return IAFilterTypeConstants.IA_FilterNone;
+                    return IAFilterTypeConstants.FILTERTYPE_NONE;
             }
         }
 

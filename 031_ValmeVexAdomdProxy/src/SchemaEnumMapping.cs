@@ -71,6 +71,9 @@ namespace ValmeVex.AdomdProxy
                     _oSchemaMondrianMapDictionary.Add(oADOMDSchemaEnum, string.Concat(strMondrianPrefix, oField.Name.ToUpper()));
                 }
             }
+
+            // ADO names the member-properties rowset (MDSCHEMA_PROPERTIES) by the short form.
+            _oSchemaMapDictionary[AdomdSchemaGuid.MemberProperties] = ADO.SchemaEnum.adSchemaProperties;
         }
         #endregion Private_Members
 

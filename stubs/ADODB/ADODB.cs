@@ -110,9 +110,9 @@ namespace ADODB
             Session = null;
         }
 
-        public int BeginTrans() { OpenSession.ToString(); return ++transactions; }
-        public void CommitTrans() { EndTrans(); }
-        public void RollbackTrans() { EndTrans(); }
+        public int BeginTrans() { OpenSession.BeginTransaction(); return ++transactions; }
+        public void CommitTrans() { EndTrans(); Session.CommitTransaction(); }
+        public void RollbackTrans() { EndTrans(); Session.RollbackTransaction(); }
         void EndTrans()
         {
             if (transactions == 0) throw new InvalidOperationException("No transaction is active.");

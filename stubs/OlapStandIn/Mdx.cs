@@ -7,7 +7,8 @@
 // Union, Except, Intersect, Distinct, Hierarchize [POST], Filter, Subset, Head, Tail, TopCount, BottomCount,
 // Order, Descendants, AddCalculatedMembers. Members: .Parent, .FirstChild, .LastChild, .CurrentMember,
 // .DefaultMember. Values: numbers, strings, + - * /, comparisons, AND OR NOT, IIF, IsEmpty, Count, Sum,
-// Avg, Min, Max, Aggregate, .Name, .UniqueName, .Caption, .Properties("...").
+// Avg, Min, Max, Aggregate, .Name, .UniqueName, .Caption, .Properties("..."), InStr, LCase.
+//   UPDATE CUBE [cube] SET tuple = value [USE_allocation [BY expr]] and DRILLTHROUGH (WriteBack.cs).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -101,6 +102,9 @@ namespace OlapStandIn
         }
 
         public Expr Expression() { return Or(); }
+        public Expr Term() { return Add(); }
+        /// <summary>The tokens not read yet, as text.</summary>
+        public string Rest() { string r = string.Join(" ", toks.Skip(p)); p = toks.Count; return r; }
 
         Expr Bin(string op, Expr a, Expr b) { Expr e = new Expr { Kind = "op", Text = op.ToUpperInvariant() }; e.Args.Add(a); e.Args.Add(b); return e; }
 
@@ -175,14 +179,14 @@ namespace OlapStandIn
     }
 
     /// <summary>One MDX statement run against the session's current catalog.</summary>
-    public class MdxQuery
+    public partial class MdxQuery
     {
         public static readonly string[] FunctionNames =
         {
             "MEMBERS", "ALLMEMBERS", "CHILDREN", "SIBLINGS", "PARENT", "FIRSTCHILD", "LASTCHILD", "CURRENTMEMBER", "DEFAULTMEMBER",
             "NAME", "UNIQUENAME", "CAPTION", "PROPERTIES", "CROSSJOIN", "NONEMPTYCROSSJOIN", "UNION", "EXCEPT", "INTERSECT", "DISTINCT",
             "HIERARCHIZE", "FILTER", "SUBSET", "HEAD", "TAIL", "TOPCOUNT", "BOTTOMCOUNT", "ORDER", "DESCENDANTS", "ADDCALCULATEDMEMBERS",
-            "IIF", "ISEMPTY", "COUNT", "SUM", "AVG", "MIN", "MAX", "AGGREGATE"
+            "IIF", "ISEMPTY", "COUNT", "SUM", "AVG", "MIN", "MAX", "AGGREGATE", "INSTR", "LCASE"
         };
 
         readonly OlapSession session;
@@ -204,6 +208,12 @@ namespace OlapStandIn
                 Ddl(ps);
                 return null;
             }
+            if (ps.Accept("UPDATE"))
+            {
+                Update(ps);
+                return null;
+            }
+            if (ps.Accept("DRILLTHROUGH")) return DrillThrough(ps);
             List<Expr> withDefs = new List<Expr>();
             if (ps.Accept("WITH"))
                 while (ps.Is("MEMBER") || ps.Is("SET"))
@@ -307,7 +317,7 @@ namespace OlapStandIn
         }
 
         /// <summary>
-        /// CREATE [SESSION|GLOBAL] MEMBER|SET [cube].name AS ..., DROP SESSION MEMBER|SET [cube].name,
+        /// CREATE [SESSION|USER|GLOBAL] MEMBER|SET [cube].name AS ..., DROP SESSION MEMBER|SET [cube].name,
         /// ALTER CUBE [cube] DROP MEMBER|SET name: definitions kept by the session for that cube.
         /// </summary>
         void Ddl(MdxParser ps)
@@ -321,7 +331,8 @@ namespace OlapStandIn
                 ps.Expect("DROP");
                 verb = "DROP";
             }
-            else if (!ps.Accept("SESSION")) ps.Accept("GLOBAL");
+            // USER scope (the engine's per-user definitions) is kept like SESSION: one user per connection here.
+            else if (!ps.Accept("SESSION") && !ps.Accept("USER")) ps.Accept("GLOBAL");
             if (!ps.Is("MEMBER") && !ps.Is("SET")) throw new OlapException("MDX syntax error near '" + ps.Peek + "'.");
             Expr def;
             if (verb == "CREATE") def = Definition(ps);
@@ -457,7 +468,7 @@ namespace OlapStandIn
                     OlapDimension d = (OlapDimension)cur;
                     if (Names.Eq(d.Name, n) && parts.Count > 2) next = d;
                     next = next ?? d.Levels.FirstOrDefault(l => Names.Eq(l.Name, n)) ?? (object)calcs.FirstOrDefault(c => c.Dimension == d && c.Parent == null && Names.Eq(c.Name, n))
-                        ?? d.AllMembers.FirstOrDefault(m => Names.Eq(m.Name, n));
+                        ?? d.AllMembers.FirstOrDefault(m => Names.Eq(m.Name, n)) ?? (Names.Eq(d.Name, n) ? (object)d : null);
                 }
                 else if (cur is OlapLevel)
                     next = ((OlapLevel)cur).Members.FirstOrDefault(m => Names.Eq(m.Name, n));
@@ -658,6 +669,15 @@ namespace OlapStandIn
                         return (desc ? s.OrderByDescending(key, cmp) : s.OrderBy(key, cmp)).ToList();
                     }
                 case "DESCENDANTS": return Descendants(a);
+                case "LCASE": return Convert.ToString(Scalar(Eval(a[0])), CultureInfo.InvariantCulture).ToLowerInvariant();
+                case "INSTR":
+                    {
+                        // INSTR([start,] text, part): the 1-based place of part in text, 0 when absent.
+                        int start = a.Count > 2 ? (int)(Number(Eval(a[0])) ?? 1) : 1;
+                        string t = Convert.ToString(Scalar(Eval(a[a.Count - 2])), CultureInfo.InvariantCulture);
+                        string part = Convert.ToString(Scalar(Eval(a[a.Count - 1])), CultureInfo.InvariantCulture);
+                        return start > t.Length + 1 ? 0.0 : (double)(t.IndexOf(part, start - 1, StringComparison.Ordinal) + 1);
+                    }
                 case "IIF": return Bool(Eval(a[0])) ? Eval(a[1]) : Eval(a[2]);
                 case "ISEMPTY": return Scalar(Eval(a[0])) == null;
                 case "COUNT":
@@ -728,7 +748,8 @@ namespace OlapStandIn
         {
             OlapMember[] saved = context;
             context = With(t);
-            try { return Eval(e); }
+            // A member or tuple is read as its cell while t is current.
+            try { return Scalar(Eval(e)); }
             finally { context = saved; }
         }
 

@@ -38,6 +38,37 @@ namespace OlapStandIn
             return new MdxQuery(this, mdx).Run();
         }
 
+        /// <summary>
+        /// Rows written back in the open transaction. The rows join the cube's facts at once (other
+        /// sessions read them uncommitted); a rollback takes them out again.
+        /// </summary>
+        List<KeyValuePair<OlapCube, OlapFact>> pending;
+
+        public void BeginTransaction()
+        {
+            if (pending != null) throw new OlapException("A transaction is already open in this session.");
+            pending = new List<KeyValuePair<OlapCube, OlapFact>>();
+        }
+
+        public void CommitTransaction()
+        {
+            if (pending == null) throw new OlapException("No transaction is open in this session.");
+            pending = null;
+        }
+
+        public void RollbackTransaction()
+        {
+            if (pending == null) throw new OlapException("No transaction is open in this session.");
+            lock (Server) foreach (KeyValuePair<OlapCube, OlapFact> w in pending) w.Key.Facts.Remove(w.Value);
+            pending = null;
+        }
+
+        internal void Write(OlapCube cube, OlapFact fact)
+        {
+            lock (Server) cube.Facts.Add(fact);
+            if (pending != null) pending.Add(new KeyValuePair<OlapCube, OlapFact>(cube, fact));
+        }
+
         static readonly string[] Common = { "CATALOG_NAME", "SCHEMA_NAME", "CUBE_NAME" };
 
         static readonly Dictionary<string, string[][]> layouts = new Dictionary<string, string[][]>(StringComparer.OrdinalIgnoreCase)
@@ -140,7 +171,9 @@ namespace OlapStandIn
                     break;
                 case "MEMBERS":
                     foreach (OlapCube c in Cubes(R))
-                        foreach (OlapMember m in MembersFor(c, R).Concat(R("TREE_OP") == null ? new MdxQuery(this, null).Prepare(c, new Expr[0]).CalculatedMembers : new List<OlapMember>()))
+                        // The session's calculated members are listed whole, or alone when asked for by unique name (TREE_OP SELF).
+                        foreach (OlapMember m in MembersFor(c, R).Concat(new MdxQuery(this, null).Prepare(c, new Expr[0]).CalculatedMembers.Where(x => R("TREE_OP") == null
+                            || ((Convert.ToInt32(R("TREE_OP")) & 8) != 0 && Names.Eq(x.UniqueName, Convert.ToString(R("MEMBER_UNIQUE_NAME")))))))
                             yield return new object[] { c.Catalog.Name, null, c.Name, m.Dimension.UniqueName, m.Dimension.UniqueName, m.Level.UniqueName, m.Level.Number, m.Ordinal, m.Name, m.UniqueName,
                                 m.IsCalculated ? 4 : m.Dimension.IsMeasures ? 3 : m.Parent == null && m.Dimension.AllMember == m ? 2 : 1, null, m.Caption, m.Children.Count,
                                 m.Parent == null ? (object)null : m.Parent.Level.Number, m.Parent == null ? null : m.Parent.UniqueName, m.Parent == null ? 0 : 1, null, m.Expression, m.Name, false, false };

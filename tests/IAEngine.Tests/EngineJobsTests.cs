@@ -14,7 +14,7 @@ namespace IAEngine.Tests
 {
     // One class, so the tests run in turn: IAService caches the root it reads first, and the
     // stand-in server keeps its session state per data file.
-    public class EngineJobsTests
+    public partial class EngineJobsTests
     {
         static readonly string Root = Path.Combine(Path.GetTempPath(), "IAEngineTests");
         static readonly string CubeFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Shop.cube.xml");

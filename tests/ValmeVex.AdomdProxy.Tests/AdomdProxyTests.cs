@@ -67,6 +67,8 @@ namespace ValmeVex.AdomdProxy.Tests
             // Mining models have no ADO schema rowset, so the mapping refuses them.
             Exception e = Assert.ThrowsAny<Exception>(() => connection.GetSchemaDataSet(AdomdSchemaGuid.MiningModels));
             Assert.Equal("Cannot map AdomdSchemaGuid to SchemaEnum.", e.Message);
+            // Member properties are ADO's adSchemaProperties rowset.
+            Assert.Equal("PROPERTY_NAME", connection.GetSchemaDataSet(AdomdSchemaGuid.MemberProperties).Tables[0].Columns["PROPERTY_NAME"].ColumnName);
             Assert.Null(connection.Cubes["Nope"]);
 
             // Cubes are cached per database: switching and back gives the first collection again.

@@ -999,7 +999,7 @@ namespace IAEngine
 					{
 						object[] m = { row["MEMBER_NAME"], row["MEMBER_CAPTION"], row["MEMBER_UNIQUE_NAME"], row["DESCRIPTION"],
                                        row["LEVEL_NUMBER"], row["MEMBER_TYPE"], row["PARENT_UNIQUE_NAME"], row["PARENT_COUNT"],
-                                       row["LEVEL_UNIQUE_NAME"], row["HIERARCHY_UNIQUE_NAME"], row["DIMENSION_UNIQUE_NAME"] };
+                                       row["LEVEL_UNIQUE_NAME"], row["HIERARCHY_UNIQUE_NAME"], row["DIMENSION_UNIQUE_NAME"], row["CHILDREN_CARDINALITY"] };
 						byMethod(m);
 					}
 					catch (ArgumentException)

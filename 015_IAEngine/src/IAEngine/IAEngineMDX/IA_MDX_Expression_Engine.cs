@@ -9,7 +9,7 @@ namespace IAEngine.IAEngineMDX
 	/// <summary>
 	/// The MDX calculation engine: works out which cube members a calculation reads.
 	/// </summary>
-	public class IA_MDX_Expression_Engine
+	public partial class IA_MDX_Expression_Engine
 	{
 		/// <summary>
 		/// A member reference: bracketed names joined by dots, e.g. [Product].[Bikes].[Road].

@@ -91,7 +91,7 @@ namespace IAEngine.IAUserCommand
 		{
 			_theDimSelections.MakeValid(_errors);
 		}
-		public void	SetNonEmpty(bool	isNonEmpty, object hint)
+		public void	SetNonEmpty(bool	isNonEmpty, object hint = null)
 		{
 			if(_isNonEmpty!=isNonEmpty)
 			{
@@ -218,16 +218,16 @@ namespace IAEngine.IAUserCommand
 			_onSelectChange();
 		}
 	
-		public void	SetFilter1Info(global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
+		public void	SetFilter1Info(global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint = null)
 		{
 			this.SetFilterInfo(1, aFilterType, aEliminateFlag, val1, val2, aTuple, hint);
 		}
-		public void	SetFilter2Info(global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint)
+		public void	SetFilter2Info(global::IAEngine.IAEngineEnum.IAFilterTypeConstants aFilterType, bool aEliminateFlag, double val1, double val2, IAMemberSet	aTuple, object hint = null)
 		{
 			this.SetFilterInfo(2, aFilterType, aEliminateFlag, val1, val2, aTuple, hint);
 		}
 			
-		public void	SetSortInfo(global::IAEngine.IAEngineEnum.IASortTypeConstants aSortType, IAMemberSet aSortTuple, object hint)
+		public void	SetSortInfo(global::IAEngine.IAEngineEnum.IASortTypeConstants aSortType, IAMemberSet aSortTuple, object hint = null)
 		{
 			_theSorter.SortType       = aSortType;
 			_theSorter.MemberSet      = aSortTuple;

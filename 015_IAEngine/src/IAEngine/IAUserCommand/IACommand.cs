@@ -275,7 +275,7 @@ namespace IAEngine.IAUserCommand
 
 		#region axes and events
 
-		public void MoveDimension(string aDimName, IAAxisConstants anAxis, int anIndex, object hint)
+		public void MoveDimension(string aDimName, IAAxisConstants anAxis, int anIndex, object hint = null)
 		{
 			_theAxes.MoveDimension(aDimName, anAxis, anIndex);
 		}
@@ -283,6 +283,14 @@ namespace IAEngine.IAUserCommand
 		public void MoveDimSelection(IADimSelection aDimSelection, IAAxisConstants anAxis, int anIndex)
 		{
 			_theAxes.MoveDimSelection(aDimSelection, anAxis, anIndex);
+		}
+
+		/// <summary>
+		/// The form the dimension selector calls, with a hint as MoveDimension takes.
+		/// </summary>
+		public void MoveDimSelection(IADimSelection aDimSelection, IAAxisConstants anAxis, int anIndex, object hint)
+		{
+			MoveDimSelection(aDimSelection, anAxis, anIndex);
 		}
 
 		public void RegisterOnMoved(DimensionMovedAxis byMethod)
@@ -293,6 +301,14 @@ namespace IAEngine.IAUserCommand
 		public void UnRegisterOnMoved(DimensionMovedAxis byMethod)
 		{
 			_onMoved -= byMethod;
+		}
+
+		/// <summary>
+		/// Drops every registered listener (013 calls it when it lets go of the command).
+		/// </summary>
+		public void UnRegisterOnMoved()
+		{
+			_onMoved = null;
 		}
 
 		internal void DimensionDidMove(string aDimName, IAAxisConstants fromAxis, IAAxisConstants toAxis)
@@ -317,10 +333,12 @@ namespace IAEngine.IAUserCommand
 		#region paging
 
 		/// <summary>
-		/// Rows (or columns) per page; 0 leaves that axis whole.
+		/// Rows (or columns) per page; 0 leaves that axis whole. No file of the suite sets a size:
+		/// the host that shows the pages sets it, and the registry's Paging option only says whether
+		/// the page count is shown.
 		/// </summary>
-		internal int RowPageSize { get { return _rowPageSize; } set { _rowPageSize = value; _onRowPage = 1; } }
-		internal int ColumnPageSize { get { return _columnPageSize; } set { _columnPageSize = value; _onColumnPage = 1; } }
+		public int RowPageSize { get { return _rowPageSize; } set { _rowPageSize = value; _onRowPage = 1; } }
+		public int ColumnPageSize { get { return _columnPageSize; } set { _columnPageSize = value; _onColumnPage = 1; } }
 
 		public int OnRowPage() { return _onRowPage; }
 		public int OnColumnPage() { return _onColumnPage; }
@@ -330,8 +348,11 @@ namespace IAEngine.IAUserCommand
 		public void AdvanceColumns() { AdvanceToColumnPage(_onColumnPage + 1); }
 		public void BackStepRows() { AdvanceToRowPage(_onRowPage - 1); }
 		public void BackStepColumns() { AdvanceToColumnPage(_onColumnPage - 1); }
-		public void PreviousRows() { BackStepRows(); }
-		public void PreviousColumns() { BackStepColumns(); }
+		/// <summary>
+		/// True when there are pages before the current one (022 asks before stepping back).
+		/// </summary>
+		public bool PreviousRows() { return _onRowPage > 1; }
+		public bool PreviousColumns() { return _onColumnPage > 1; }
 		public void ResetToStartRow() { AdvanceToRowPage(1); }
 		public void ResetToStartColumn() { AdvanceToColumnPage(1); }
 

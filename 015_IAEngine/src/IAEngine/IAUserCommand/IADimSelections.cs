@@ -20,9 +20,22 @@ namespace IAEngine.IAUserCommand
 
 		public IADimSelections(IAAxis sender) : base(sender) { }
 
+		/// <summary>
+		/// By position, or by name; a name that no selection bears is taken as the unique name of
+		/// a selection or of its dimension, as callers write it ("[Year]").
+		/// </summary>
 		public IADimSelection this[object index]
 		{
-			get { return (IADimSelection)_get_this(index); }
+			get
+			{
+				IADimSelection found = (IADimSelection)_get_this(index);
+				if (found == null && index is string)
+					foreach (IADimSelection s in this)
+						if (string.Equals(s.UniqueName, (string)index, StringComparison.OrdinalIgnoreCase)
+							|| string.Equals(s.Dimension.UniqueName, (string)index, StringComparison.OrdinalIgnoreCase))
+							return s;
+				return found;
+			}
 		}
 
 		/// <summary>

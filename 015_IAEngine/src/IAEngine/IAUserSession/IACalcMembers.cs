@@ -95,7 +95,7 @@ namespace IAEngine.IAUserSession
         public IACalcMember CreateCalcMemberFromString(IAHierarchy aHierarchy,
             IAMember aParentMember, string aCaption,
             string anExpression, string aFormatString, Int32 aSolveOrder,
-            IA_DDLScopeConstants aScope, bool isVisible, string aReservedID, object aHint)
+            IA_DDLScopeConstants aScope, bool isVisible, string aReservedID, object aHint = null)
         {
             IACalcMember aCalcMember = new IACalcMember(this, aReservedID);
             aCalcMember.Caption = aCaption;

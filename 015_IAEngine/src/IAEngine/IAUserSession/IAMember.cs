@@ -266,7 +266,7 @@ namespace IAEngine.IAUserSession
                 }
                 // The caption table decides whether the rename is accepted; when it refuses, the
                 // member goes back to its original caption.
-                if (IAMemberCaptionTable.SetNewCaption(UniqueName, base.Caption, value))
+                if (IAMemberCaptionTable.SetNewCaption(base.UniqueName, base.Caption, value))
                 {
                     base.Caption = value;
                 }
@@ -282,7 +282,7 @@ namespace IAEngine.IAUserSession
         {
             get
             {
-                return (IAMemberCaptionTable.CaptionOf(UniqueName, base.Caption));
+                return (IAMemberCaptionTable.CaptionOf(base.UniqueName, base.Caption));
             }
         }
 
