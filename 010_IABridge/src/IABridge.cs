@@ -44,7 +44,7 @@ namespace IABridge
 
 		public void bBLANKROWCELL( string queryName, ref object o )
 		{
-			o = theFuncs.BLANKCOLCELL( queryName );
+			o = theFuncs.BLANKROWCELL( queryName );
 		}
 
 		public void bBLANKCOLCELL( string queryName, ref object o )

@@ -9,7 +9,7 @@ Imports ValmeVex.Utility
 ''' process (the add-in's own, the one 006 makes to read a setting) sees the same application, menus,
 ''' licence flags and reports.
 ''' </summary>
-Public Class IAReporterClass
+Public Partial Class IAReporterClass
 
     Public Shared TheApplication As Microsoft.Office.Interop.Excel.Application
     Public Shared TheApp As clsApp

@@ -55,4 +55,39 @@ Public Class IARibbonProperties
     Public Property ApplyStylesEnabled As Boolean
     Public Property ViewStylesEnabled As Boolean
 
+    ''' <summary>Enables the report commands for the report at the active cell, disables them all when there is none.</summary>
+    Public Sub RefreshRibbonProperties()
+        Dim r As clsSubReport = If(IAReporterClass.TheApplication Is Nothing, Nothing, New IAReporterClass().GetActiveSubReport())
+        Dim has As Boolean = r IsNot Nothing AndAlso r.connected
+        SaveReportViewEnabled = has : SaveReportConnectionEnabled = has : BreakLinkToConnectionEnabled = has
+        ChangeRepConnectionEnabled = has : AddChartEnabled = has : CustomMDXEnabled = has : EditRepLinksEnabled = has
+        SortEnabled = has : FilterEnabled = has : SubTotalEnabled = has : SetsAndCalcsEnabled = has
+        InsertionsEnabled = has : ActionsEnabled = has : NavigateByMembersEnabled = has : NavigateToMemberEnabled = has
+        GotoPreviousMemberEnabled = has : GotoNextMemberEnabled = has : GotoParentMemberEnabled = has : GotoChildMemberEnabled = has
+        ConditionalFormatEnabled = has : StylesEnabled = has : CubeFormatsEnabled = has : MemberFormatsEnabled = has
+        ApplyStylesEnabled = has : ViewStylesEnabled = has
+        UndoEnabled = has AndAlso r.canUndo()
+        RedoEnabled = has AndAlso r.canRedo()
+        setupRibbonPagingButtons(r)
+    End Sub
+
+    ''' <summary>The paging buttons and page number of the report, on rows or columns as the drop-down says.</summary>
+    Public Sub setupRibbonPagingButtons(ByVal r As clsSubReport)
+        Dim has As Boolean = r IsNot Nothing AndAlso r.Command_Renamed IsNot Nothing
+        PagingByRowColContextEnabled = has
+        GoToPageNumberEnabled = has
+        If Not has Then
+            GoToPageTopEnabled = False : GoToFirstPageEnabled = False : GoToPrevPageEnabled = False : GoToNextPageEnabled = False
+            PageNumberValue = ""
+            Return
+        End If
+        Dim previous As Boolean = If(PagingByRow, r.Command_Renamed.PreviousRows(), r.Command_Renamed.PreviousColumns())
+        Dim page As Integer = If(PagingByRow, r.Command_Renamed.OnRowPage(), r.Command_Renamed.OnColumnPage())
+        GoToPageTopEnabled = r.Command_Renamed.PreviousRows() OrElse r.Command_Renamed.PreviousColumns()
+        GoToFirstPageEnabled = previous
+        GoToPrevPageEnabled = previous
+        GoToNextPageEnabled = True
+        PageNumberValue = "Page " & page
+    End Sub
+
 End Class

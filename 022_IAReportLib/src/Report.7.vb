@@ -168,6 +168,19 @@ Partial Public NotInheritable Class Report
         MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, "No Action"))
     End Sub
 
+    ''' <summary>
+    ''' Opens a version 3.5 report query (its XML file); 009 converts it into a command on the cube of
+    ''' the connection the user picks, and the report is drawn at the active cell.
+    ''' </summary>
+    Private Sub mnuIAOpen35ReportQuery_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAOpen35ReportQuery.Click
+        If iareporter.InEditMode Then
+            MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, iareporter.EditMessage), TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
+        Dim dlg As New OpenFileDialog With {.Filter = "v3.5 Report (*.xml)|*.xml"}
+        If dlg.ShowDialog() = DialogResult.OK Then iareporter.Open35Report(System.IO.File.ReadAllText(dlg.FileName))
+    End Sub
+
     Private Sub mnuIANewDataLoadingProfile_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIANewDataLoadingProfile.Click
         MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MSG_BOX_TEXT, "No Action"))
     End Sub

@@ -93,7 +93,7 @@ public partial class FensaTec_Orders_AddLineItemStandard : System.Web.UI.Page
             Sage.Web.Services.Framework.ERPDataList _oERPDataList = oProductFamily.GetChanges(new CyraliaApplication(), null);
             foreach (Sage.Web.Services.Framework.ERPData _oERPData in _oERPDataList.DataList)
             {
-                if (_oERPData.ChangeType == Sage.Web.Services.Framework.ERPChangeTypeEnum.New)
+                if (_oERPData.ChangeType == Sage.Web.Services.Framework.ERPChangeTypeEnum.ChangeCreateUpdate)
                 {
                     string text = Convert.ToString(_oERPData.DataList[Sage.Web.Services.DataObjects.ProductGroup.CHANGE_DESCRIPTION]);
                     string val = Convert.ToString(_oERPData.DataList[Sage.Web.Services.DataObjects.ProductGroup.CHANGE_PRIMARYKEY]);

@@ -7,13 +7,9 @@ using System.Web.Services.Protocols;
 using Sage.Web.Services.BusinessLogic;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.DataObjects;
-using Sage.Web.Services.Management;
        
 
 
-using Sage.Web.Services.DataObjects.Job;
-using Sage.Web.Services.DataObjects.JobCosting;
-using Sage.Web.Services.BusinessLogic.Job;
 using GalleLix;
 
 /// <summary>

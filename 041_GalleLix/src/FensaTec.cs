@@ -9,16 +9,8 @@ using System.Xml.Schema;
 using System.Data;
 using Sage.Web.Services.BusinessLogic;
 using System.Web;
-using Sage.Web.Services.Framework.ERPIntegration;
 using System.Diagnostics;
-using Sage.Web.Services.Framework.CardProcessing;
-using Sage.Web.Services.Framework.CardProcessing.Providers;
 using Sage.Web.Services.CardProcessing.Common;
-using Sage.Web.Services.Framework.CardProcessing.BusinessLogic;
-using Sage.Web.Services.Framework.COMIntegration;
-using Sage.Web.Services.Framework.POSIntegration;
-using Sage.Web.Services.CardProcessing.Common.DataContracts;
-using Sage.Web.Services.CardProcessing.Common.WebMethods;
 
 /// <summary>
 /// Web service that the CRM calls to reach the accounting system. Every web method logs its inputs,

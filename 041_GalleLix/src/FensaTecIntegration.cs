@@ -10,8 +10,8 @@ using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.BusinessLogic;
 
 using Sage.Web.Services.Framework.Data;
+using Sage.Web.Services.OrderProcessing.OrderCreation;
 
-using Sage.Accounting.Commercials;
 
 /// <summary>
 /// Methods in the class are called from CRMIntegration.asmx
@@ -759,8 +759,8 @@ public class FensaTecIntegration
             return new Sage.Web.Services.PriceServiceResponse();
         }
 
-        ERPData response = new ERPData(string.Empty, ERPChangeTypeEnum.NA);
-        ERPData request = new ERPData(string.Empty, ERPChangeTypeEnum.NA);
+        ERPData response = new ERPData(string.Empty, ERPChangeTypeEnum.Read);
+        ERPData request = new ERPData(string.Empty, ERPChangeTypeEnum.Read);
         request.DataList.Add("CustomerAccountNumber", priceInformation.CustomerAccountNumber);
         request.DataList.Add("StockItemCode", priceInformation.StockItemCode);
 
@@ -887,7 +887,7 @@ public class FensaTecIntegration
             throw new ArgumentException("Pricing Multiple of Stock Unit must Be Greater Than or Equal to Zero");
         }
 
-        ERPData erpOrderLineValues = new ERPData(string.Empty, ERPChangeTypeEnum.NA);
+        ERPData erpOrderLineValues = new ERPData(string.Empty, ERPChangeTypeEnum.Read);
         // These lowercase keys are the names CalculateValues reads, and the converter reads the
         // results under names of its own.
         erpOrderLineValues.DataList.Add("linequantity", orderLineValues.Quantity);

@@ -1,3 +1,4 @@
+using DiscountOrSurchargeType = Sage.Accounting.PriceBook.DiscountOrSurchargeTypeEnum;
 using System;
 using Sage.Web.Services.Framework;
 
@@ -25,7 +26,7 @@ public class OrderHeaderConverter
         {
             // DataList.Add is used, so each key must be new; a repeated key would throw and be
             // wrapped below.
-            ERPData data = new ERPData(string.Empty, ERPChangeTypeEnum.Updated);
+            ERPData data = new ERPData(string.Empty, ERPChangeTypeEnum.ChangeCreateUpdate);
 
             data.DataList.Add("ArePricesTaxInclusive", header.ArePricesTaxInclusive);
             data.DataList.Add("DiscountOrSurchargeType", header.DiscountOrSurchargeType);
@@ -49,7 +50,7 @@ public class OrderHeaderConverter
             // header.Lines must not be null.
             foreach (OrderLine line in header.Lines)
             {
-                ERPData item = new ERPData(string.Empty, ERPChangeTypeEnum.Updated);
+                ERPData item = new ERPData(string.Empty, ERPChangeTypeEnum.ChangeCreateUpdate);
                 item.DataList.Add("LineTaxCode", line.TaxCode);
                 item.DataList.Add("LineTaxRate", line.TaxRate);
                 item.DataList.Add("LineTaxValue", line.LineTaxValue);

@@ -1,9 +1,6 @@
-using GalleLix.Util;
-using Sage.Web.Services.Framework.Logging;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.Framework.Data;
 using log4net;
-using Sage.Web.Services.Framework.BusinessLogic;
 
 /// <summary>
 /// This maps ERP order line values to the CRM response. Each of the five keys must be present and

@@ -8,7 +8,6 @@ using Sage.Accounting.SystemManager;
 using Sage.ObjectStore;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework;
-using Sage.Accounting.Data;
 using Sage.Accounting.Common;
 using Sage.Web.Services.BusinessLogic;
 using Sage.Web.Services.CardProcessing.Common;

@@ -13,6 +13,7 @@ using Sage.Web.Services.BusinessLogic;
 using Sage.Web.Services.CardProcessing.Common;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework;
+using Sage.Web.Services.OrderProcessing.OrderCreation;
 // ERP Integration ends
 
 //Services are being used to transmit XML messages over SOAP
@@ -169,7 +170,7 @@ public class SageSalesOrderService : System.Web.Services.WebService
 
         Transaction[] _oTransactions = new Transaction[] { OrderQuote };
 
-        string _sTransactionType = "Orders";
+        string _sTransactionType = "orders";
         TransactionResult[] _oResults;
 
         try

@@ -14,9 +14,9 @@ internal abstract class TransactionActionConversion
     {
         switch (from)
         {
-            case TransactionAction.Created: return ERPTransactionActionEnum.Create;
-            case TransactionAction.Updated: return ERPTransactionActionEnum.Update;
-            case TransactionAction.Deleted: return ERPTransactionActionEnum.Delete;
+            case TransactionAction.Created: return ERPTransactionActionEnum.Created;
+            case TransactionAction.Updated: return ERPTransactionActionEnum.Updated;
+            case TransactionAction.Deleted: return ERPTransactionActionEnum.Deleted;
             default: throw new ArgumentOutOfRangeException("Unexpected Transaction Type encountered");
         }
     }
@@ -28,9 +28,9 @@ internal abstract class TransactionActionConversion
     {
         switch (from)
         {
-            case ERPTransactionActionEnum.Create:   return TransactionAction.Created;
-            case ERPTransactionActionEnum.Update:   return TransactionAction.Updated;
-            case ERPTransactionActionEnum.Delete:   return TransactionAction.Deleted;
+            case ERPTransactionActionEnum.Created:   return TransactionAction.Created;
+            case ERPTransactionActionEnum.Updated:   return TransactionAction.Updated;
+            case ERPTransactionActionEnum.Deleted:   return TransactionAction.Deleted;
             default: throw new ArgumentOutOfRangeException("Unexpected Transaction Type encountered");
         }
     }

@@ -2,11 +2,8 @@ using System;
 using System.Web; 
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework;
-using Sage.Web.Services.Framework.BusinessLogic;
 using Sage.Web.Services.Framework.Data;
-using Sage.Web.Services.Framework.Logging;
 
-using GalleLix.Util;
 
 /// <summary>
 /// This is a static-only mapping between transaction statuses. It is abstract so it cannot be
@@ -21,12 +18,12 @@ internal abstract class TransactionStatusConversion
         {
             case TransactionStatus.Success:
                 return ERPTransactionStatusEnum.Success;
-            // A recoverable CRM error maps to partial success on the ERP side, and the reverse
+            // A recoverable CRM error maps to RecoverableError on the ERP side, and the reverse
             // mapping restores it.
             case TransactionStatus.RecoverableError:
-                return ERPTransactionStatusEnum.PartialSuccess;
+                return ERPTransactionStatusEnum.RecoverableError;
             case TransactionStatus.FatalError:
-                return ERPTransactionStatusEnum.Failure;
+                return ERPTransactionStatusEnum.FatalError;
             default:
                 throw new System.ArgumentOutOfRangeException("Unexpected Transaction Status encountered");
         }
@@ -38,9 +35,9 @@ internal abstract class TransactionStatusConversion
         {
             case ERPTransactionStatusEnum.Success:
                 return TransactionStatus.Success;
-            case ERPTransactionStatusEnum.PartialSuccess:
+            case ERPTransactionStatusEnum.RecoverableError:
                 return TransactionStatus.RecoverableError;
-            case ERPTransactionStatusEnum.Failure:
+            case ERPTransactionStatusEnum.FatalError:
                 return TransactionStatus.FatalError;
             default:
                 throw new System.ArgumentOutOfRangeException("Unexpected Transaction Status encountered");

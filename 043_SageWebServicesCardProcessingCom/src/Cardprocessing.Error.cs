@@ -51,6 +51,11 @@ namespace Sage.Web.Services.CardProcessing.Common
         /// Zero is not used, because a response with ErrorCode 0 is taken to have no error.
         /// </summary>
         public const short ConfigurationError = 29;
+
+        /// <summary>
+        /// The codes by name, as the web service sets them.
+        /// </summary>
+        public enum ErrorCodes { GatewayConnectionException = 29 }
 		
 		
 

@@ -252,7 +252,9 @@ namespace VelviBex
 
             if (theFuncs != null)
             {
-                return("");
+                object theResp = null;
+                theFuncs.bBLANKCOLCELL(queryName, ref theResp);
+                return theResp != null ? theResp.ToString() : "IABridge returns null";
             }
             else
                 return "IABridge Not Loaded";
@@ -351,6 +353,7 @@ namespace VelviBex
                                                                 ref outResp);
                 if (outResp != null)
                 {
+                    theResp = outResp.ToString();
                     if (theResp.StartsWith("I"))
                     {
                         theResp = theResp.Substring(1);

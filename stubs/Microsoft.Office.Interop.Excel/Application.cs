@@ -175,7 +175,7 @@ namespace Microsoft.Office.Interop.Excel
         internal AddIn(string aFilename)
         {
             FullName = aFilename;
-            bool lIsFile = aFilename.IndexOfAny(new[] { '\\', '/' }) >= 0 || System.IO.Path.GetExtension(aFilename).StartsWith(".xl", StringComparison.OrdinalIgnoreCase);
+            bool lIsFile = aFilename.IndexOfAny(new[] { '\\', '/' }) >= 0 || System.Array.IndexOf(new[] { ".xll", ".xla", ".xlam" }, System.IO.Path.GetExtension(aFilename).ToLowerInvariant()) >= 0;
             Name = lIsFile ? System.IO.Path.GetFileName(aFilename.Replace('\\', '/')) : aFilename;
             Title = lIsFile ? System.IO.Path.GetFileNameWithoutExtension(Name) : aFilename;
             IsAutomation = !lIsFile;

@@ -83,5 +83,5 @@ namespace Sage.Accounting
 
 namespace Sage.Accounting.OrderProcessing
 {
-    public enum LineTypeEnum { Standard, FreeText, Charge, Comment, FreeTextNotes, Heading, Freight = Charge, Invenory = Standard, EnumLineTypeStandard = Standard, EnumLineTypeComment = Comment }
+    public enum LineTypeEnum { Standard, FreeText, Charge, Comment, FreeTextNotes, Heading, Footer, Freight = Charge, Invenory = Standard, EnumLineTypeStandard = Standard, EnumLineTypeComment = Comment, Item = Standard, Freetext = FreeText, EnumLineTypeFreeText = FreeText }
 }

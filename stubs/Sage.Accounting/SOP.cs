@@ -17,7 +17,7 @@ using Sage.ObjectStore;
 
 namespace Sage.Accounting.OrderProcessing
 {
-    public enum DocumentStatusEnum { Active, Cancelled, Complete }
+    public enum DocumentStatusEnum { Active, Cancelled, Complete, InProgress, Invoiced, OnHold, OK = Active, Completed = Complete }
     public enum DocumentPrintStatusEnum { NotPrinted, Printed }
 
     /// <summary>The document values the tax calculation reads.</summary>

@@ -11,11 +11,11 @@ using Sage.ObjectStore;
 
 namespace Sage.Accounting.Stock
 {
-    public enum StockItemTypeEnum { Stock, Service, Kit_Master, Activity, Service_Agreement, Miscellaneous }
+    public enum StockItemTypeEnum { Stock, Service, Kit_Master, Activity, Service_Agreement, Miscellaneous, BillOfMaterials, ProductFamily, Phantom }
     public enum TraceableTypeEnum { None, SerialNumber, Serialised = SerialNumber, Serial = SerialNumber, Batch }
     public enum BOMItemTypeEnum { ItemCannotbeUsedAsABillofMaterialItem, ItemCanBeUsedAsABillofMaterialItem }
     public enum UnitTypeEnum { SellQuantities, BuyQuantities }
-    public enum WarehouseTypeEnum { Normal, Quarantine }
+    public enum WarehouseTypeEnum { Normal, Quarantine, Consignment }
     public enum ProfitBasedTypeEnum { Cost, Sales }
 
     /// <summary>The persistent base, whose key property carries the type's name.</summary>
@@ -107,6 +107,9 @@ namespace Sage.Accounting.Stock
         public AlternativeItems AlternativeItems { get { return Children<AlternativeItems>("ItemID"); } }
         public StockUnitOfMeasure StockUnitOfMeasure { get { return new StockUnitOfMeasure(Units.First ?? new StockItemUnit { MultipleOfBaseUnit = 1 }); } }
         public decimal GetCostOfSale() { return CostOfSale; }
+        public StockItemUnitUOMTypes UnitUoMTypes { get { return Children<StockItemUnitUOMTypes>("ItemID"); } }
+        public BinItems Locations { get { return Children<BinItems>("ItemID"); } }
+        public BinItem DefaultLocation { get { return Locations.First; } }
     }
 
     public class StockItems : BusinessObjectCollection<StockItem>
@@ -156,6 +159,14 @@ namespace Sage.Accounting.Stock
     }
 
     public class WarehouseItems : BusinessObjectCollection<WarehouseItem> { }
+
+    /// <summary>A location of an item: its holding in a warehouse.</summary>
+    public class BinItem : WarehouseItem
+    {
+        public override string TableName { get { return "WarehouseItem"; } }
+    }
+
+    public class BinItems : BusinessObjectCollection<BinItem> { }
 
     public class StockSetting : BusinessObject
     {
@@ -229,7 +240,7 @@ namespace Sage.Accounting.PriceBook
 {
     using Sage.Accounting.Stock;
 
-    public enum DiscountOrSurchargeTypeEnum { Discount, Surcharge, AmountValue }
+    public enum DiscountOrSurchargeTypeEnum { Discount, Surcharge, AmountValue, None, EnumDiscountOrSurchargeTypeDiscount = Discount }
 
     /// <summary>The persistent base, whose key property carries the type's name.</summary>
     public abstract class PersistentPriceBand : BusinessObject

@@ -119,7 +119,7 @@ namespace GalleLix
 
             // Only Delete and Create write anything. Any other change type leaves containingNode
             // untouched.
-            if (entry.ChangeType == ERPChangeTypeEnum.Delete)
+            if (entry.ChangeType == ERPChangeTypeEnum.ChangeDelete)
             {
                 containingNode.SetAttribute(FIELD_STATE, FIELD_DELETED);
 
@@ -128,7 +128,7 @@ namespace GalleLix
                 containingNode.SetAttribute(FIELD_ID, foreignId.ToString());
 
             }
-            else if (entry.ChangeType == ERPChangeTypeEnum.Create)
+            else if (entry.ChangeType == ERPChangeTypeEnum.ChangeCreateUpdate)
             {
                 containingNode.SetAttribute(FIELD_STATE, FIELD_CREATED);
 

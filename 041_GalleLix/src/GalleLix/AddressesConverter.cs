@@ -1,11 +1,8 @@
 using System;
 using System.Xml;
 using System.Collections;
-using GalleLix.Util;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework;
-using Sage.Web.Services.Framework.Logging;
-using Sage.Web.Services.Framework.BusinessLogic;
 
 namespace GalleLix
 {

@@ -83,7 +83,7 @@ namespace GalleLix
 			// an element of the request object that has no state attribute.
 			if (attrib == null)
 			{
-				return ERPTransactionActionEnum.NONE;
+				return ERPTransactionActionEnum.None;
 			}
 			else
 			{
@@ -117,13 +117,13 @@ namespace GalleLix
 				// state, but an entry is still returned carrying the token.
 				switch (changeType)
 				{
-					case ERPChangeTypeEnum.ADD:
+					case ERPChangeTypeEnum.ChangeCreateUpdate:
 						this.ConvertChangeLogCreated(erpData, document, element);
 						// The state is set after the subclass fills the element, so it overwrites
 						// any state attribute that ConvertChangeLogCreated may have set.
 						element.SetAttribute(FIELD_STATE, FIELD_CREATED);
 						break;
-					case ERPChangeTypeEnum.DELETE:
+					case ERPChangeTypeEnum.ChangeDelete:
 						element.SetAttribute(FIELD_ID, erpData.GetString(ERPData.FOREIGN_ID));
 						element.SetAttribute(FIELD_STATE, FIELD_DELETED);
 						element.SetAttribute(FIELD_ACTIVE, FIELD_NO);
@@ -263,12 +263,12 @@ namespace GalleLix
         protected TransactionResult ConvertTransactionsResponse(ERPTransactionResult transaction)
         {
             TransactionResult result = new TransactionResult();
-            result.Action = transaction.Action;
+            result.Action = TransactionActionConversion.ERPToCRM(transaction.Action);
             result.CRMID = transaction.ForeignID;
             result.EntityName = transaction.Name;
             result.ID = transaction.ERPID;
             result.Message = transaction.Message;
-            result.Status = transaction.Status;
+            result.Status = TransactionStatusConversion.ERPToCRM(transaction.Status);
 
             return result;
         }

@@ -5,7 +5,6 @@ using Sage.Web.Services.Framework;
 using System.Xml;
 using Sage.Web.Services.DataObjects;
 using Sage.Common.Helper;
-using Sage.Text;
 
 namespace GalleLix
 {

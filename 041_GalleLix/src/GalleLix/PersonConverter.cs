@@ -403,7 +403,7 @@ namespace GalleLix
                 }
                 else
                 {
-                    if (change.ChangeType == ERPChangeTypeEnum.Delete)
+                    if (change.ChangeType == ERPChangeTypeEnum.ChangeDelete)
                     {
                         contactElement.SetAttribute(FIELD_STATE, FIELD_DELETED);
                         // Deletion identifies the person by the foreign id known to the CRM, not
@@ -418,7 +418,7 @@ namespace GalleLix
                         }
                         contactElement.SetAttribute(FIELD_ID, erpValue.ToString());
                     }
-                    else if (change.ChangeType == ERPChangeTypeEnum.Persist)
+                    else if (change.ChangeType == ERPChangeTypeEnum.ChangeCreateUpdate)
                     {
                         contactElement.SetAttribute(FIELD_STATE, FIELD_CREATED);
                         erpValue = Utilities.GetNamedValue(Person.CHANGE_PRIMARYKEY, change.DataList);

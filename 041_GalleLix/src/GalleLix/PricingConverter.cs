@@ -3,13 +3,12 @@ using System.Xml;
 using System.Text;
 using System.Collections;
 using System.Collections.Generic;
-using GalleLix.Util;
 using Sage.Accounting.PriceBook;
+using LineType = Sage.Accounting.OrderProcessing.LineTypeEnum;
+using StockItemPrice = Sage.Web.Services.DataObjects.StockItemPrice;
 using Sage.Web.Services.Framework;
-using Sage.Web.Services.Framework.Logging;
 using Sage.Web.Services.Framework.Data;
 using Sage.Web.Services.DataObjects;
-using Sage.Web.Services.Framework.BusinessLogic;
 
 namespace GalleLix
 {

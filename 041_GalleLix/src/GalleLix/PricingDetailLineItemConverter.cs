@@ -5,6 +5,7 @@ using System.Data;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework.Data;
+using LineType = Sage.Accounting.OrderProcessing.LineTypeEnum;
 
 namespace GalleLix
 {

@@ -1,8 +1,6 @@
 using System;
 using System.Xml;
 
-using Sage.Common.Syndication;
-using Sage.Accounting.OrderQuoteBase;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework;
 

@@ -3,8 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Xml;
 
-using Sage.Common.Syndication;
-using Sage.Accounting.OrderQuoteBase;
 using Sage.Accounting.OrderProcessing;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.SystemManager;

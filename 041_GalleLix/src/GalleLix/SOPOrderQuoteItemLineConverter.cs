@@ -357,7 +357,7 @@ namespace GalleLix
 
 			switch (erpData.ChangeType)
 			{
-				case ERPChangeTypeEnum.Created:
+				case ERPChangeTypeEnum.ChangeCreateUpdate:
 					// Throws if erpData is null because ChangeType is read without a check.
 					xmlElement.SetAttribute(SOPOrderQuoteItemLineConverter.FIELD_STATE, SOPOrderQuoteItemLineConverter.FIELD_CREATED);
 
@@ -387,7 +387,7 @@ namespace GalleLix
                     ConvertLineType(xmlElement, erpData.DataList);
                     break;
 
-				case ERPChangeTypeEnum.Deleted:
+				case ERPChangeTypeEnum.ChangeDelete:
 					xmlElement.SetAttribute(SOPOrderQuoteItemLineConverter.FIELD_STATE, SOPOrderQuoteItemLineConverter.FIELD_DELETED);
 					// Deletions are keyed by the foreign (CRM) id, not the ERP primary key,
 					// because the ERP record no longer exists.

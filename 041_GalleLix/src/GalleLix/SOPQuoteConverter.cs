@@ -1,10 +1,7 @@
 using System;
 using System.Xml;
-using GalleLix.Util;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.Framework;
-using Sage.Web.Services.Framework.BusinessLogic;
-using Sage.Web.Services.Framework.Logging;
 
 namespace GalleLix
 {

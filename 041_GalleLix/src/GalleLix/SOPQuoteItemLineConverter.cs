@@ -2,7 +2,6 @@ using System;
 using Sage.Web.Services.Framework;
 using Sage.Web.Services.DataObjects;
 using System.Xml;
-using Sage.Text;
 using Sage.Common.Helper;
 
 

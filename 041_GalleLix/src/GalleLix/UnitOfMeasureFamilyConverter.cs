@@ -4,7 +4,6 @@ using Sage.Web.Services.Framework;
 using System.Xml;
 using Sage.Web.Services.DataObjects;
 using Sage.Common.Helper;
-using Sage.Text;
 
 namespace GalleLix
 {
@@ -58,7 +57,7 @@ namespace GalleLix
                 element.SetAttribute(FIELD_ID, objectValue.ToString());
 
                 // Only create changes mark the family active; any other change type sends "N".
-                string defaultValue = (erpData.ChangeType == ERPChangeTypeEnum.Create) ? "Y" : "N";
+                string defaultValue = (erpData.ChangeType == ERPChangeTypeEnum.ChangeCreateUpdate) ? "Y" : "N";
                 CreateChildElement(element, FIELD_ACTIVE, defaultValue);
                 // Key 42 gives the name "Sage 200 UOM Family 0000000042"; keys longer than ten
                 // characters are not cut.

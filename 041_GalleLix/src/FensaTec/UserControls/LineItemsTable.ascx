@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="FensaTec_UserControls_LineItemsTable" %>
+<asp:GridView ID="gv_lineitems" runat="server" />
