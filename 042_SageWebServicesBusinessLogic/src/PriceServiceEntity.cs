@@ -38,9 +38,20 @@ namespace Sage.Web.Services.BusinessLogic
         /// <returns></returns>
         public Framework.ERPData GetInformation(Framework.ERPData priceInformation, Framework.ERPData erpData)
         {
-            // The erpData argument is overwritten at once, so its value is ignored. The result of
-            // CheckPrice is returned.
-            erpData = CheckPrice(priceInformation);
+            // The request names the customer by account number and the item by code; erpData holds
+            // the quantity and is priced in place, in the item's stock unit and the customer's currency.
+            Sage.Accounting.SalesLedger.Customer customer = (Sage.Accounting.SalesLedger.Customer)new Customer().GetInformationAsObject(priceInformation.GetString("CustomerAccountNumber")).DataList[PriceServiceUtilities.FIELD_CUSTOMER];
+            ERPData stockItem = (ERPData)new StockItem().GetInformationAsObject(priceInformation.GetString("StockItemCode")).DataList[PriceServiceUtilities.FIELD_STOCKITEM];
+            erpData.DataList[PriceServiceUtilities.FIELD_ISPROSPECTACCOUNT] = false;
+            erpData.DataList[PriceServiceUtilities.FIELD_ACCOUNTID] = (int)customer.PrimaryKey.GetInt64();
+            erpData.DataList[PriceServiceUtilities.FIELD_PRODUCTID] = stockItem.GetString(Sage.Web.Services.DataObjects.StockItem.CHANGE_PRIMARYKEY);
+            erpData.DataList[PriceServiceUtilities.FIELD_UOMID] = stockItem.GetString(Sage.Web.Services.DataObjects.StockItem.CHANGE_STOCKUNITOFMEASURE);
+            erpData.DataList[PriceServiceUtilities.FIELD_CURRENCY] = customer.CustomerAccount.Currency.CurrencyISOCode.Code;
+            erpData.DataList[PriceServiceUtilities.FIELD_DONOTREPRICE] = false;
+            erpData.DataList[PriceServiceUtilities.FIELD_QUOTEDPRICE] = 0m;
+            CheckPrice(erpData);
+            // Pricing writes the discount percentage as DiscountRate; the price service reads it as DiscountPercent.
+            erpData.DataList[PriceServiceUtilities.FIELD_DISCOUNTPERCENT] = erpData.DataList[PriceServiceUtilities.FIELD_DISCOUNTRATE];
             return erpData;
         }
 #region Non Entity Methods

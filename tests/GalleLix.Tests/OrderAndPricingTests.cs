@@ -86,6 +86,15 @@ namespace GalleLix.Tests
         }
 
         [Fact]
+        public void PriceServiceInformationPricesAStockCodeForAnAccountNumber()
+        {
+            Sage.Web.Services.PriceServiceResponse price = _integration.GetPriceServiceInformation(new CyraliaSessionContext(1, "Demo"),
+                new Sage.Web.Services.PriceServiceInformation { CustomerAccountNumber = "TRA001", StockItemCode = "WIDGET", Quantity = 3 });
+            Assert.Equal(8m, price.PriceBeforeDiscount);
+            Assert.Equal(0m, price.DiscountPercent);
+        }
+
+        [Fact]
         public void AnOrderHeaderIsTotalledFromItsLines()
         {
             OrderHeader header = new OrderHeader { DiscountOrSurchargeType = DiscountOrSurchargeTypeEnum.Discount, Lines = new List<OrderLine>

@@ -48,9 +48,19 @@ namespace IAServiceCore.Tests
         [Fact]
         public void OptionsAreSubstringsOfTheOptimizeValue()
         {
-            Seed().SetValue("Optimize", "UseSchemaMDX LocalCubCache");
-            Assert.True(IAService.IsOptOption("LocalCubCache"));
-            Assert.False(IAService.IsOptOption("RS-MHTML"));
+            RegistryKey key = Seed();
+            object old = key.GetValue("Optimize");
+            key.SetValue("Optimize", "UseSchemaMDX LocalCubCache");
+            try
+            {
+                Assert.True(IAService.IsOptOption("LocalCubCache"));
+                Assert.False(IAService.IsOptOption("RS-MHTML"));
+            }
+            finally
+            {
+                // The engine tests share these values: an option left on changes what they load.
+                if (old == null) key.DeleteValue("Optimize", false); else key.SetValue("Optimize", old);
+            }
         }
 
         [Fact]

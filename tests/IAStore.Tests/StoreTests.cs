@@ -16,6 +16,7 @@ namespace IAStore.Tests
         static readonly string Root = Path.Combine(Path.GetTempPath(), "IAStoreTests");
         static readonly string Store = Path.Combine(Root, "store");
         readonly object _oldRoot;
+        object _oldOptimize;
 
         static StoreTests()
         {
@@ -35,7 +36,9 @@ namespace IAStore.Tests
         {
             RegistryKey key = IAService.OurRootKey.CreateSubKey(IAService.OurKey);
             _oldRoot = key.GetValue("FileRoot");
+            _oldOptimize = key.GetValue("Optimize");
             key.SetValue("FileRoot", Root);
+            key.SetValue("Optimize", "");
             RegistryKey p = Registry.ClassesRoot.CreateSubKey(@"CLSID\{0F3B8C1E-5A1D-4C1B-9E3A-5E1A0C0B0D15}");
             p.CreateSubKey("OLE DB MD Provider").SetValue("", "Stand-in OLAP provider");
             p.CreateSubKey("ProgID").SetValue("", "MSOLAP.2");
@@ -45,6 +48,7 @@ namespace IAStore.Tests
         {
             RegistryKey key = IAService.OurRootKey.CreateSubKey(IAService.OurKey);
             if (_oldRoot == null) key.DeleteValue("FileRoot", false); else key.SetValue("FileRoot", _oldRoot);
+            if (_oldOptimize == null) key.DeleteValue("Optimize", false); else key.SetValue("Optimize", _oldOptimize);
         }
 
         static int FreePort()
