@@ -216,10 +216,10 @@ namespace IACalculatedMemberCtrl {
                 }
                 // The name box supplies both the name argument and the last argument; the solve
                 // order goes from the up-down's decimal to an int.
-                tempRes = theCalcMembers.CreateCalcMemberFromString(p_theHierarchy, tempMember, edtName.Text, iamdx.theMDX, "", Convert.ToInt32(updnSolve.Value), IAEngine.IAEngineEnum.IA_DDLScopeConstants.iAddlScopeGlobal, true, edtName.Text);
+                tempRes = theCalcMembers.CreateCalcMemberFromString(p_theHierarchy, tempMember, edtName.Text, iamdx.theMDX, "", Convert.ToInt32(updnSolve.Value), IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL, true, edtName.Text, null);
                 if (tempRes == null) {
                     MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.information, "Unable to create Calculated Member"),
-                                    TerminologyManager._MSG_(TerminologyManager.TextType.caption, "Error"),
+                                    TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"),
                                     MessageBoxButtons.OK, 
                                     MessageBoxIcon.Warning);
                 } else {

@@ -38,12 +38,13 @@ namespace IADimensionSelector
         internal static bool isVerticalScrollBarVisible(Control ctrl)
         {
             if (ctrl.IsHandleCreated == false) return false;
-            return ((GetWindowLong(ctrl.Handle, GWL_STYLE) & WS_VSCROLL) != 0);
+            // A shown scroll bar takes its width from the client area.
+            return ctrl.Width - ctrl.ClientSize.Width >= SystemInformation.VerticalScrollBarWidth;
         }
         internal static bool isHorizontalScrollBarVisible(Control ctrl)
         {
             if (ctrl.IsHandleCreated == false) return false;
-            return ((GetWindowLong(ctrl.Handle, GWL_STYLE) & WS_HSCROLL) != 0);
+            return ctrl.Height - ctrl.ClientSize.Height >= SystemInformation.HorizontalScrollBarHeight;
         }
 
         #region delegates, properties, and variables
@@ -103,7 +104,7 @@ namespace IADimensionSelector
         /// Tags of the items being dragged, shared between the start of a drag and the drop.
         /// </summary>
         private ArrayList dragItems = null;
-        private BravoRo bravoRoFilter;
+        private BravoRo.BravoRo bravoRoFilter;
         /// <summary>
         /// Null before connect and after disconnect.
         /// </summary>
@@ -601,9 +602,6 @@ namespace IADimensionSelector
         public bool connect(IACommand aCommand)
         {
             this.SuspendLayout();
-            // Only one window can be locked at a time; IntPtr.Zero at the end unlocks it. Reading
-            // Handle also creates the handle if it does not exist yet.
-            LockWindowUpdate(this.Handle);
             if (p_command != null)
             {
                 disconnect();
@@ -616,14 +614,14 @@ namespace IADimensionSelector
             IAAxis anAxis;
             ListViewItem listViewItem;
 
-            int numbDims = p_command.Axes[IAAxisConstants.idxVertical].DimSelections.Count;
-            numbDims += p_command.Axes[IAAxisConstants.idxHorizontal].DimSelections.Count;
-            numbDims += p_command.Axes[IAAxisConstants.idxOutside].DimSelections.Count;
+            int numbDims = p_command.Axes[IAAxisConstants.AXIS_ROWS].DimSelections.Count;
+            numbDims += p_command.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections.Count;
+            numbDims += p_command.Axes[IAAxisConstants.AXIS_FILTER].DimSelections.Count;
             theDimTreeList = new List<IADimensionTree.IADimensionTree>();
             current = 0;
 
             lstRows.Items.Clear();
-            anAxis = aCommand.Axes[IAAxisConstants.idxVertical];
+            anAxis = aCommand.Axes[IAAxisConstants.AXIS_ROWS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 aDimSel = anAxis.DimSelections[i];
@@ -642,7 +640,7 @@ namespace IADimensionSelector
             if (lstRows.Items.Count > 0) lstRows.Items[0].Selected = true;
             
             lstCols.Items.Clear();
-            anAxis = aCommand.Axes[IAAxisConstants.idxHorizontal];
+            anAxis = aCommand.Axes[IAAxisConstants.AXIS_COLUMNS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 aDimSel = anAxis.DimSelections[i];
@@ -660,7 +658,7 @@ namespace IADimensionSelector
             }
             if (lstCols.Items.Count > 0) lstCols.Items[0].Selected = true;
 
-            anAxis = aCommand.Axes[IAAxisConstants.idxOutside];
+            anAxis = aCommand.Axes[IAAxisConstants.AXIS_FILTER];
             foreach (IADimension h in p_command.Session.Dimensions)
             {
                 addDiemnsionToTree(h, anAxis);
@@ -680,7 +678,6 @@ namespace IADimensionSelector
                 this.includedDimensions = p_includeDims;
             }
             this.ResumeLayout();
-            LockWindowUpdate(IntPtr.Zero);
             return true;
 
         }
@@ -801,23 +798,23 @@ namespace IADimensionSelector
                 aDimTree.allowMultiSelect = true;
                 aDimTree.Visible = true;
 
-                if (aDimSel.OnAxis == IAAxisConstants.idxVertical)
+                if (aDimSel.OnAxis == IAAxisConstants.AXIS_ROWS)
                 {
                     aDimTree.dimensionColour = lstRows.ForeColor;
                     if (disconnectFirst) aDimTree.disconnect();
-                    aDimTree.connect(p_command.Axes[IAAxisConstants.idxVertical], aDimSel.Name);
+                    aDimTree.connect(p_command.Axes[IAAxisConstants.AXIS_ROWS], aDimSel.Name);
                 }
-                if (aDimSel.OnAxis == IAAxisConstants.idxHorizontal)
+                if (aDimSel.OnAxis == IAAxisConstants.AXIS_COLUMNS)
                 {
                     aDimTree.dimensionColour = lstCols.ForeColor;
                     if (disconnectFirst) aDimTree.disconnect();
-                    aDimTree.connect(p_command.Axes[IAAxisConstants.idxHorizontal], aDimSel.Name);
+                    aDimTree.connect(p_command.Axes[IAAxisConstants.AXIS_COLUMNS], aDimSel.Name);
                 }
-                if (aDimSel.OnAxis == IAAxisConstants.idxOutside)
+                if (aDimSel.OnAxis == IAAxisConstants.AXIS_FILTER)
                 {
                     aDimTree.dimensionColour = bravoRoFilter.ForeColor;
                     if (disconnectFirst) aDimTree.disconnect();
-                    aDimTree.connect(p_command.Axes[IAAxisConstants.idxOutside], aDimSel.Name);
+                    aDimTree.connect(p_command.Axes[IAAxisConstants.AXIS_FILTER], aDimSel.Name);
                 }
 
                 // highlightMembers true shows the current selections; false highlights the first
@@ -1077,11 +1074,11 @@ namespace IADimensionSelector
             IAAxisConstants anAxis;
             if (lv.Name.Equals("lstRows") == true)
             {
-                anAxis = IAAxisConstants.idxVertical;
+                anAxis = IAAxisConstants.AXIS_ROWS;
             }
             else if (lv.Name.Equals("lstCols") == true)
             {
-                anAxis = IAAxisConstants.idxHorizontal;
+                anAxis = IAAxisConstants.AXIS_COLUMNS;
             }
             else
             {
@@ -1105,10 +1102,10 @@ namespace IADimensionSelector
             }
             switch (anAxis)
             {
-                case IAAxisConstants.idxVertical:
+                case IAAxisConstants.AXIS_ROWS:
                     lstRows_Click(null, null);
                     break;
-                case IAAxisConstants.idxHorizontal:
+                case IAAxisConstants.AXIS_COLUMNS:
                     lstCols_Click(null, null);
                     break;
             }
@@ -1318,8 +1315,8 @@ namespace IADimensionSelector
                         // check.
                         checkDimSelRules(aDimSel, true);
                     }
-                    p_command.MoveDimSelection(aDimSel, IAAxisConstants.idxOutside, aNode.Index, null);
-                    changeAxisForDimension(aDimSel.Name, p_command.Axes[IAAxisConstants.idxOutside]);
+                    p_command.MoveDimSelection(aDimSel, IAAxisConstants.AXIS_FILTER, aNode.Index, null);
+                    changeAxisForDimension(aDimSel.Name, p_command.Axes[IAAxisConstants.AXIS_FILTER]);
                 }
             }
             if (lstRows.Items.Count > 0 && lstCols.Items.Count > 0)
@@ -1342,38 +1339,38 @@ namespace IADimensionSelector
             IADimSelection aDimSel;
             ArrayList fred = new ArrayList();
 
-            IAAxis anAxis = p_command.Axes[IAAxisConstants.idxHorizontal];
+            IAAxis anAxis = p_command.Axes[IAAxisConstants.AXIS_COLUMNS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 aDimSel = anAxis.DimSelections[i];
                 fred.Add(aDimSel);
             }
-            anAxis = p_command.Axes[IAAxisConstants.idxVertical];
+            anAxis = p_command.Axes[IAAxisConstants.AXIS_ROWS];
             int numb = anAxis.DimSelections.Count;
             for (int i = numb - 1; i >= 0; i--)
             {
                 aDimSel = anAxis.DimSelections[i];
-                this.changeAxisForDimension(aDimSel.Name, p_command.Axes[IAAxisConstants.idxHorizontal]);
-                p_command.MoveDimension(aDimSel.Name, IAAxisConstants.idxHorizontal, 0, null);
+                this.changeAxisForDimension(aDimSel.Name, p_command.Axes[IAAxisConstants.AXIS_COLUMNS]);
+                p_command.MoveDimension(aDimSel.Name, IAAxisConstants.AXIS_COLUMNS, 0, null);
             }
             // The list views are rebuilt from the axes rather than patched, so they follow
             // whatever order the command ends up with.
-            anAxis = p_command.Axes[IAAxisConstants.idxHorizontal];
+            anAxis = p_command.Axes[IAAxisConstants.AXIS_COLUMNS];
             for (int i = 0; i < fred.Count; i++)
             {
                 aDimSel = (IADimSelection)fred[i];
-                this.changeAxisForDimension(aDimSel.Name, p_command.Axes[IAAxisConstants.idxVertical]);
-                p_command.MoveDimension(aDimSel.Name, IAAxisConstants.idxVertical, i, null);
+                this.changeAxisForDimension(aDimSel.Name, p_command.Axes[IAAxisConstants.AXIS_ROWS]);
+                p_command.MoveDimension(aDimSel.Name, IAAxisConstants.AXIS_ROWS, i, null);
             }
             lstRows.Items.Clear();
-            anAxis = p_command.Axes[IAAxisConstants.idxVertical];
+            anAxis = p_command.Axes[IAAxisConstants.AXIS_ROWS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 ListViewItem listViewItem = lstRows.Items.Add(DimSelectionDisplayName(anAxis.DimSelections[i]));
                 listViewItem.Tag = anAxis.DimSelections[i];
             }
             lstCols.Items.Clear();
-            anAxis = p_command.Axes[IAAxisConstants.idxHorizontal];
+            anAxis = p_command.Axes[IAAxisConstants.AXIS_COLUMNS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 ListViewItem listViewItem = lstCols.Items.Add(DimSelectionDisplayName(anAxis.DimSelections[i]));
@@ -1398,7 +1395,7 @@ namespace IADimensionSelector
             // The getter also updates isInQuery on every selection as a side effect.
             p_includeDims = includedDimensions + aDimName + '\x0001';
             lstRows.Items.Clear();
-            IAAxis anAxis = p_command.Axes[IAAxisConstants.idxVertical];
+            IAAxis anAxis = p_command.Axes[IAAxisConstants.AXIS_ROWS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 ListViewItem listViewItem = lstRows.Items.Add(DimSelectionDisplayName(anAxis.DimSelections[i]));
@@ -1410,7 +1407,7 @@ namespace IADimensionSelector
                 }
             }
             lstCols.Items.Clear();
-            anAxis = p_command.Axes[IAAxisConstants.idxHorizontal];
+            anAxis = p_command.Axes[IAAxisConstants.AXIS_COLUMNS];
             for (int i = 0; i < anAxis.DimSelections.Count; i++)
             {
                 ListViewItem listViewItem = lstCols.Items.Add(DimSelectionDisplayName(anAxis.DimSelections[i]));
@@ -1510,13 +1507,13 @@ namespace IADimensionSelector
                     return "";
                 IAAxis anAxis;
                 string returnString = "";
-                anAxis = p_command.Axes[IAAxisConstants.idxVertical];
+                anAxis = p_command.Axes[IAAxisConstants.AXIS_ROWS];
                 for (int i = 0; i < anAxis.DimSelections.Count; i++)
                 {
                     returnString += anAxis.DimSelections[i].Name + '\x0001';
                     anAxis.DimSelections[i].isInQuery = true;
                 }
-                anAxis = p_command.Axes[IAAxisConstants.idxHorizontal];
+                anAxis = p_command.Axes[IAAxisConstants.AXIS_COLUMNS];
                 for (int i = 0; i < anAxis.DimSelections.Count; i++)
                 {
                     returnString += anAxis.DimSelections[i].Name + '\x0001';
@@ -1596,25 +1593,25 @@ namespace IADimensionSelector
             if (oriTree != null)
             {
                 aDimSel = null;
-                for (i = 0; i < theCommand.Axes[IAAxisConstants.idxOutside].DimSelections.Count; i++)
+                for (i = 0; i < theCommand.Axes[IAAxisConstants.AXIS_FILTER].DimSelections.Count; i++)
                 {
-                    if (theCommand.Axes[IAAxisConstants.idxOutside].DimSelections[i].Name == oriTree.theDimensionName)
+                    if (theCommand.Axes[IAAxisConstants.AXIS_FILTER].DimSelections[i].Name == oriTree.theDimensionName)
                     {
-                        aDimSel = theCommand.Axes[IAAxisConstants.idxOutside].DimSelections[i];
+                        aDimSel = theCommand.Axes[IAAxisConstants.AXIS_FILTER].DimSelections[i];
                     }
                 }
-                for (i = 0; i < theCommand.Axes[IAAxisConstants.idxVertical].DimSelections.Count; i++)
+                for (i = 0; i < theCommand.Axes[IAAxisConstants.AXIS_ROWS].DimSelections.Count; i++)
                 {
-                    if (theCommand.Axes[IAAxisConstants.idxVertical].DimSelections[i].Name == oriTree.theDimensionName)
+                    if (theCommand.Axes[IAAxisConstants.AXIS_ROWS].DimSelections[i].Name == oriTree.theDimensionName)
                     {
-                        aDimSel = theCommand.Axes[IAAxisConstants.idxVertical].DimSelections[i];
+                        aDimSel = theCommand.Axes[IAAxisConstants.AXIS_ROWS].DimSelections[i];
                     }
                 }
-                for (i = 0; i < theCommand.Axes[IAAxisConstants.idxHorizontal].DimSelections.Count; i++)
+                for (i = 0; i < theCommand.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections.Count; i++)
                 {
-                    if (theCommand.Axes[IAAxisConstants.idxHorizontal].DimSelections[i].Name == oriTree.theDimensionName)
+                    if (theCommand.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections[i].Name == oriTree.theDimensionName)
                     {
-                        aDimSel = theCommand.Axes[IAAxisConstants.idxHorizontal].DimSelections[i];
+                        aDimSel = theCommand.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections[i];
                     }
                 }
                 if (aDimSel != null) showDimension(aDimSel, true, true);

@@ -10,7 +10,7 @@ using ValmeVex.Utility;
 
 namespace IADimensionTree
 {
-	public class IADimensionTree : System.Windows.Forms.UserControl
+	public partial class IADimensionTree : System.Windows.Forms.UserControl
 	{
 		public event selectionChangedHandler OnSelectionChanged;
 		public event selectionRulesChangedHandler OnSelectionRulesChanged;
@@ -119,7 +119,7 @@ namespace IADimensionTree
 			}
 
 			// The "more" text is built once here, so it uses the page size read above.
-			more = String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "<<Double click for next {0}>>"),this.maxDisplay.ToString());
+			more = String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "<<Double click for next {0}>>"),this.maxDisplay.ToString());
 		}
 
 		/// <summary> 
@@ -835,7 +835,7 @@ namespace IADimensionTree
 
 			// On the measures dimension placed on rows, multi-select is turned off before the tree
 			// is drawn, which also limits the context menu built in pumMain_Popup.
-			if (this.p_theDimSel.Dimension.Name == p_theAxis.Session.Measures[0].Dimension.Name && this.p_theDimSel.OnAxis == IAEngine.IAEngineEnum.IAAxisConstants.IA_ROWS)
+			if (this.p_theDimSel.Dimension.Name == p_theAxis.Session.Measures[0].Dimension.Name && this.p_theDimSel.OnAxis == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS)
 			{
 				this.allowMultiSelect = false;
 			}
@@ -1061,7 +1061,7 @@ namespace IADimensionTree
 				// setting is forced on when the selection is not on rows and off when it is.
 				if (this.p_theDimSel.Dimension.Name == this.p_theAxis.Session.Measures[0].Dimension.Name)
 				{
-					if (this.p_theDimSel.OnAxis == IAEngine.IAEngineEnum.IAAxisConstants.IA_ROWS)
+					if (this.p_theDimSel.OnAxis == IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS)
 					{
 						this.trvMembers.multiSelect = false;
 						this.p_allowMultiSelect = false;
@@ -1666,7 +1666,7 @@ namespace IADimensionTree
 					pumMainNewNamedSet.Enabled = true;
 					// Global named sets and calc members cannot be edited or deleted from here.
 					// Only user-scoped ones can.
-					if (aSet.Scope != IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL)
+					if (aSet.Scope != IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL)
 					{
 						pumMainEdit.Enabled = true;
 						pumMainDelete.Enabled = true;
@@ -1682,7 +1682,7 @@ namespace IADimensionTree
 					aCalcMem = (IAEngine.IAUserSession.IACalcMember)aNode.Tag;
 					pumMainNewCalcMem.Enabled = true;
 					pumMainNewNamedSet.Enabled = true;
-					if (aCalcMem.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL)
+					if (aCalcMem.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL)
 					{
 						pumMainEdit.Enabled = false;
 						pumMainDelete.Enabled = false;
@@ -2038,7 +2038,7 @@ namespace IADimensionTree
 				{
 					try
 					{
-						aCalcMem = (IAEngine.IAUserSession.IACalcMember)p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,null,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.USER,true,newMemberName,null);
+						aCalcMem = (IAEngine.IAUserSession.IACalcMember)p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,null,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,true,newMemberName,null);
 					}
 					catch
 					{
@@ -2049,7 +2049,7 @@ namespace IADimensionTree
 				{
 					try
 					{
-						aCalcMem = (IAEngine.IAUserSession.IACalcMember)p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,theParentMember,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.USER,true,newMemberName,null);	
+						aCalcMem = (IAEngine.IAUserSession.IACalcMember)p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,theParentMember,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,true,newMemberName,null);	
 					}
 					catch
 					{
@@ -2096,7 +2096,7 @@ namespace IADimensionTree
 			}
 			else
 			{
-				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"Unable to create Calculation"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"),MessageBoxButtons.OK,MessageBoxIcon.Exclamation);
+				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"Unable to create Calculation"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"),MessageBoxButtons.OK,MessageBoxIcon.Exclamation);
 			}
 			this.Cursor = Cursors.Default;
 		}
@@ -2139,12 +2139,12 @@ namespace IADimensionTree
 				}
 				else
 				{
-					MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"There is already a named set called {0}"),anInput.enteredValue),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
+					MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"There is already a named set called {0}"),anInput.enteredValue),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
 					gotValidValue = false;
 				}
 				if (anInput.enteredValue == "")
 				{
-					MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"Please enter a name"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
+					MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"Please enter a name"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
 					gotValidValue = false;
 				}
 			}
@@ -2176,7 +2176,7 @@ namespace IADimensionTree
 					}
 				}
 				newMemberName = aMemSet.MDXExpression;
-				aNamedSet = p_theDimSel.Session.NamedSets.CreateNamedSetFromString(anInput.enteredValue,newMemberName,IAEngine.IAEngineEnum.IA_DDLScopeConstants.USER,anInput.enteredValue,null);
+				aNamedSet = p_theDimSel.Session.NamedSets.CreateNamedSetFromString(anInput.enteredValue,newMemberName,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,anInput.enteredValue,null);
 				aNamedSet.HierarchyName = p_theDimSel.Name;
 				aNamedSet.DimensionNames = p_theDimSel.Dimension.Name;
 				anInput.Close();
@@ -2260,7 +2260,7 @@ namespace IADimensionTree
 				{
 					IAEngine.IAUserSession.IANamedSet aSet;
 					aSet = (IAEngine.IAUserSession.IANamedSet)aNode.Tag;
-					if (MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"Are you sure you want to delete the Named Set: {0}?"),aSet.Caption),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Delete"),MessageBoxButtons.YesNo,MessageBoxIcon.Question) == DialogResult.Yes)
+					if (MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"Are you sure you want to delete the Named Set: {0}?"),aSet.Caption),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Delete"),MessageBoxButtons.YesNo,MessageBoxIcon.Question) == DialogResult.Yes)
 					{
 						aSet.Session.NamedSets.DropNamedSet(aSet,null);
 						aNode.Remove();
@@ -2271,7 +2271,7 @@ namespace IADimensionTree
 				{
 					IAEngine.IAUserSession.IACalcMember aCalcMem;
 					aCalcMem = (IAEngine.IAUserSession.IACalcMember)aNode.Tag;
-					if (MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"Are you sure you want to delete the Member: {0}?"),aCalcMem.Caption),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Delete"),MessageBoxButtons.YesNo,MessageBoxIcon.Question) == DialogResult.Yes)
+					if (MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"Are you sure you want to delete the Member: {0}?"),aCalcMem.Caption),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Delete"),MessageBoxButtons.YesNo,MessageBoxIcon.Question) == DialogResult.Yes)
 					{
 						// A calc member used in a filter or sort on the axis is not dropped, and
 						// the method returns before the selection changes.
@@ -2283,7 +2283,7 @@ namespace IADimensionTree
 						}
 						else
 						{
-							MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"The Member: {0} exists in a filter or sort condition, Please remove it and then delete this member."),aCalcMem.Caption),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Delete"));
+							MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"The Member: {0} exists in a filter or sort condition, Please remove it and then delete this member."),aCalcMem.Caption),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Delete"));
 							return;
 						}
 					}
@@ -2402,7 +2402,7 @@ namespace IADimensionTree
 								aMem = aMemSet[i];
 								// Calculated tuples are skipped and get no node, even though they
 								// take up one of the rangeEnd slots.
-								if (aMem.MemberType != IAEngine.IAEngineEnum.IAMemberTypes.calculatedTuple)
+								if (aMem.MemberType != IAEngine.IAEngineEnum.IAMemberTypes.MDMEMBER_TYPE_FORMULA)
 								{
 									aMoreNode = aNode.Nodes.Add(aMem.Caption);
 									// Level icons are images 0 to 11. Any level of 12 or deeper
@@ -2640,7 +2640,7 @@ namespace IADimensionTree
 							if (aNode != null)
 							{
 								aCalcMem = this.p_theDimSel.Session.CalcMembers[aMem.Name];
-								if (aCalcMem.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL)
+								if (aCalcMem.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL)
 								{
 									levNo = 20;
 								}
@@ -2671,7 +2671,7 @@ namespace IADimensionTree
 							aNode = null;
 							levNo = 11;
 							aMem = aMemSet[i];
-							if (aMem.MemberType != IAEngine.IAEngineEnum.IAMemberTypes.calculatedTuple )
+							if (aMem.MemberType != IAEngine.IAEngineEnum.IAMemberTypes.MDMEMBER_TYPE_FORMULA )
 							{
 								cnt++;
 								if (sameLevels)
@@ -2825,7 +2825,7 @@ namespace IADimensionTree
 			{
 				if (list.GetUpperBound(0) == -1)
 				{
-					MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"No members found with the specified search criteria"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"No Members"),MessageBoxButtons.OK,MessageBoxIcon.Exclamation);
+					MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"No members found with the specified search criteria"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"No Members"),MessageBoxButtons.OK,MessageBoxIcon.Exclamation);
 				}
 				this.lstFind.Tag = list;
 				this.lstFind.ShowItemToolTips = true;
@@ -2858,7 +2858,7 @@ namespace IADimensionTree
 			}
 			else
 			{
-				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"No members found with the specified search criteria"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"No Members"),MessageBoxButtons.OK,MessageBoxIcon.Exclamation);
+				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"No members found with the specified search criteria"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"No Members"),MessageBoxButtons.OK,MessageBoxIcon.Exclamation);
 			}
 			if (memberNameReplacedWithCaption != "")
 			{
@@ -3000,7 +3000,7 @@ namespace IADimensionTree
 
 		private void butDelete_Click(object sender, System.EventArgs e)
 		{
-			if (lstSelections.SelectedItems.Count > 0 && MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"Are you sure you want to delete the selected Item[s]?"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Warning"),MessageBoxButtons.YesNo,MessageBoxIcon.Question) == DialogResult.Yes)
+			if (lstSelections.SelectedItems.Count > 0 && MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"Are you sure you want to delete the selected Item[s]?"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Warning"),MessageBoxButtons.YesNo,MessageBoxIcon.Question) == DialogResult.Yes)
 			{
 				// Removes from the end backwards so the SelectedItems indexes that are still to be
 				// visited stay valid.
@@ -3245,18 +3245,18 @@ namespace IADimensionTree
 				}
 				else
 				{
-					MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"There is already a named set called {0}"),anInput.enteredValue),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
+					MessageBox.Show(String.Format(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"There is already a named set called {0}"),anInput.enteredValue),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
 					gotValidValue = false;
 				}
 				if (anInput.enteredValue == "")
 				{
-					MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE,"Please enter a name"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
+					MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message,"Please enter a name"),TerminologyManager._MSG_(TerminologyManager.TextType.TITLE,"Error"));
 					gotValidValue = false;
 				}
 			}
 			if (anInput.result == true && aMemSet != null && aMemSet.HasContent == true)
 			{
-				aNamedSet = p_theDimSel.Session.NamedSets.CreateNamedSetFromSet(anInput.enteredValue,aMemSet,IAEngine.IAEngineEnum.IA_DDLScopeConstants.USER,anInput.enteredValue,null);
+				aNamedSet = p_theDimSel.Session.NamedSets.CreateNamedSetFromSet(anInput.enteredValue,aMemSet,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,anInput.enteredValue,null);
 				aNamedSet.DimensionNames = p_theDimSel.Dimension.Name;
 				aNamedSet.HierarchyName = p_theDimSel.Name;
 				aNode = this.trvMembers.Nodes.Add(aNamedSet.Caption);
@@ -3512,7 +3512,7 @@ namespace IADimensionTree
 								}
 								aNode = calcMemNod.Nodes.Add(aMem.Caption);
 								aCalcMem = p_theDimSel.Session.CalcMembers[aMem.Name];
-								if (aCalcMem.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL)
+								if (aCalcMem.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL)
 								{
 									levNo = 20;
 								}
@@ -3650,7 +3650,7 @@ namespace IADimensionTree
 						{
 							aNode = this.trvMembers.Nodes.Add(aSet.Caption);
 							aNode.Tag = aSet;
-							if (aSet.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL)
+							if (aSet.Scope == IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL)
 							{
 								aNode.ImageIndex = 15;
 								aNode.SelectedImageIndex = 15;
@@ -3698,7 +3698,7 @@ namespace IADimensionTree
 				aCalcMem = p_theDimSel.Session.CalcMembers[aMem.Name];
 				// Only non-global calculated measures go under Calculations. Global ones are drawn
 				// with their measure group below.
-				if (aCalcMem.Scope != IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL )
+				if (aCalcMem.Scope != IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL )
 				{
 					aNode = calcMemNod.Nodes.Add(aMem.UniqueName,aMem.Caption);
 					aNode.ImageIndex = 21;
@@ -3723,7 +3723,7 @@ namespace IADimensionTree
 					IAEngine.IAUserSession.IACalcMember calcMem = this.p_theDimSel.Session.CalcMembers[aMeasures[i].Name];
 					if (calcMem != null)
 					{
-						if (calcMem.Scope != IAEngine.IAEngineEnum.IA_DDLScopeConstants.GLOBAL )
+						if (calcMem.Scope != IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL )
 						{
 							continue;
 						}
@@ -3896,7 +3896,7 @@ namespace IADimensionTree
 				aMember.GetType() == typeof(IAEngine.IAUserSession.IAIconMember))
 			{
 				IAEngine.IAUserSession.IAMember aMem = (IAEngine.IAUserSession.IAMember)aMember;
-				if (aMem.MemberType == IAEngine.IAEngineEnum.IAMemberTypes.calculatedTuple)
+				if (aMem.MemberType == IAEngine.IAEngineEnum.IAMemberTypes.MDMEMBER_TYPE_FORMULA)
 				{
 					IAEngine.IAUserSession.IACalcMember aCalcMem = aMem.Session.CalcMembers[aMem.Name];
 					if (aCalcMem != null)
@@ -3963,7 +3963,7 @@ namespace IADimensionTree
 			else if (aMember.GetType() == typeof(IAEngine.IAUserSession.IAMember))
 			{
 				IAEngine.IAUserSession.IAMember aMem = (IAEngine.IAUserSession.IAMember)aMember;
-				if (aMem.MemberType == IAEngine.IAEngineEnum.IAMemberTypes.calculatedTuple)
+				if (aMem.MemberType == IAEngine.IAEngineEnum.IAMemberTypes.MDMEMBER_TYPE_FORMULA)
 				{
 					IAEngine.IAUserSession.IACalcMember aCalcMem = aMem.Session.CalcMembers[aMem.Name];
 					memberName = aCalcMem.Name;
@@ -4103,7 +4103,7 @@ namespace IADimensionTree
 				if (aNode.Tag.GetType() == typeof(IAEngine.IAUserSession.IAMember))
 				{
 					IAEngine.IAUserSession.IAMember aMember = (IAEngine.IAUserSession.IAMember)aNode.Tag;
-					if (aMember.MemberType == IAEngine.IAEngineEnum.IAMemberTypes.calculatedTuple)
+					if (aMember.MemberType == IAEngine.IAEngineEnum.IAMemberTypes.MDMEMBER_TYPE_FORMULA)
 					{
 						return false;
 					}

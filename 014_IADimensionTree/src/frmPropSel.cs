@@ -82,15 +82,15 @@ namespace IADimensionTree {
 			butFind.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.UnEscaped, 	 butFind.Text);
 			butAll.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.UnEscaped, 	 butAll.Text);
 			
-			lblRule.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label, 	 lblRule.Text);
-			label1.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   label1.Text);
-			label2.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   label2.Text);
-			label3.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   label3.Text);
-			grpFind.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   grpFind.Text);
-			tabFind.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   tabFind.Text);
-			tabIndividual.Text=ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   tabIndividual.Text);
-			tabRule.Text	=ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   tabRule.Text);
-			colMembers.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.Label,   colMembers.Text);
+			lblRule.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL, 	 lblRule.Text);
+			label1.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   label1.Text);
+			label2.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   label2.Text);
+			label3.Text		= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   label3.Text);
+			grpFind.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   grpFind.Text);
+			tabFind.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   tabFind.Text);
+			tabIndividual.Text=ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   tabIndividual.Text);
+			tabRule.Text	=ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   tabRule.Text);
+			colMembers.Text	= ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.LABEL,   colMembers.Text);
 		}
 
 		/// <summary>

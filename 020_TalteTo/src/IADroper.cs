@@ -76,9 +76,6 @@ namespace TalteTo{
 
  
 		public void unhighlightTokens(IARichText.IARichText aText){
-			// Repaints of theEditBox, which must be set by now, are held back so the select-all
-			// recolouring does not flicker.
-			LockWindowUpdate(theEditBox.Handle);
 		// The selection is saved and restored so that the user's caret survives the recolouring.
 		int holdSelS = aText.SelectionStart;
 		int holdSelL = aText.SelectionLength;
@@ -94,7 +91,6 @@ namespace TalteTo{
 			IADropTarget currentTarget = (IADropTarget)theDropTargets[i];
 			currentTarget.highLighted = false;
 		}
-		LockWindowUpdate(IntPtr.Zero);
 		}
 
 		public IADropTarget getDropTargetAt(IAEngine.IARoot source, int index){

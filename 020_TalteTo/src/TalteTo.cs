@@ -641,8 +641,7 @@ namespace TalteTo
                     Point p = new Point();
                     // The drop position comes from the live cursor, converted to editor client
                     // coordinates, not from the caret. Only the fallback insert uses dropPos.
-                    GetCursorPos(ref p);
-                    ScreenToClient(edtMDX.Handle, ref p);
+                    p = edtMDX.PointToClient(Control.MousePosition);
                     int textPos = edtMDX.GetCharIndexFromPosition(p);
 
                     // double check that there's a drop target where the drag was dropped
@@ -681,8 +680,7 @@ namespace TalteTo
         private void tmrMousePos_Tick(object sender, System.EventArgs e)
         {
             Point p = new Point();
-            GetCursorPos(ref p);
-            ScreenToClient(edtMDX.Handle, ref p);
+            p = edtMDX.PointToClient(Control.MousePosition);
             if ((p.X < 0) || (p.Y < 0) || (p.X > edtMDX.Width) || (p.Y > edtMDX.Height))
             {
                 // not in the edit area restore highlights
@@ -727,22 +725,8 @@ namespace TalteTo
 
         private bool isLeftMouseButtonDown()
         {
-            int left;
-            int swapped;
-            // VK_LBUTTON and VK_RBUTTON name physical buttons. When the user has swapped buttons
-            // (non-zero metric), the primary button is the physical right one.
-            swapped = GetSystemMetrics(SM_SWAPBUTTON);
-            if (swapped == 0)
-            {   
-                left = VK_LBUTTON;
-            }
-            else
-            {
-                left = VK_RBUTTON;
-            }
-            // GetKeyState sets the high bit, which makes the short negative, while the key is
-            // down.
-            return (GetKeyState (left) < 0);
+            // The framework reports the primary button as Left, swapped buttons included.
+            return (Control.MouseButtons & MouseButtons.Left) != 0;
         }
 
         /// <summary>

@@ -190,7 +190,7 @@ namespace IANamedSetCtrl
 		{
 			if (edtSetName.Text.Trim() == "")
 			{
-				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "Please enter a name") ,
+				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "Please enter a name") ,
 					TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
 				return;
 			}
@@ -212,7 +212,7 @@ namespace IANamedSetCtrl
 				// succeeds.
 				if (ns != null && "["+edtSetName.Text+"]" != ns.Name)
 				{
-					IANamedSet newNS = p_theSet.Session.NamedSets.CreateNamedSetFromString(edtSetName.Text, iamdx.theMDX, IA_DDLScopeConstants.IA_DDLCubeScope, edtSetName.Text, null);
+					IANamedSet newNS = p_theSet.Session.NamedSets.CreateNamedSetFromString(edtSetName.Text, iamdx.theMDX, IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL, edtSetName.Text, null);
 					if (newNS != null)
 					{
 						p_theSet = newNS;
@@ -230,7 +230,7 @@ namespace IANamedSetCtrl
 					}
 					else
 					{
-						MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "Unable to create Named Set") ,
+						MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "Unable to create Named Set") ,
 							TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 					}
 				}
@@ -242,7 +242,7 @@ namespace IANamedSetCtrl
 					{
 						p_theSet.Session.NamedSets.DropNamedSet(ns, null);
 					}
-					IANamedSet newNS = p_theSet.Session.NamedSets.CreateNamedSetFromString(edtSetName.Text, iamdx.theMDX, IA_DDLScopeConstants.IA_DDLCubeScope, edtSetName.Text, null);
+					IANamedSet newNS = p_theSet.Session.NamedSets.CreateNamedSetFromString(edtSetName.Text, iamdx.theMDX, IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL, edtSetName.Text, null);
 					if (newNS != null)
 					{
 						p_theSet = newNS;
@@ -262,7 +262,7 @@ namespace IANamedSetCtrl
 							ns.Session.NamedSets.Add(ns);
 						}
 						ns = null;
-						MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "Unable to create Named Set") ,
+						MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "Unable to create Named Set") ,
 							TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 					}
 				}
@@ -270,7 +270,7 @@ namespace IANamedSetCtrl
 			catch
 			{
 				ns = null;
-				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "Unable to create Named Set") ,
+				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "Unable to create Named Set") ,
 					TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 			}
 			// Reached after both success and failure, so the wait cursor is always cleared.

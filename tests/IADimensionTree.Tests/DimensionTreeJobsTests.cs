@@ -1,0 +1,135 @@
+using System;
+using System.Collections;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using IAEngine.IAEngineEnum;
+using IAEngine.IAUserSession;
+using Xunit;
+
+namespace IADimensionTree.Tests
+{
+    public class DimensionTreeJobsTests : IDisposable
+    {
+        readonly ControlHost h = new ControlHost();
+        readonly Form form = new Form();
+        readonly IADimensionTree tree = new IADimensionTree();
+        readonly IATreeView.IATreeView trv;
+
+        public DimensionTreeJobsTests()
+        {
+            form.Controls.Add(tree);
+            tree.Dock = DockStyle.Fill;
+            tree.allowMultiSelect = true;
+            form.Show();
+            Assert.True(tree.connect(h.Command.Axes[IAAxisConstants.AXIS_ROWS], h.Rows.Name));
+            trv = ControlHost.Find<IATreeView.IATreeView>(tree);
+        }
+
+        public void Dispose()
+        {
+            form.Close();
+            h.Dispose();
+        }
+
+        TreeNode Node(params string[] path)
+        {
+            TreeNodeCollection nodes = trv.Nodes;
+            TreeNode n = null;
+            foreach (string text in path)
+            {
+                n = nodes.Cast<TreeNode>().First(x => x.Text == text);
+                n.Expand();
+                nodes = n.Nodes;
+            }
+            return n;
+        }
+
+        // Selects the nodes and clicks the context-menu item as the user does.
+        void Menu(string item, params TreeNode[] selected)
+        {
+            trv.SelectedNodes = new ArrayList(selected);
+            typeof(ContextMenu).GetMethod("OnPopup", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(trv.ContextMenu, new object[] { EventArgs.Empty });
+            Find(trv.ContextMenu.MenuItems, item).PerformClick();
+        }
+
+        static MenuItem Find(Menu.MenuItemCollection items, string text)
+        {
+            foreach (MenuItem m in items)
+            {
+                if (m.Text == text) return m;
+                MenuItem sub = Find(m.MenuItems, text);
+                if (sub != null) return sub;
+            }
+            return null;
+        }
+
+        string[] AxisMembers()
+        {
+            IAMemberSet set = h.Rows.AllMemberSet;
+            return Enumerable.Range(0, set.Count).Select(i => set[i].UniqueName).ToArray();
+        }
+
+        [Fact]
+        public void SelectedMemberChildrenGoOnTheAxis()
+        {
+            Menu("Children of Bikes", Node("All Product", "Bikes"));
+            Assert.Equal(new[] { "[Product].[Bikes].[Road]", "[Product].[Bikes].[Mountain]" }, AxisMembers());
+        }
+
+        [Fact]
+        public void MdxEnteredInTheEditorBecomesTheRule()
+        {
+            ControlHost.OnDialog<frmMDX>(d =>
+            {
+                d.talteTo1.theMDX = "{[Product].[Parts].Children}";
+                ControlHost.Click(d, "OK");
+            });
+            Menu("MDX Selection", Node("All Product", "Parts"));
+            Assert.Equal(new[] { "[Product].[Parts].[Chain]" }, AxisMembers());
+        }
+
+        [Fact]
+        public void NewCalculationIsMadeThroughTheCalculatedMemberDialog()
+        {
+            ControlHost.OnDialog<frmCalcMem>(d =>
+            {
+                d.Controls.Find("edtName", true)[0].Text = "Cycles";
+                ControlHost.Click(d, "OK");
+            });
+            Menu("New Calculation", Node("All Product", "Bikes", "Road"), Node("All Product", "Bikes", "Mountain"));
+            Assert.Empty(ControlHost.Messages);
+            IACalcMember made = h.Session.CalcMembers["Cycles"];
+            Assert.True(made != null, string.Join(",", Enumerable.Range(0, h.Session.CalcMembers.Count).Select(i => h.Session.CalcMembers[i].Name + "/" + h.Session.CalcMembers[i].Caption)) + string.Join(",", ControlHost.Messages));
+            Assert.Equal("SUM({[Product].[Bikes].[Road],[Product].[Bikes].[Mountain]})", made.ExpressionString);
+            Assert.Null(h.Session.CalcMembers["New Calculation 1"]);
+            Assert.Equal("Cycles", Node("Calculations").Nodes[0].Text);
+        }
+
+        [Fact]
+        public void NamedSetIsMadeFromTheSelectionAndEditedThroughTheNamedSetDialog()
+        {
+            ControlHost.OnDialog<frmInput>(d =>
+            {
+                d.Controls.OfType<TextBox>().Single().Text = "Some";
+                ControlHost.Click(d, "OK");
+            });
+            Menu("New Named Set", Node("All Product", "Bikes"));
+            TreeNode setNode = trv.Nodes.Cast<TreeNode>().Single(n => n.Tag is IANamedSet);
+            Assert.Equal("Some", setNode.Text);
+            Assert.Empty(ControlHost.Messages);
+
+            ControlHost.OnDialog<frmNamedSet>(d =>
+            {
+                d.Controls.Find("edtSetName", true)[0].Text = "Cycles";
+                ControlHost.Find<TalteTo.TalteTo>(d).theMDX = "{[Product].[Bikes].Children}";
+                ControlHost.Click(d, "OK");
+            });
+            Menu("Edit", setNode);
+            IANamedSet set = h.Session.NamedSets["Cycles"];
+            Assert.Equal("{[Product].[Bikes].Children}", set.ExpressionString);
+            Assert.Same(set, setNode.Tag);
+            Assert.Null(h.Session.NamedSets["Some"]);
+        }
+    }
+}
