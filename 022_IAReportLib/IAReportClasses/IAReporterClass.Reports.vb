@@ -360,15 +360,19 @@ Partial Public Class IAReporterClass
         For Each memberName As String In MainReport.reportSetMembers
             Dim member As IAMember = main.session.LookupMember(memberName)
             For Each r As clsSubReport In MainReport.AllReports
-                Dim selection As IADimSelection = r.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER).DimSelections(member.Hierarchy.UniqueName)
-                If selection Is Nothing Then Continue For
-                selection.RemoveAll()
-                selection.AddMember(member)
+                Dim found As Boolean = False
+                For Each selection As IADimSelection In r.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER).DimSelections
+                    If Not selection.isInQuery OrElse selection.Dimension.UniqueName <> member.Dimension.UniqueName Then Continue For
+                    selection.RemoveAll()
+                    selection.AddMember(member)
+                    found = True
+                Next
+                If Not found Then Continue For
                 r.Command_Renamed.SelectionOutOfSync = True
                 r.clearRange(False)
                 r.drawReport(False)
             Next
-            book.SaveCopyAs(IO.Path.Combine(CStr(outputDir), IO.Path.GetFileNameWithoutExtension(book.Name) & "_" & member.Name & ".xls"))
+            book.SaveCopyAs(IO.Path.Combine(CStr(outputDir), IO.Path.GetFileNameWithoutExtension(book.Name) & "_" & member.Caption & ".xls"))
         Next
     End Sub
 #End Region

@@ -137,6 +137,7 @@ Public Class frmReportGeneration
         Text = TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Report Set")
         Dim main As clsSubReport = IAReporterClass.MainReport.getMainReport()
         For Each selection As IADimSelection In main.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER).DimSelections
+            If Not selection.isInQuery Then Continue For
             Dim level As IAMember = main.session.LookupMember(selection.Dimension.DefaultHierarchy.DefaultMember.UniqueName)
             For Each m As IAMember In level.GetChildren()
                 lstMembers.Items.Add(m.UniqueName, IAReporterClass.MainReport.reportSetMembers.Contains(m.UniqueName))
@@ -200,7 +201,7 @@ Public Class frmNaming
     Private Sub frmNaming_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
         Dim book As String = IO.Path.GetFileNameWithoutExtension(IAReporterClass.TheApplication.ActiveWorkbook.Name)
         For Each memberName As String In IAReporterClass.MainReport.reportSetMembers
-            lstNames.Items.Add(book & "_" & IAReporterClass.MainReport.getMainReport().session.LookupMember(memberName).Name & ".xls")
+            lstNames.Items.Add(book & "_" & IAReporterClass.MainReport.getMainReport().session.LookupMember(memberName).Caption & ".xls")
         Next
     End Sub
 End Class
@@ -507,36 +508,83 @@ Public Class frmWRSProperties
     End Sub
 End Class
 
-''' <summary>The layout pane: the report's dimensions on each axis, moved between rows, columns and filter.</summary>
+''' <summary>
+''' The layout pane: the dimensions on each axis of the report at the active cell. A dimension picked
+''' in a list is moved to rows, columns or the filter with the buttons; it comes with its top member
+''' (its children on rows and columns, the member itself as the filter), and the report is drawn again.
+''' </summary>
 Public Class frmLayout
     Inherits Form
-    Private lstRows As New ListBox
-    Private lstColumns As New ListBox
-    Private lstFilter As New ListBox
+    Public lstFilter As New ListBox
+    Public lstRows As New ListBox
+    Public lstColumns As New ListBox
+    Public WithEvents butToRows As New Button With {.Text = "Rows"}
+    Public WithEvents butToColumns As New Button With {.Text = "Columns"}
+    Public WithEvents butToFilter As New Button With {.Text = "Filter"}
+    Private theReport As clsSubReport
 
     Public Sub New()
         Text = TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Report Layout")
-        ClientSize = New System.Drawing.Size(300, 330)
+        ClientSize = New System.Drawing.Size(300, 364)
         lstFilter.SetBounds(8, 8, 284, 100)
         lstRows.SetBounds(8, 116, 284, 100)
         lstColumns.SetBounds(8, 224, 284, 100)
-        Controls.AddRange(New Control() {lstFilter, lstRows, lstColumns})
+        butToFilter.SetBounds(8, 332, 90, 24)
+        butToRows.SetBounds(105, 332, 90, 24)
+        butToColumns.SetBounds(202, 332, 90, 24)
+        Controls.AddRange(New Control() {lstFilter, lstRows, lstColumns, butToFilter, butToRows, butToColumns})
     End Sub
 
     ''' <summary>Fills the pane from the report at the active cell.</summary>
     Public Sub setupAdhoc(ByVal reset As Boolean)
         lstRows.Items.Clear() : lstColumns.Items.Clear() : lstFilter.Items.Clear()
-        Dim r As clsSubReport = New IAReporterClass().GetActiveSubReport()
-        If r Is Nothing OrElse r.Command_Renamed Is Nothing Then Return
-        Text = r.title
-        Fill(lstRows, r.Command_Renamed.Axes(IAAxisConstants.AXIS_ROWS))
-        Fill(lstColumns, r.Command_Renamed.Axes(IAAxisConstants.AXIS_COLUMNS))
-        Fill(lstFilter, r.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER))
+        theReport = New IAReporterClass().GetActiveSubReport()
+        If theReport Is Nothing OrElse theReport.Command_Renamed Is Nothing Then Return
+        Text = theReport.title
+        Fill(lstRows, theReport.Command_Renamed.Axes(IAAxisConstants.AXIS_ROWS))
+        Fill(lstColumns, theReport.Command_Renamed.Axes(IAAxisConstants.AXIS_COLUMNS))
+        Fill(lstFilter, theReport.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER))
     End Sub
 
     Private Shared Sub Fill(ByVal list As ListBox, ByVal axis As IAAxis)
         For Each selection As IADimSelection In axis.DimSelections
-            If selection.isInQuery Then list.Items.Add(selection.UniqueName)
+            list.Items.Add(selection.Dimension.UniqueName)
         Next
+    End Sub
+
+    Private Sub butToRows_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butToRows.Click
+        MoveSelected(IAAxisConstants.AXIS_ROWS)
+    End Sub
+
+    Private Sub butToColumns_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butToColumns.Click
+        MoveSelected(IAAxisConstants.AXIS_COLUMNS)
+    End Sub
+
+    Private Sub butToFilter_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butToFilter.Click
+        MoveSelected(IAAxisConstants.AXIS_FILTER)
+    End Sub
+
+    Private Shared Function OnAxis(ByVal axis As IAAxis, ByVal dimensionName As String) As IADimSelection
+        For Each selection As IADimSelection In axis.DimSelections
+            If selection.Dimension.UniqueName = dimensionName Then Return selection
+        Next
+        Return Nothing
+    End Function
+
+    Private Sub MoveSelected(ByVal axis As IAAxisConstants)
+        Dim picked As Object = If(lstFilter.SelectedItem, If(lstRows.SelectedItem, lstColumns.SelectedItem))
+        If theReport Is Nothing OrElse picked Is Nothing Then Return
+        Dim command As IACommand = theReport.Command_Renamed
+        theReport.clearRange(False)
+        theReport.pushUndo()
+        If OnAxis(command.Axes(axis), CStr(picked)) Is Nothing Then command.MoveDimension(CStr(picked), axis, 0, Nothing)
+        Dim selection As IADimSelection = OnAxis(command.Axes(axis), CStr(picked))
+        Dim top As IAMember = selection.Dimension.DefaultHierarchy.DefaultMember
+        selection.isInQuery = True
+        selection.RemoveAll()
+        If axis = IAAxisConstants.AXIS_FILTER Then selection.AddMember(top) Else selection.AddChildren(top)
+        command.SelectionOutOfSync = True
+        theReport.drawReport(False)
+        setupAdhoc(False)
     End Sub
 End Class

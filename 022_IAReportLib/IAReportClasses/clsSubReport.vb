@@ -98,8 +98,13 @@ Public Class clsSubReport
         If Command_Renamed Is Nothing Then Return False
         Dim ok As Boolean = Command_Renamed.Execute()
         If ok Then Command_Renamed.SelectionOutOfSync = False
-        maxRowPages = Math.Max(1, Command_Renamed.OnRowPage())
-        maxColPages = Math.Max(1, Command_Renamed.OnColumnPage())
+        ' A full page of a paged axis may have more after it; the last page known is the one shown, or the next.
+        If ok Then
+            Dim grid As IAResultGrid = Command_Renamed.Result.ResultGrid
+            Dim values As Object(,) = grid.GetGrid("")
+            maxRowPages = Command_Renamed.OnRowPage() + If(Command_Renamed.RowPageSize > 0 AndAlso values.GetLength(0) >= Command_Renamed.RowPageSize, 1, 0)
+            maxColPages = Command_Renamed.OnColumnPage() + If(Command_Renamed.ColumnPageSize > 0 AndAlso values.GetLength(1) >= Command_Renamed.ColumnPageSize, 1, 0)
+        End If
         If showErrors AndAlso Not ok Then MessageBox.Show(ValmeVex.Utility.TerminologyManager._MSG_(ValmeVex.Utility.TerminologyManager.TextType.MESSAGE, "The report could not be calculated"), title)
         Return ok
     End Function

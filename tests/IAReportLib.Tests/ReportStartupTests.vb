@@ -82,7 +82,7 @@ Public Class ReportStartupTests
     ''' The steps of OnConnection after the licence check, in its order, on an Excel 2007 stand-in
     ''' (the ribbon and the cell popup menu) with the full menus; then Excel loads the ribbon.
     ''' </summary>
-    Private Shared Function StartBehindTheCheck(ByRef excel As Excel.Application) As IAReportLib.Report
+    Friend Shared Function StartBehindTheCheck(ByRef excel As Excel.Application) As IAReportLib.Report
         excel = New Excel.Application("12.0")
         excel.Workbooks.Add()
         Dim addIn As New IAReportLib.Report
@@ -113,7 +113,7 @@ Public Class ReportStartupTests
     ''' Runs a step with the reporter's settings and library folder absent (a first run) and the stand-in OLAP provider
     ''' registered, then puts back what was there.
     ''' </summary>
-    Private Shared Sub WithCleanSettings(ByVal action As Action)
+    Friend Shared Sub WithCleanSettings(ByVal action As Action)
         Dim settings As RegistryKey = Registry.CurrentUser.CreateSubKey(ReporterKey)
         Dim saved As New Dictionary(Of String, Object)
         For Each name As String In settings.GetValueNames()
@@ -144,7 +144,7 @@ Public Class ReportStartupTests
     End Sub
 
     ''' <summary>Runs a step, answering each message box it shows with OK; returns their texts (Mono's box keeps it in msgbox_text).</summary>
-    Private Shared Function AnswerMessageBoxes(ByVal action As Action) As List(Of String)
+    Friend Shared Function AnswerMessageBoxes(ByVal action As Action) As List(Of String)
         Dim messages As New List(Of String)
         Using answer As New Timer With {.Interval = 100}
             AddHandler answer.Tick,
