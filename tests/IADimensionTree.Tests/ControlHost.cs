@@ -47,7 +47,9 @@ namespace IADimensionTree.Tests
             Command.MoveDimension("[Measures]", IAAxisConstants.AXIS_COLUMNS, 0, null);
             Rows = Command.Axes[IAAxisConstants.AXIS_ROWS].DimSelections[0];
             IADimSelection cols = Command.Axes[IAAxisConstants.AXIS_COLUMNS].DimSelections[0];
+            // As the selector's addSelectionToList does: in the query, with its first member.
             Rows.isInQuery = cols.isInQuery = true;
+            Rows.ReduceToFirstMember();
             cols.AddMember(Session.LookupMember("[Measures].[Amount]"));
 
             // A message box the controls show is noted and closed, so a failing job ends.

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using IAEngine.IAEngineEnum;
+using IAEngine.IAUserCommand;
 using IAEngine.IAUserSession;
 using Xunit;
 
@@ -64,10 +65,12 @@ namespace IADimensionTree.Tests
             return null;
         }
 
+        // The rows of the grid that the command returns once executed.
         string[] AxisMembers()
         {
-            IAMemberSet set = h.Rows.AllMemberSet;
-            return Enumerable.Range(0, set.Count).Select(i => set[i].UniqueName).ToArray();
+            Assert.True(h.Command.Execute(), h.Command.MDXString);
+            IAResultCoordinates rows = h.Command.Result.ResultAxes[IAAxisConstants.AXIS_ROWS].ResultCoordinates;
+            return Enumerable.Range(0, rows.Count).Select(i => rows[i].Tuple[0].UniqueName).ToArray();
         }
 
         [Fact]
