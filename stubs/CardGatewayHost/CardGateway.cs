@@ -2,6 +2,10 @@
 // reads the posted form and answers in the gateway's reply format ("Name=Value" lines). A post that lacks
 // a field its TxType needs is MALFORMED; any other post is declined (NOTAUTHED) unless Authorise was set
 // by the caller, when it is authorised with a new transaction id, security key and auth number.
+// Its account administration is a second address on the same listener: a vendor is registered by the
+// caller with its admin password and merchant accounts, kept in memory; a posted Command is answered for a
+// user of that vendor whose password matches (the vendor's admin user bears the vendor's name) and
+// refused (INVALID) for anyone else.
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -30,16 +34,41 @@ namespace CardGatewayHost
 
         private readonly HttpListener _listener = new HttpListener();
         private readonly List<NameValueCollection> _posts = new List<NameValueCollection>();
+        private readonly Dictionary<string, Vendor> _vendors = new Dictionary<string, Vendor>(StringComparer.OrdinalIgnoreCase);
         private int _authNumber = 1000;
+
+        /// <summary>A vendor's account: its users (name, password) and its merchant accounts.</summary>
+        private class Vendor
+        {
+            public readonly Dictionary<string, string> Users = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            public readonly List<string> MerchantAccounts = new List<string>();
+        }
 
         public CardGateway(int port)
         {
             Url = "http://127.0.0.1:" + port + "/gateway/";
+            AdminUrl = "http://127.0.0.1:" + port + "/admin/";
             _listener.Prefixes.Add(Url);
+            _listener.Prefixes.Add(AdminUrl);
         }
 
         /// <summary>Address to post to.</summary>
         public string Url { get; private set; }
+
+        /// <summary>Address of the account administration.</summary>
+        public string AdminUrl { get; private set; }
+
+        /// <summary>Registers a vendor: its admin user (named as the vendor) and its merchant accounts.</summary>
+        public void AddVendor(string name, string adminPassword, params string[] merchantAccounts)
+        {
+            Vendor vendor = new Vendor();
+            vendor.Users[name] = adminPassword;
+            vendor.MerchantAccounts.AddRange(merchantAccounts);
+            lock (_vendors)
+            {
+                _vendors[name] = vendor;
+            }
+        }
 
         /// <summary>False (decline) until the caller sets it.</summary>
         public bool Authorise { get; set; }
@@ -72,7 +101,8 @@ namespace CardGatewayHost
                 {
                     _posts.Add(form);
                 }
-                byte[] reply = Encoding.ASCII.GetBytes(Answer(form));
+                bool admin = context.Request.Url.AbsolutePath.StartsWith("/admin/", StringComparison.OrdinalIgnoreCase);
+                byte[] reply = Encoding.ASCII.GetBytes(admin ? AnswerAdmin(form) : Answer(form));
                 context.Response.ContentType = "text/plain";
                 context.Response.OutputStream.Write(reply, 0, reply.Length);
                 context.Response.Close();
@@ -109,19 +139,63 @@ namespace CardGatewayHost
             return reply.ToString();
         }
 
+        /// <summary>The administration's reply to a posted Command: AddUser or GetMerchantAccounts.</summary>
+        public string AnswerAdmin(NameValueCollection form)
+        {
+            foreach (string field in new[] { "Command", "Vendor", "AdminUser", "AdminPassword" })
+            {
+                if (string.IsNullOrEmpty(form[field]))
+                {
+                    return "Status=MALFORMED\r\nStatusDetail=The " + field + " field is missing.\r\n";
+                }
+            }
+            lock (_vendors)
+            {
+                Vendor vendor;
+                string password;
+                if (!_vendors.TryGetValue(form["Vendor"], out vendor) || !vendor.Users.TryGetValue(form["AdminUser"], out password) || password != form["AdminPassword"])
+                {
+                    return "Status=INVALID\r\nStatusDetail=Authentication failed: the user name or password is not valid for vendor " + form["Vendor"] + ".\r\n";
+                }
+                switch (form["Command"])
+                {
+                    case "GetMerchantAccounts":
+                        return "Status=OK\r\nStatusDetail=\r\nMerchantAccounts=" + string.Join(",", vendor.MerchantAccounts.ToArray()) + "\r\n";
+                    case "AddUser":
+                        if (string.IsNullOrEmpty(form["UserName"]) || string.IsNullOrEmpty(form["Password"]))
+                        {
+                            return "Status=MALFORMED\r\nStatusDetail=The UserName and Password fields are needed.\r\n";
+                        }
+                        if (vendor.Users.ContainsKey(form["UserName"]))
+                        {
+                            return "Status=INVALID\r\nStatusDetail=The user " + form["UserName"] + " already exists.\r\n";
+                        }
+                        vendor.Users[form["UserName"]] = form["Password"];
+                        return "Status=OK\r\nStatusDetail=User " + form["UserName"] + " added.\r\n";
+                    default:
+                        return "Status=INVALID\r\nStatusDetail=The Command " + form["Command"] + " is not known.\r\n";
+                }
+            }
+        }
+
         public void Dispose()
         {
             _listener.Close();
         }
 
-        /// <summary>Runs the gateway until Enter: CardGatewayHost.exe [port] [authorise].</summary>
+        /// <summary>Runs the gateway until Enter: CardGatewayHost.exe [port] [authorise|decline] [vendor:adminpassword:account1,account2 ...].</summary>
         public static void Main(string[] args)
         {
             using (CardGateway gateway = new CardGateway(args.Length > 0 ? int.Parse(args[0]) : 8089))
             {
                 gateway.Authorise = args.Length > 1 && args[1] == "authorise";
+                for (int i = 2; i < args.Length; i++)
+                {
+                    string[] vendor = args[i].Split(':');
+                    gateway.AddVendor(vendor[0], vendor[1], vendor.Length > 2 ? vendor[2].Split(',') : new string[0]);
+                }
                 gateway.Start();
-                Console.WriteLine("Card gateway stand-in on " + gateway.Url + (gateway.Authorise ? " (authorising)" : " (declining)"));
+                Console.WriteLine("Card gateway stand-in on " + gateway.Url + (gateway.Authorise ? " (authorising)" : " (declining)") + ", administration on " + gateway.AdminUrl);
                 Console.ReadLine();
             }
         }
