@@ -11,7 +11,7 @@ Imports IAEngine.IAUserSession
 ''' Excel COM add-in. When it connects, it registers itself and adds the Calculation Viewer button
 ''' to the cell context menu. When it disconnects, it resets that whole menu.
 ''' </summary>
-<ProgId("IAXCalcVis.IACalcVis")> _
+<ProgId("IAXCalcVis.IACalcVis"), ComVisible(True)> _
 Public NotInheritable Class IACalcVis
     Inherits ValmeVex.Client.AddInBase
     Implements IDTExtensibility2
@@ -41,7 +41,7 @@ Public NotInheritable Class IACalcVis
 
     Public Overrides ReadOnly Property AddInType() As ValmeVex.Client.AddIns.AddInEnum
         Get
-            Return ValmeVex.Client.AddIns.AddInEnum.Add_In
+            Return ValmeVex.Client.AddIns.AddInEnum.IACalcVis
         End Get
     End Property
 

@@ -265,19 +265,19 @@ Friend Class frmViewCalc
         If aMem.Dimension Is Nothing Then Return Nothing
 
         ' get the dimension for the member
-        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis).DimSelections.Count - 1
-            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis).DimSelections.Item(x).Name = aMem.Hierarchy.Name Then
-                Return Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis)
+        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Count - 1
+            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(x).Name = aMem.Hierarchy.Name Then
+                Return Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS)
             End If
         Next x
-        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis).DimSelections.Count - 1
-            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis).DimSelections.Item(x).Name = aMem.Hierarchy.Name Then
-                Return Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis)
+        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Count - 1
+            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(x).Name = aMem.Hierarchy.Name Then
+                Return Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS)
             End If
         Next x
-        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis).DimSelections.Count - 1
-            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis).DimSelections.Item(x).Name = aMem.Hierarchy.Name Then
-                Return Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis)
+        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Count - 1
+            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(x).Name = aMem.Hierarchy.Name Then
+                Return Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER)
             End If
         Next x
         Return Nothing
@@ -320,7 +320,7 @@ Friend Class frmViewCalc
                 tk = p.TokenList(x)
                 ' Blue marks a calculated member and black a plain member. Maroon marks a
                 ' member-name token that resolved to no member. The tree uses the same colours.
-                If tk.isa = IAEngineMDX.TokenEnum.ia_MemberName Or tk.isa = IAEngineMDX.TokenEnum.ia_CubeName Then
+                If tk.isa = IAEngineMDX.TokenEnum.Token_Member Or tk.isa = IAEngineMDX.TokenEnum.Token_ID Then
                     If Not tk.Member Is Nothing Then
                         If tk.Member.IsCalculatedMember Then
                             MemColor = System.Drawing.Color.Blue
@@ -470,7 +470,7 @@ Friend Class frmViewCalc
         For x = 0 To theEditableHeap.Count - 1
             h = CType(theEditableHeap(x), IAEngine.IAEngineMDX.HeapEntry)
             r = Me.dvwEditable.AddNew()
-            If h.isa = IAEngineMDX.TokenEnum.ia_MemberName Or h.isa = IAEngineMDX.TokenEnum.ia_CubeName Then
+            If h.isa = IAEngineMDX.TokenEnum.Token_Member Or h.isa = IAEngineMDX.TokenEnum.Token_ID Then
                 If h.MemberName Is Nothing = False Then
                     theMem = Me.theSession.FindMemberByName(h.MemberName)
                     If Not theMem Is Nothing Then
@@ -495,7 +495,7 @@ Friend Class frmViewCalc
         For x = 0 To theStaticHeap.Count - 1
             h = CType(theStaticHeap(x), IAEngine.IAEngineMDX.HeapEntry)
             r = Me.dvwStatic.AddNew()
-            If h.isa = IAEngineMDX.TokenEnum.ia_MemberName Or h.isa = IAEngineMDX.TokenEnum.ia_CubeName Then
+            If h.isa = IAEngineMDX.TokenEnum.Token_Member Or h.isa = IAEngineMDX.TokenEnum.Token_ID Then
                 If h.MemberName Is Nothing = False Then
                     theMem = Me.theSession.FindMemberByName(h.MemberName)
                     If Not theMem Is Nothing Then
@@ -611,10 +611,10 @@ Friend Class frmViewCalc
         ' The columns in the second node
         ' The slice members are the subsequent nodes
         thePar = Me.trvTuple.Nodes.Add("Row")
-        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis).DimSelections.Count - 1
+        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Count - 1
             ' Only the first member of each selection is used, matching the one-member sets built
             ' in Load.
-            theMem = Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis).DimSelections.Item(x).MemberSet.Item(0)
+            theMem = Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(x).MemberSet.Item(0)
             theParser = New IA_MDX_Expression_Engine(Me.theCommand, theMem)
             If theMem.IsCalculatedMember Then
                 showDependantMembers(theParser.TokenList(0), thePar)
@@ -627,8 +627,8 @@ Friend Class frmViewCalc
         Next x
         thePar.Expand()
         thePar = Me.trvTuple.Nodes.Add("Column")
-        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis).DimSelections.Count - 1
-            theMem = Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis).DimSelections.Item(x).MemberSet.Item(0)
+        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Count - 1
+            theMem = Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(x).MemberSet.Item(0)
             theParser = New IA_MDX_Expression_Engine(Me.theCommand, theMem)
             If theMem.IsCalculatedMember Then
                 showDependantMembers(theParser.TokenList(0), thePar)
@@ -640,10 +640,10 @@ Friend Class frmViewCalc
         Next x
         thePar.Expand()
         thePar = Me.trvTuple.Nodes.Add("Slice")
-        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis).DimSelections.Count - 1
+        For x = 0 To Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Count - 1
             ' Slice hierarchies that are not part of the query are left out of the tree.
-            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis).DimSelections.Item(x).isInQuery Then
-                theMem = Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis).DimSelections.Item(x).MemberSet.Item(0)
+            If Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(x).isInQuery Then
+                theMem = Me.theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(x).MemberSet.Item(0)
                 theParser = New IA_MDX_Expression_Engine(Me.theCommand, theMem)
                 If theMem.IsCalculatedMember Then
                     showDependantMembers(theParser.TokenList(0), thePar)
@@ -684,20 +684,20 @@ Friend Class frmViewCalc
             theMem = Me.theSession.FindMemberByName(tList(x))
             ' Each hierarchy is placed at position x on its axis. Its selection is then replaced
             ' by a one-member set, so the cell is described by exactly one member per hierarchy.
-            Me.theCommand.MoveDimension(theMem.Hierarchy.Name, IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis, x)
+            Me.theCommand.MoveDimension(theMem.Hierarchy.Name, IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS, x)
             theMemSet = Me.theSession.CreateMemberSet()
             theMemSet.Add(theMem)
-            theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaYAxis).DimSelections.Item(theMem.Hierarchy.Name).MemberSet = theMemSet
+            theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(theMem.Hierarchy.Name).MemberSet = theMemSet
         Next x
 
         ' Columns
         tList = theTuple(5).split(",")
         For x = 0 To tList.Length - 1
             theMem = Me.theSession.FindMemberByName(tList(x))
-            Me.theCommand.MoveDimension(theMem.Hierarchy.Name, IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis, x)
+            Me.theCommand.MoveDimension(theMem.Hierarchy.Name, IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS, x)
             theMemSet = Me.theSession.CreateMemberSet()
             theMemSet.Add(theMem)
-            theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaXAxis).DimSelections.Item(theMem.Hierarchy.Name).MemberSet = theMemSet
+            theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(theMem.Hierarchy.Name).MemberSet = theMemSet
         Next x
 
         ' Slice
@@ -706,10 +706,10 @@ Friend Class frmViewCalc
             ' Slice x is read from index x * 3 + 7. With a count of 2, that reads indexes 10 and
             ' 13.
             theMem = Me.theSession.FindMemberByName(theTuple(x * 3 + 7))
-            Me.theCommand.MoveDimension(theMem.Hierarchy.Name, IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis, x - 1)
+            Me.theCommand.MoveDimension(theMem.Hierarchy.Name, IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER, x - 1)
             theMemSet = Me.theSession.CreateMemberSet()
             theMemSet.Add(theMem)
-            theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.iaPageAxis).DimSelections.Item(theMem.Hierarchy.Name).MemberSet = theMemSet
+            theCommand.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(theMem.Hierarchy.Name).MemberSet = theMemSet
         Next x
 
         ' The axes must be fully set up and executed before any parser is built from theCommand
@@ -801,8 +801,8 @@ Friend Class frmViewCalc
         Dim theCalcMem As IAEngine.IAUserSession.IACalcMember
 
         ' only add members or cubes (calc members)
-        If (t.isa = IAEngineMDX.TokenEnum.ia_CubeName) Or _
-            (t.isa = IAEngineMDX.TokenEnum.ia_MemberName) Then
+        If (t.isa = IAEngineMDX.TokenEnum.Token_ID) Or _
+            (t.isa = IAEngineMDX.TokenEnum.Token_Member) Then
 
             Cap = t.Member.Caption
             If t.Member.IsCalculatedMember Then
@@ -822,8 +822,8 @@ Friend Class frmViewCalc
                 cNode.Tag = t
                 For X2 = 0 To t.Parser.TokenList.Count - 1
                     tk = t.Parser.TokenList(X2)
-                    If tk.isa = IAEngineMDX.TokenEnum.ia_CubeName Or _
-                        tk.isa = IAEngineMDX.TokenEnum.ia_MemberName Then
+                    If tk.isa = IAEngineMDX.TokenEnum.Token_ID Or _
+                        tk.isa = IAEngineMDX.TokenEnum.Token_Member Then
 
                         If Not tk.Member Is Nothing Then
                             If tk.Member.IsCalculatedMember Then
@@ -876,8 +876,8 @@ Friend Class frmViewCalc
         For x = 0 To t.Parser.TokenList.Count - 1
             tk = t.Parser.TokenList(x)
 
-            If tk.isa = IAEngineMDX.TokenEnum.ia_MemberName Or _
-                tk.isa = IAEngineMDX.TokenEnum.ia_CubeName Then
+            If tk.isa = IAEngineMDX.TokenEnum.Token_Member Or _
+                tk.isa = IAEngineMDX.TokenEnum.Token_ID Then
 
                 If Not tk.Member Is Nothing Then
                     tokenAsCaptions = tokenAsCaptions & tk.Member.Caption
@@ -1128,11 +1128,11 @@ Friend Class frmViewCalc
                         Me.txtFormula.Select(selStart, selLen)
                         Me.txtFormula.SelectionBackColor = System.Drawing.Color.Silver
                     Else
-                        Me.txtValues.Select(0, Me.txtFormula.TextLength)
+                        Me.txtValues.Select(0, Me.txtValues.TextLength)
                         Me.txtValues.SelectionBackColor = System.Drawing.Color.White
                         Me.txtValues.Select(0, 0)
 
-                        Me.txtFormula.Select(0, Me.txtValues.TextLength)
+                        Me.txtFormula.Select(0, Me.txtFormula.TextLength)
                         Me.txtFormula.SelectionBackColor = System.Drawing.Color.White
                         Me.txtFormula.Select(0, 0)
                     End If
@@ -1237,7 +1237,7 @@ Friend Class frmViewCalc
             For x = 0 To theEditableHeap.Count - 1
                 heapItem = CType(theEditableHeap(x), IAEngine.IAEngineMDX.HeapEntry)
                 ' IF isa is one of the 'editable' CASE
-                If heapItem.isa = IAEngineMDX.TokenEnum.ia_MemberName Or heapItem.isa = IAEngineMDX.TokenEnum.ia_CubeName Then
+                If heapItem.isa = IAEngineMDX.TokenEnum.Token_Member Or heapItem.isa = IAEngineMDX.TokenEnum.Token_ID Then
                     ' token is a member of some description
                     If heapItem.MemberName Is Nothing = False Then
                         ' token IS a member {ia_membername or ia_cubename}
@@ -1278,7 +1278,7 @@ Friend Class frmViewCalc
             For x = 0 To theStaticHeap.Count - 1
                 heapItem = CType(theStaticHeap(x), IAEngine.IAEngineMDX.HeapEntry)
                 ' IF isa is one of the 'editable' CASE
-                If heapItem.isa = IAEngineMDX.TokenEnum.ia_MemberName Or heapItem.isa = IAEngineMDX.TokenEnum.ia_CubeName Then
+                If heapItem.isa = IAEngineMDX.TokenEnum.Token_Member Or heapItem.isa = IAEngineMDX.TokenEnum.Token_ID Then
                     ' token is a member of some description
                     If heapItem.MemberName Is Nothing = False Then
                         ' token IS a member {ia_membername}

@@ -84,7 +84,8 @@ namespace IAEngine.IAEngineEnum
         IA_TXT_ERR_MDX_TOO_LONG = 141,
         IA_TXT_ERR_XML_LOAD_CONVERT_ERR = 142,
         IA_DIM_ERR_MISSING_MEM_DIMSEL = 143,
-        IA_TXT_EX_REPORTER = 144
+        IA_TXT_EX_REPORTER = 144,
+        VBRichTextError = 145
     }
 
     /// <summary>
