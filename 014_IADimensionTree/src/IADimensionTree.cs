@@ -24,7 +24,7 @@ namespace IADimensionTree
 		private IAEngine.IAUserCommand.IADimSelection p_theDimSel;
 		bool mouseDown;
 		bool p_suppHier;
-		public int maxDisplay; 
+		public int maxDisplay = 100;
 		private string more;
 		private bool propertiesVisible;
 		private bool hierarchiesVisible;

@@ -310,6 +310,7 @@ namespace OlapStandIn
                 string prop = ps.Next().ToUpperInvariant();
                 ps.Expect("=");
                 string v = MdxParser.Unquote(ps.Next());
+                if (v == "-") v += ps.Next();
                 if (prop == "SOLVE_ORDER") def.Text = v;
                 else if (prop == "FORMAT_STRING") def.Args.Add(new Expr { Kind = "str", Text = v });
             }

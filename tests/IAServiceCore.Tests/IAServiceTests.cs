@@ -66,11 +66,23 @@ namespace IAServiceCore.Tests
         [Fact]
         public void SolveOrderFallsBackToTheMachineKeysPastTheDefault()
         {
-            Seed().SetValue("SumSolveOrder", "-7000");
+            RegistryKey key = Seed();
             const string userKey = @"Software\BridaTix\Excel Edition\4.0";
             Assert.NotEqual(userKey, IAService.OurKey);
-            IAService.MachineKey.CreateSubKey(userKey).SetValue("SumSolveOrder", "25");
-            Assert.Equal(25, IAService.SumSolveOrder());
+            RegistryKey user = IAService.MachineKey.CreateSubKey(userKey);
+            object old = key.GetValue("SumSolveOrder"), oldUser = user.GetValue("SumSolveOrder");
+            key.SetValue("SumSolveOrder", "-7000");
+            user.SetValue("SumSolveOrder", "25");
+            try
+            {
+                Assert.Equal(25, IAService.SumSolveOrder());
+            }
+            finally
+            {
+                // The engine tests build their MDX with this solve order.
+                if (old == null) key.DeleteValue("SumSolveOrder", false); else key.SetValue("SumSolveOrder", old);
+                if (oldUser == null) user.DeleteValue("SumSolveOrder", false); else user.SetValue("SumSolveOrder", oldUser);
+            }
         }
     }
 }
