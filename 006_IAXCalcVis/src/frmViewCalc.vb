@@ -619,7 +619,7 @@ Friend Class frmViewCalc
             If theMem.IsCalculatedMember Then
                 showDependantMembers(theParser.TokenList(0), thePar)
             Else
-                tNod = thePar.Nodes.Add(theMem.Name)
+                tNod = thePar.Nodes.Add(theMem.Caption)
                 tNod.Tag = theParser.TokenList(0)
                 tNod.ForeColor = System.Drawing.Color.Black
 

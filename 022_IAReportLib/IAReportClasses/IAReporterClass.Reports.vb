@@ -281,7 +281,21 @@ Partial Public Class IAReporterClass
                 If mdx = "" Then Return
                 r.clearRange(False)
                 r.pushUndo()
-                If r.Command_Renamed.ExecuteMDXString(mdx) Then r.drawReport(False)
+                ' A command without axes takes its axes from the query's result, so that the report is run again as the query says.
+                Dim custom As New IACommand()
+                custom.Session = r.session
+                custom.QueryName = r.name
+                custom.QueryTitle = r.title
+                If Not custom.ExecuteMDXString(mdx) Then Return
+                For Each axis As IAAxis In New IAAxis() {custom.Axes(IAAxisConstants.AXIS_ROWS), custom.Axes(IAAxisConstants.AXIS_COLUMNS), custom.Axes(IAAxisConstants.AXIS_FILTER)}
+                    For Each selection As IADimSelection In axis.DimSelections
+                        selection.isInQuery = selection.MemberSet IsNot Nothing AndAlso selection.MemberSet.Count > 0
+                    Next
+                Next
+                r.Command_Renamed = custom
+                r.drawReport(False)
+            Case "mnuSort", "mnuFilter", "mnuSubTotal", "mnuInsertions", "mnuSetsAndCalcs", "mnuActions"
+                If r IsNot Nothing Then ShowAnalysisForm(id, r)
             Case Else
                 ShowAdhocForm(-1)
         End Select
@@ -364,7 +378,10 @@ Partial Public Class IAReporterClass
                 For Each selection As IADimSelection In r.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER).DimSelections
                     If Not selection.isInQuery OrElse selection.Dimension.UniqueName <> member.Dimension.UniqueName Then Continue For
                     selection.RemoveAll()
-                    selection.AddMember(member)
+                    ' Held in the member set, where the slice navigation reads the filter member.
+                    Dim slice As IAMemberSet = r.session.CreateMemberSet()
+                    slice.Add(member)
+                    selection.MemberSet = slice
                     found = True
                 Next
                 If Not found Then Continue For
@@ -378,34 +395,10 @@ Partial Public Class IAReporterClass
 #End Region
 
 #Region "Formats, charts and data entry"
-    ''' <summary>Applies the report style of the registry (HKCU ReportStyle) to the report at the cell by drawing it again with its style.</summary>
-    Public Sub ApplyUserFormat()
-        Dim r As clsSubReport = GetActiveSubReport()
-        If r Is Nothing Then Return
-        r.alwaysApplyStyle = True
-        r.clearRange(False)
-        r.drawReport(True)
-        r.alwaysApplyStyle = False
-    End Sub
-
-    Public Sub MnuViewUserFormats()
-        Dim form As New frmCubeFormats
-        form.ShowDialog()
-    End Sub
-
-    ''' <summary>A chart of the report: its cells are copied onto a new sheet named after it.</summary>
-    Public Sub AddChart(ByVal r As clsSubReport)
-        If r.drawnRows = 0 Then Return
-        Dim source As Worksheet = r.Worksheet
-        Dim used As Object = source.Range(source.Cells(r.topRow, r.leftColumn), source.Cells(r.topRow + r.drawnRows - 1, r.leftColumn + r.drawnColumns - 1)).Value
-        Dim chartSheet As Worksheet = CType(TheApplication.ActiveWorkbook.Sheets.Add(), Worksheet)
-        chartSheet.Name = "Chart " & r.name
-        chartSheet.Range(chartSheet.Cells(1, 1), chartSheet.Cells(r.drawnRows, r.drawnColumns)).Value = used
-    End Sub
-
     ''' <summary>Data entry: while it is on, a value typed into a report cell is written back to the cube.</summary>
     Public Sub EnableDataEntry(ByVal pressed As Boolean)
         IARibbonProperties.UniqueInstance().EnableDataEntry(pressed)
+        WatchDataEntry(pressed)
     End Sub
 #End Region
 

@@ -206,23 +206,23 @@ Public Class frmNaming
     End Sub
 End Class
 
-''' <summary>The cube's own formats: whether the current report is drawn with the cube's formatted values.</summary>
+''' <summary>The cube's own formats: whether the current report is drawn with the cube's number formats.</summary>
 Public Class frmCubeFormats
     Inherits ReportDialog
-    Private chkCubeFormats As CheckBox = AddField("Cube formats", New CheckBox)
+    Public chkCubeFormats As CheckBox = AddField("Cube formats", New CheckBox)
 
     Public Sub New()
         Text = TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Cube Formats")
         Dim r As clsSubReport = CurrentSubReport()
-        chkCubeFormats.Checked = r IsNot Nothing AndAlso r.alwaysApplyStyle
+        chkCubeFormats.Checked = r IsNot Nothing AndAlso r.cubeFormats
     End Sub
 
     Private Sub butOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butOK.Click
         Dim r As clsSubReport = CurrentSubReport()
         If r Is Nothing Then Return
-        r.alwaysApplyStyle = chkCubeFormats.Checked
+        r.cubeFormats = chkCubeFormats.Checked
         r.clearRange(False)
-        r.drawReport(r.alwaysApplyStyle)
+        r.drawReport(False)
     End Sub
 End Class
 
@@ -582,7 +582,14 @@ Public Class frmLayout
         Dim top As IAMember = selection.Dimension.DefaultHierarchy.DefaultMember
         selection.isInQuery = True
         selection.RemoveAll()
-        If axis = IAAxisConstants.AXIS_FILTER Then selection.AddMember(top) Else selection.AddChildren(top)
+        ' The filter (slice) member is held in the selection's member set, where the slice navigation reads it.
+        If axis = IAAxisConstants.AXIS_FILTER Then
+            Dim slice As IAMemberSet = command.Session.CreateMemberSet()
+            slice.Add(top)
+            selection.MemberSet = slice
+        Else
+            selection.AddChildren(top)
+        End If
         command.SelectionOutOfSync = True
         theReport.drawReport(False)
         setupAdhoc(False)

@@ -135,7 +135,7 @@ Public Class clsMainReport
             sheet.Cells(RowTitle, column).Value = r.title
             sheet.Cells(RowConnection, column).Value = r.connectionString
             sheet.Cells(RowCube, column).Value = r.cubeName
-            sheet.Cells(RowFlags, column).Value = String.Join(";", r.isMain, r.dataOnly, CInt(r.drillMode), CInt(r.theReportType))
+            sheet.Cells(RowFlags, column).Value = String.Join(";", r.isMain, r.dataOnly, CInt(r.drillMode), CInt(r.theReportType), r.cubeFormats)
             sheet.Cells(RowCommand, column).Value = IO.File.ReadAllText(tempFile)
             IO.File.Delete(tempFile)
             column += 1
@@ -162,6 +162,7 @@ Public Class clsMainReport
             r.dataOnly = CBool(flags(1))
             r.drillMode = CType(CInt(flags(2)), clsSubReport.eDrillModes)
             r.theReportType = CType(CInt(flags(3)), clsSubReport.eReportType)
+            r.cubeFormats = CBool(flags(4))
             r.Command_Renamed = New IACommand()
             r.Command_Renamed.Session = IAReporterClass.OpenSession(r.connectionString, r.cubeName)
             r.Command_Renamed.LoadXML(CStr(sheet.Cells(RowCommand, column).Value))

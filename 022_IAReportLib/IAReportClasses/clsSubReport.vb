@@ -129,6 +129,9 @@ Public Class clsSubReport
         Dim rowLevels As Integer = If(rowHeaders Is Nothing, 0, rowHeaders.GetLength(1))
         Dim colLevels As Integer = If(colHeaders Is Nothing, 0, colHeaders.GetLength(0))
         Dim sheet As Worksheet = Worksheet
+        ' Excel's events are off while the report writes its cells: data entry takes only what is typed.
+        Dim events As Boolean = sheet.Application.EnableEvents
+        sheet.Application.EnableEvents = False
         levelLookups.Clear()
         Dim rowCount As Integer = values.GetLength(0)
         Dim colCount As Integer = values.GetLength(1)
@@ -156,6 +159,8 @@ Public Class clsSubReport
         drawnRows = colLevels + rowCount
         drawnColumns = rowLevels + colCount
         firstDraw = False
+        sheet.Application.EnableEvents = events
+        applyFormats(applyStyle OrElse alwaysApplyStyle)
         If IAReporterClass.MainReport IsNot Nothing Then IAReporterClass.MainReport.saveInfo(New IAReporterClass().GetConnectionSheet(), False)
     End Sub
 

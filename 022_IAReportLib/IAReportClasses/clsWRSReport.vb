@@ -1,37 +1,29 @@
 ''' <summary>
-''' A reporting-services report placed in the workbook: its name (WRS1, WRS2, ...), the report's file and
-''' server, and the rendering request (theRS) the add-in fills in.
+''' A reporting-services report placed in the workbook: its name (WRS1, WRS2, ...), the report's path and
+''' server, and the engine's report-server client (theRS) that renders it.
 ''' </summary>
 Public Class clsWRSReport
-
-    ''' <summary>The report server request: which report, on which server.</summary>
-    Public Class RenderRequest
-        Public Report As String = ""
-        Public Url As String = ""
-    End Class
 
     Public name As String = ""
     Public serverFilename As String = ""
     Public serverURL As String = ""
-    Public theRS As New RenderRequest
+    Public theRS As New AlteRo.IASQLRS
 
     ''' <summary>
-    ''' Renders the report as a workbook file and returns its path, "" when the server gives nothing.
-    ''' The rendered file is asked of the server at Url with the report's path, in Excel format.
+    ''' Renders the report (or, given a report and its parameters "Name=value;...", the report a drill
+    ''' link names) as a workbook file and returns its path, "" when the server gives nothing. The
+    ''' drill cells are the links of the rendered sheets: row and column from 0, sheet, report, parameters.
     ''' </summary>
-    Public Function render(ByVal param1 As String, ByVal param2 As String, ByRef drillCells As ArrayList) As String
-        drillCells = New ArrayList
-        If theRS.Url = "" OrElse theRS.Report = "" Then Return ""
-        Dim target As String = IO.Path.Combine(IO.Path.GetTempPath(), name & ".xls")
-        Try
-            Using client As New Net.WebClient
-                client.DownloadFile(theRS.Url.TrimEnd("/"c) & "?" & Uri.EscapeDataString(theRS.Report) & "&rs:Format=EXCEL", target)
-            End Using
-            Return target
-        Catch ex As Exception
-            IAEngine.IADebug.WriteLine("clsWRSReport/render: " & ex.Message)
-            Return ""
-        End Try
+    Public Function render(ByVal linkReport As String, ByVal linkParameters As String, ByRef drillCells As ArrayList) As String
+        Dim errorText As String = Nothing
+        Dim file As String
+        If linkReport = "" Then
+            file = theRS.RenderAsXL(drillCells, errorText)
+        Else
+            file = theRS.RenderLinkAsXL(linkReport, linkParameters, drillCells, errorText)
+        End If
+        If errorText IsNot Nothing Then IAEngine.IADebug.WriteLine("clsWRSReport/render: " & errorText)
+        Return If(file, "")
     End Function
 
     ''' <summary>The parameter toolbar of the report (Excel before 12); the ribbon has none.</summary>

@@ -281,7 +281,7 @@ Partial Public NotInheritable Class Report
                 'Adds the child to a set
                 memberSet.Add(member)
                 'Changes the selection
-                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                 iareporter.DoChangeSlice(r)
             Else
                 MessageBox.Show(My.Resources.ReportResources.SliceNavigationNoChild, My.Resources.ReportResources.SliceMemberNavigation, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -315,11 +315,11 @@ Partial Public NotInheritable Class Report
                     'Adds the member to a set
                     memberSet.Add(newMember)
                     ' The before-change hook only runs once a neighbour exists. The hierarchy's
-                    ' selection on the rows axis is then replaced by that single member before
+                    ' selection on the filter axis is then replaced by that single member before
                     ' DoChangeSlice applies it.
                     iareporter.CallBeforeSliceChange(r)
                     'Changes the selection
-                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                     iareporter.DoChangeSlice(r)
                     ' Sibling moves refresh the paging buttons after DoChangeSlice.
                     iareporter.SetupPagingButtons()
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class Report
                     memberSet = r.session.CreateMemberSet()
                     memberSet.Add(newMember)
                     iareporter.CallBeforeSliceChange(r)
-                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                    r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                     iareporter.DoChangeSlice(r)
                     iareporter.SetupPagingButtons()
                 End If
@@ -390,7 +390,7 @@ Partial Public NotInheritable Class Report
                 member = member.ParentMember
                 memberSet = r.session.CreateMemberSet()
                 memberSet.Add(member)
-                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_ROWS).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
+                r.Command_Renamed.Axes(IAEngine.IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(member.Hierarchy.Name).MemberSet = memberSet
                 iareporter.DoChangeSlice(r)
             Else
                 MessageBox.Show(My.Resources.ReportResources.SliceNavigationNoParent, My.Resources.ReportResources.SliceMemberNavigation, MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -141,13 +141,13 @@ OpenDialog:
             thisRep = iareporter.MainReport.itemByName(repName)
             If Not thisRep Is Nothing Then
                 ' PAGEVALUE and DIMENSIONNAME both return the first member selected for that
-                ' dimension on the pages axis; any other function returns Nothing.
+                ' dimension on the filter (pages) axis; any other function returns Nothing.
                 If funcName = "PAGEVALUE" AndAlso dimName <> "" Then
-                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.AXIS_PAGES).DimSelections(dimName).MemberSet(0)
+                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER).DimSelections(dimName).MemberSet(0)
                     getSliceMemberFromCell = sliceMember
                 End If
                 If funcName = "DIMENSIONNAME" AndAlso dimName <> "" Then
-                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.AXIS_PAGES).DimSelections(dimName).MemberSet(0)
+                    sliceMember = thisRep.Command_Renamed.Axes(IAAxisConstants.AXIS_FILTER).DimSelections(dimName).MemberSet(0)
                     getSliceMemberFromCell = sliceMember
                 End If
             End If

@@ -300,6 +300,7 @@ namespace ADOMD
                 {
                     { "VALUE", Value },
                     { "FORMATTED_VALUE", FormattedValue },
+                    { "FORMAT_STRING", data.FormatStrings == null ? null : data.FormatStrings[ordinal] },
                     { "CELL_ORDINAL", ordinal },
                 });
             }

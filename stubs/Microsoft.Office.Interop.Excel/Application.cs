@@ -17,9 +17,19 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlRunAutoMacro { xlAutoOpen = 1 }
     public enum XlBuiltInDialog { xlDialogApplyStyle = 212 }
 
+    public delegate void AppEvents_SheetChangeEventHandler(object Sh, Range Target);
+
     public class Application
     {
         internal Range fSelection;
+
+        /// <summary>Cells of a sheet were changed (typed, or written by code), while EnableEvents is on.</summary>
+        public event AppEvents_SheetChangeEventHandler SheetChange;
+
+        internal void OnSheetChange(Range aTarget)
+        {
+            if (EnableEvents && SheetChange != null) SheetChange(aTarget.Worksheet, aTarget);
+        }
 
         /// <summary>A running Excel of the given version ("11.0" is 2003 with menus, "12.0" and up have the ribbon).</summary>
         public Application(string aVersion)

@@ -66,8 +66,33 @@ namespace Microsoft.Office.Interop.Excel
             set { Write(value, true); }
         }
 
-        /// <summary>The value as the cell shows it.</summary>
-        public string Text { get { return Convert.ToString(this[1, 1].Value, CultureInfo.CurrentCulture) ?? ""; } }
+        /// <summary>The value as the cell shows it: a number in the cell's number format.</summary>
+        public string Text
+        {
+            get
+            {
+                object lValue = this[1, 1].Value;
+                string lFormat = (string)this[1, 1].NumberFormat;
+                if (lValue is double && lFormat != "General") return ((double)lValue).ToString(lFormat, CultureInfo.CurrentCulture);
+                return Convert.ToString(lValue, CultureInfo.CurrentCulture) ?? "";
+            }
+        }
+
+        /// <summary>The number format of the first cell ("General" when none is set); set, of every cell. Writing a value clears it.</summary>
+        public object NumberFormat
+        {
+            get { Cell lCell; return Worksheet.fCells.TryGetValue((fRow1, fColumn1), out lCell) && lCell.NumberFormat != null ? lCell.NumberFormat : "General"; }
+            set
+            {
+                for (int r = fRow1; r <= fRow2; r++)
+                    for (int c = fColumn1; c <= fColumn2; c++)
+                    {
+                        Cell lCell;
+                        if (!Worksheet.fCells.TryGetValue((r, c), out lCell)) Worksheet.fCells[(r, c)] = lCell = new Cell();
+                        lCell.NumberFormat = Convert.ToString(value, CultureInfo.InvariantCulture);
+                    }
+            }
+        }
 
         public void Select()
         {
@@ -121,6 +146,7 @@ namespace Microsoft.Office.Interop.Excel
                     else Worksheet.fCells[(r, c)] = new Cell { Value = lValue is int || lValue is decimal || lValue is float ? Convert.ToDouble(lValue) : lValue };
                 }
             Worksheet.Parent.Saved = false;
+            Application.OnSheetChange(this);
         }
     }
 

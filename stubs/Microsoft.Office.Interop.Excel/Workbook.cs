@@ -1,5 +1,6 @@
 // Stand-in for Excel's object model (Microsoft.Office.Interop.Excel): workbooks and worksheets kept in
-// memory, saved to and opened from a plain XML file of their cells. See Application.cs.
+// memory, saved to and opened from a plain XML file of their cells; an .xls file (as a report server
+// renders it) is opened through ExcelDataReader. Chart sheets keep their series only. See Application.cs.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -33,6 +34,7 @@ namespace Microsoft.Office.Interop.Excel
         public bool Saved { get; set; } = true;
         public Sheets Sheets { get; }
         public Sheets Worksheets { get { return Sheets; } }
+        public Charts Charts { get; } = new Charts();
 
         public void Activate() { Application.Workbooks.fActive = this; }
 
@@ -91,6 +93,59 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public IEnumerator GetEnumerator() { return new List<Worksheet>(fList).GetEnumerator(); }
+    }
+
+    /// <summary>The chart sheets of a workbook (kept apart from its worksheets).</summary>
+    public class Charts : IEnumerable
+    {
+        private readonly List<Chart> fList = new List<Chart>();
+
+        public int Count { get { return fList.Count; } }
+        public Chart this[object Index] { get { return Index is string ? fList.Find(c => c.Name == (string)Index) : fList[Convert.ToInt32(Index) - 1]; } }
+
+        /// <summary>A new chart sheet (Chart1, Chart2, ...) with no data yet.</summary>
+        public Chart Add([Optional] object Before, [Optional] object After, [Optional] object Count)
+        {
+            Chart lChart = new Chart { Name = "Chart" + (fList.Count + 1) };
+            fList.Add(lChart);
+            return lChart;
+        }
+
+        public IEnumerator GetEnumerator() { return new List<Chart>(fList).GetEnumerator(); }
+    }
+
+    /// <summary>
+    /// A chart: nothing is drawn; its series are taken from the source block as Excel does when the
+    /// block's top left cell is empty: one series a column, named by the first row, over the
+    /// categories of the first column.
+    /// </summary>
+    public class Chart
+    {
+        private readonly List<Series> fSeries = new List<Series>();
+
+        public string Name { get; set; }
+
+        public void SetSourceData(Range Source, [Optional] object PlotBy)
+        {
+            fSeries.Clear();
+            object[] lCategories = Enumerable.Range(Source.fRow1 + 1, Source.fRow2 - Source.fRow1).Select(r => Source.Worksheet.Cells[r, Source.fColumn1].Value).ToArray();
+            for (int c = Source.fColumn1 + 1; c <= Source.fColumn2; c++)
+                fSeries.Add(new Series
+                {
+                    Name = Convert.ToString(Source.Worksheet.Cells[Source.fRow1, c].Value, CultureInfo.CurrentCulture),
+                    XValues = lCategories,
+                    Values = Enumerable.Range(Source.fRow1 + 1, Source.fRow2 - Source.fRow1).Select(r => Source.Worksheet.Cells[r, c].Value).ToArray()
+                });
+        }
+
+        public Series SeriesCollection(object Index) { return fSeries[Convert.ToInt32(Index) - 1]; }
+    }
+
+    public class Series
+    {
+        public string Name { get; set; }
+        public object Values { get; set; }
+        public object XValues { get; set; }
     }
 
     public class Worksheet
@@ -156,6 +211,9 @@ namespace Microsoft.Office.Interop.Excel
             Parent = lTarget.Parent;
             List<Worksheet> lList = Parent.Sheets.fList;
             lList.Insert(lList.IndexOf(lTarget) + (Before is Worksheet ? 0 : 1), this);
+            // A name the workbook has already gets " (2)", " (3)", ... as in Excel.
+            string lName = Name;
+            for (int n = 2; lList.Exists(s => s != this && string.Equals(s.Name, Name, StringComparison.OrdinalIgnoreCase)); n++) Name = lName + " (" + n + ")";
             Activate();
         }
     }
@@ -165,9 +223,10 @@ namespace Microsoft.Office.Interop.Excel
     {
         public object Value;
         public string Formula;
+        public string NumberFormat;
     }
 
-    /// <summary>The workbook file of the stand-in: an XML list of each sheet's filled cells.</summary>
+    /// <summary>The workbook file of the stand-in: an XML list of each sheet's filled cells; an .xls file is read too.</summary>
     internal static class WorkbookFile
     {
         public static void Save(Workbook aBook, string aPath)
@@ -192,6 +251,9 @@ namespace Microsoft.Office.Interop.Excel
 
         public static void Load(Workbook aBook, string aPath)
         {
+            byte[] lHead = new byte[4];
+            using (FileStream lFile = File.OpenRead(aPath)) lFile.Read(lHead, 0, 4);
+            if (lHead[0] == 0xD0 && lHead[1] == 0xCF && lHead[2] == 0x11 && lHead[3] == 0xE0) { LoadBiff(aBook, aPath); return; }
             XElement lRoot;
             try { lRoot = XElement.Load(aPath); }
             catch (Exception ex) { throw new COMException("'" + aPath + "' is not a workbook file: " + ex.Message); }
@@ -208,6 +270,23 @@ namespace Microsoft.Office.Interop.Excel
                     lSheet.fCells[((int)lCellElement.Attribute("row"), (int)lCellElement.Attribute("column"))] = lCell;
                 }
             }
+            if (aBook.Sheets.Count == 0) aBook.Sheets.Add();
+            ((Worksheet)aBook.Sheets[1]).Activate();
+        }
+
+        /// <summary>An Excel 97-2003 workbook (an OLE2 file), such as a report server renders: each sheet's values.</summary>
+        private static void LoadBiff(Workbook aBook, string aPath)
+        {
+            using (FileStream lFile = File.OpenRead(aPath))
+            using (ExcelDataReader.IExcelDataReader lReader = ExcelDataReader.ExcelReaderFactory.CreateBinaryReader(lFile))
+                do
+                {
+                    Worksheet lSheet = (Worksheet)aBook.Sheets.Add();
+                    lSheet.Name = lReader.Name;
+                    for (int lRow = 1; lReader.Read(); lRow++)
+                        for (int c = 0; c < lReader.FieldCount; c++)
+                            if (lReader.GetValue(c) != null) lSheet.fCells[(lRow, c + 1)] = new Cell { Value = lReader.GetValue(c) is double ? lReader.GetValue(c) : Convert.ToString(lReader.GetValue(c), CultureInfo.InvariantCulture) };
+                } while (lReader.NextResult());
             if (aBook.Sheets.Count == 0) aBook.Sheets.Add();
             ((Worksheet)aBook.Sheets[1]).Activate();
         }

@@ -5,7 +5,7 @@
 //   FROM [cube] [WHERE tuple] [CELL PROPERTIES ...]
 // Set functions: {..}, (..), *, .Members, .AllMembers, .Children, .Siblings, CrossJoin, NonEmptyCrossJoin,
 // Union, Except, Intersect, Distinct, Hierarchize [POST], Filter, Subset, Head, Tail, TopCount, BottomCount,
-// Order, Descendants, AddCalculatedMembers. Members: .Parent, .FirstChild, .LastChild, .CurrentMember,
+// Order, Descendants, AddCalculatedMembers. Members: .Parent, .FirstChild, .LastChild, .Lead(n), .Lag(n), .CurrentMember,
 // .DefaultMember. Values: numbers, strings, + - * /, comparisons, AND OR NOT, IIF, IsEmpty, Count, Sum,
 // Avg, Min, Max, Aggregate, .Name, .UniqueName, .Caption, .Properties("..."), InStr, LCase.
 //   UPDATE CUBE [cube] SET tuple = value [USE_allocation [BY expr]] and DRILLTHROUGH (WriteBack.cs).
@@ -31,6 +31,8 @@ namespace OlapStandIn
         public AxisData FilterAxis;
         public object[] Values;
         public string[] FormattedValues;
+        /// <summary>The cube's format of each cell (its FORMAT_STRING property), or null.</summary>
+        public string[] FormatStrings;
 
         public int Ordinal(int[] coords)
         {
@@ -262,11 +264,13 @@ namespace OlapStandIn
             int n = result.Axes.Aggregate(1, (x, a) => x * a.Positions.Count);
             result.Values = new object[n];
             result.FormattedValues = new string[n];
+            result.FormatStrings = new string[n];
             for (int ord = 0; ord < n; ord++)
             {
                 OlapMember[] coord = Coordinate(result, ord, -1, -1);
                 result.Values[ord] = Cell(coord);
                 result.FormattedValues[ord] = Format(result.Values[ord], coord);
+                result.FormatStrings[ord] = coord.Where(m => m.FormatString != null).Select(m => m.FormatString).FirstOrDefault();
             }
             return result;
         }
@@ -565,6 +569,13 @@ namespace OlapStandIn
                 case "PARENT": return Member(o).Parent;
                 case "FIRSTCHILD": return Member(o).Children.FirstOrDefault();
                 case "LASTCHILD": return Member(o).Children.LastOrDefault();
+                case "LEAD":
+                case "LAG":
+                    {
+                        OlapMember m = Member(o);
+                        int i = m.Level.Members.IndexOf(m) + (e.Text == "LEAD" ? 1 : -1) * (int)(Number(Eval(e.Args[1])) ?? 0);
+                        return i >= 0 && i < m.Level.Members.Count ? (object)m.Level.Members[i] : new List<OlapMember[]>();
+                    }
                 case "CURRENTMEMBER": return context[Dim(o).Ordinal];
                 case "DEFAULTMEMBER": return Dim(o).DefaultMember;
                 case "DIMENSION":

@@ -75,7 +75,7 @@ namespace OlapStandIn
         {
             // rowset: { columns, restriction columns }
             { "Catalogs", new[] { new[] { "CATALOG_NAME", "DESCRIPTION", "ROLES", "DATE_MODIFIED" }, new[] { "CATALOG_NAME" } } },
-            { "Cubes", new[] { new[] { "CATALOG_NAME", "SCHEMA_NAME", "CUBE_NAME", "CUBE_TYPE", "CUBE_GUID", "CREATED_ON", "LAST_SCHEMA_UPDATE", "SCHEMA_UPDATED_BY", "LAST_DATA_UPDATE", "DATA_UPDATED_BY", "DESCRIPTION" }, Common } },
+            { "Cubes", new[] { new[] { "CATALOG_NAME", "SCHEMA_NAME", "CUBE_NAME", "CUBE_TYPE", "CUBE_GUID", "CREATED_ON", "LAST_SCHEMA_UPDATE", "SCHEMA_UPDATED_BY", "LAST_DATA_UPDATE", "DATA_UPDATED_BY", "DESCRIPTION", "IS_DRILLTHROUGH_ENABLED", "IS_WRITE_ENABLED" }, Common } },
             { "Dimensions", new[] { new[] { "CATALOG_NAME", "SCHEMA_NAME", "CUBE_NAME", "DIMENSION_NAME", "DIMENSION_UNIQUE_NAME", "DIMENSION_GUID", "DIMENSION_CAPTION", "DIMENSION_ORDINAL", "DIMENSION_TYPE", "DIMENSION_CARDINALITY", "DEFAULT_HIERARCHY", "DESCRIPTION" },
                 new[] { "CATALOG_NAME", "SCHEMA_NAME", "CUBE_NAME", "DIMENSION_NAME", "DIMENSION_UNIQUE_NAME" } } },
             { "Hierarchies", new[] { new[] { "CATALOG_NAME", "SCHEMA_NAME", "CUBE_NAME", "DIMENSION_UNIQUE_NAME", "HIERARCHY_NAME", "HIERARCHY_UNIQUE_NAME", "HIERARCHY_GUID", "HIERARCHY_CAPTION", "DIMENSION_TYPE", "HIERARCHY_CARDINALITY", "DEFAULT_MEMBER", "ALL_MEMBER", "DESCRIPTION" },
@@ -146,7 +146,7 @@ namespace OlapStandIn
                     break;
                 case "CUBES":
                     foreach (OlapCube c in Cubes(R))
-                        yield return new object[] { c.Catalog.Name, null, c.Name, "CUBE", null, null, null, null, c.LastProcessed, null, c.Description };
+                        yield return new object[] { c.Catalog.Name, null, c.Name, "CUBE", null, null, null, null, c.LastProcessed, null, c.Description, true, false };
                     break;
                 case "DIMENSIONS":
                     foreach (OlapCube c in Cubes(R))

@@ -14,7 +14,7 @@ Public Class ReportJobsTests
     Private Shared ReadOnly ReporterKey As String = ValmeVex.Client.Environment.Registry.ReporterTopRegKey
     Private Shared ReadOnly CubeFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Shop.cube.xml")
 
-    Private Class Control
+    Friend Class Control
         Implements IRibbonControl
         Private ReadOnly fId As String
         Public Sub New(ByVal id As String)
@@ -37,7 +37,7 @@ Public Class ReportJobsTests
         End Property
     End Class
 
-    Private Class Ribbon
+    Friend Class Ribbon
         Implements IRibbonUI
         Public Sub Invalidate() Implements IRibbonUI.Invalidate
         End Sub
@@ -49,7 +49,7 @@ Public Class ReportJobsTests
     ''' Starts the add-in behind the check with a library folder holding one saved connection to the
     ''' stand-in cube, and makes a new report at A1 through the ribbon, picking that connection.
     ''' </summary>
-    Private Shared Sub WithNewReport(ByVal action As Action(Of IAReportLib.Report, Excel.Application))
+    Friend Shared Sub WithNewReport(ByVal action As Action(Of IAReportLib.Report, Excel.Application))
         ReportStartupTests.WithCleanSettings(
             Sub()
                 Dim excel As Excel.Application = Nothing
@@ -72,7 +72,7 @@ Public Class ReportJobsTests
     End Sub
 
     ''' <summary>Runs a step, pressing OK on each report dialog it shows.</summary>
-    Private Shared Sub AnswerDialogs(ByVal action As Action, Optional ByVal fill As Action(Of ReportDialog) = Nothing)
+    Friend Shared Sub AnswerDialogs(ByVal action As Action, Optional ByVal fill As Action(Of ReportDialog) = Nothing)
         Using answer As New Timer With {.Interval = 100}
             AddHandler answer.Tick,
                 Sub()
@@ -86,7 +86,7 @@ Public Class ReportJobsTests
         End Using
     End Sub
 
-    Private Shared Function Cells(ByVal excel As Excel.Application, ByVal address As String) As Object(,)
+    Friend Shared Function Cells(ByVal excel As Excel.Application, ByVal address As String) As Object(,)
         Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
         Dim block As Array = CType(sheet.Range(address).Value, Array)
         Dim result(block.GetLength(0) - 1, block.GetLength(1) - 1) As Object
@@ -123,28 +123,6 @@ Public Class ReportJobsTests
                 AnswerDialogs(Sub() addIn.EditReport(New Control("mnuDeleteRep")))
                 Assert.Equal(0, IAReporterClass.MainReport.totalCount)
                 Assert.Null(sheet.Range("B2").Value)
-            End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub SavedReportReopensAndIsDrawnAgain()
-        WithNewReport(
-            Sub(addIn, excel)
-                Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests.xls")
-                excel.ActiveWorkbook.SaveAs(file)
-                excel.ActiveWorkbook.Close()
-                IAReporterClass.MainReport = Nothing
-
-                Dim book As Excel.Workbook = excel.Workbooks.Open(file)
-                Dim reporter As New IAReporterClass
-                reporter.OpenWorkbook(book)
-                reporter.LoadCyclesOnly()
-                CType(excel.ActiveSheet, Excel.Worksheet).Range("A1:C3").Value = Nothing
-                addIn.EditReport(New Control("mnuRedrawRep"))
-                IO.File.Delete(file)
-
-                Assert.Equal("Query1", IAReporterClass.MainReport.getMainReport().name)
-                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, Cells(excel, "A1:C3"))
             End Sub)
     End Sub
 

@@ -567,8 +567,9 @@ namespace IAEngine.IAUserSession
                     {
                         // Older cubes with one hierarchy named like the dimension attach the
                         // member to the dimension itself. Measures are also attached to the
-                        // dimension.
-                        if (this.Dimension.Hierarchies.Count == 1 && this.DimensionName == this.HierarchyName)
+                        // dimension. The hierarchy's own name is compared as the server gives it
+                        // (IAHierarchy puts the dimension's name in front of it).
+                        if (this.Dimension.Hierarchies.Count == 1 && this.DimensionName == this.Hierarchy.myHierarchyAggregateName)
                         {
                             uName = this.Dimension.UniqueName;
                         }

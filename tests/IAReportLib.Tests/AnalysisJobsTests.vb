@@ -1,0 +1,191 @@
+Imports System.Windows.Forms
+Imports Microsoft.Office.Core
+Imports IAReportClasses
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports Control = IAReportLib.Tests.ReportJobsTests.Control
+
+''' <summary>
+''' The analysis jobs of the Excel add-in on the report at A1 (rows Bikes and Parts; columns Amount and
+''' Units), as the cell popup menu and the ribbon call them: drilling, drill mode, report type, inserted
+''' columns, sort, filter and totals, custom MDX with undo and redo, and data entry.
+''' </summary>
+Public Class AnalysisJobsTests
+
+    ''' <summary>A popup item, enabled as a licensed start leaves it, clicked on the cell.</summary>
+    Private Shared Sub Click(ByVal excel As Excel.Application, ByVal item As CommandBarButton, ByVal address As String, Optional ByVal fill As Action(Of ReportDialog) = Nothing)
+        CType(excel.ActiveSheet, Excel.Worksheet).Range(address).Select()
+        item.Enabled = True
+        ReportStartupTests.AnswerMessageBoxes(Sub() ReportJobsTests.AnswerDialogs(Sub() item.Execute(), fill))
+    End Sub
+
+    ''' <summary>Runs a step, typing the text into each input box it shows and pressing OK.</summary>
+    Private Shared Sub AnswerInputBox(ByVal action As Action, ByVal text As String)
+        Using answer As New Timer With {.Interval = 100}
+            AddHandler answer.Tick,
+                Sub()
+                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType() Is GetType(Form)).ToList()
+                        box.Controls.OfType(Of TextBox)().Single().Text = text
+                        box.AcceptButton.PerformClick()
+                    Next
+                End Sub
+            answer.Start()
+            Assert.Empty(ReportStartupTests.AnswerMessageBoxes(action))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DrillThroughListsTheCubeRowsBehindTheDataCell()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                ' A data cell of a dynamic report holds its value formula.
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("B2").Formula = "=CELLVALUEXY(""Query1"",""I1"",""I1"")"
+                Dim rows As New List(Of String)
+                Click(excel, addIn.pumDrillToDetail, "B2",
+                    Sub(d)
+                        For Each row As DataGridViewRow In d.Controls.OfType(Of DataGridView)().Single().Rows
+                            If Not row.IsNewRow Then rows.Add(String.Join(" ", row.Cells.Cast(Of DataGridViewCell)().Select(Function(c) Convert.ToString(c.Value))))
+                        Next
+                    End Sub)
+                Assert.Equal(New String() {"Road 2023 100 1", "Road 2024 150 2", "Mountain 2024 200.5 1"}, rows.ToArray())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DrillAcrossShowsTheMemberWithItsChildren()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumDrillAcross, "A2")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B5"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DrillModeParentOnlyIsUsedByDrillInto()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumDrillModeParent, "A2")
+                Assert.Equal(clsSubReport.eDrillModes.eParentOnly, IAReporterClass.MainReport.itemByName("Query1").drillMode)
+                Click(excel, addIn.pumDrillInto, "A2")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B5"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CollapseParentTakesTheChildrenAwayAgain()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumDrillInto, "A2")
+                ' A row header of a dynamic report holds its member formula.
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A3").Formula = "=ROWMEMBERNAME(""Query1"",""[Product].[Bikes].[Road]"")"
+                Click(excel, addIn.pumDrillCollapseParent, "A3")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B4"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StaticReportIsNotRecalculatedUntilItIsDynamicAgain()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
+                Click(excel, addIn.pumReportTypeSatic, "A2")
+                sheet.Range("B2").Value = 0
+                addIn.EditReport(New Control("mnuRecalculateRep"))
+                Assert.Equal(0.0, sheet.Range("B2").Value)
+                Click(excel, addIn.pumReportTypeDynamic, "A2")
+                addIn.EditReport(New Control("mnuRecalculateRep"))
+                Assert.Equal(450.5, sheet.Range("B2").Value)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub InsertedColumnTupleIsDrawnBesideTheReport()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumInsertColumn, "B1", Sub(d) CType(d, frmInsertTuple).edtMember.Text = "[Measures].[Amount]")
+                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units", "Amount"}, {"Bikes", 450.5, 4.0, 450.5}}, ReportJobsTests.Cells(excel, "A1:D2"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SortFilterAndTotalsChangeTheRows()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
+                ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuSort")), Sub(d) CType(d, frmSortFilter).cboType.SelectedItem = IAEngine.IAEngineEnum.IASortTypeConstants.SORTTYPE_BASC)
+                Assert.Equal(New Object(,) {{"Parts", 12.0}, {"Bikes", 450.5}}, ReportJobsTests.Cells(excel, "A2:B3"))
+
+                ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuFilter")),
+                    Sub(d)
+                        CType(d, frmSortFilter).cboType.SelectedItem = IAEngine.IAEngineEnum.IAFilterTypeConstants.FILTERTYPE_TOPCOUNT
+                        CType(d, frmSortFilter).edtValue.Text = "1"
+                    End Sub)
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B3"))
+
+                ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuSubTotal")), Sub(d) CType(d, frmSubTotals).lstTotals.SetItemChecked(0, True))
+                Assert.Equal(462.5, ReportJobsTests.Cells(excel, "A2:B4").Cast(Of Object)().OfType(Of Double)().Max())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CalculatedMeasureIsAddedAsAColumn()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
+                ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuSetsAndCalcs")),
+                    Sub(d)
+                        CType(d, frmSetsAndCalcs).edtName.Text = "Twice"
+                        CType(d, frmSetsAndCalcs).edtExpression.Text = "[Measures].[Amount] * 2"
+                    End Sub)
+                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units", "Twice"}, {"Bikes", 450.5, 4.0, 901.0}}, ReportJobsTests.Cells(excel, "A1:D2"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CustomMDXIsDrawn()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
+                AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Units]} ON COLUMNS, {[Product].[Bikes].Children} ON ROWS FROM [Sales]")
+                Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A1:B3"))
+                ' Recalculated, the report runs the query it was given.
+                addIn.EditReport(New Control("mnuRecalculateRep"))
+                Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A1:B3"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RedoDrillsAgainAfterUndo()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumDrillInto, "A2")
+                addIn.EditReport(New Control("mnuUndo"))
+                addIn.EditReport(New Control("mnuRedo"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, ReportJobsTests.Cells(excel, "A2:B5"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DataEntryWritesATypedValueBackToTheCube()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                ' A report of the year 2023 on a copy of the cube, so that what is written stays out of the other tests.
+                Dim cube As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests", "DataEntry.cube.xml")
+                IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Shop.cube.xml"), cube)
+                Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
+                sheet.Range("E1").Select()
+                ReportJobsTests.AnswerDialogs(Sub() addIn.NewReport(New Control("mnuNewRep")), Sub(d) d.Controls.OfType(Of TextBox)().ElementAt(1).Text = "Provider=MSOLAP.2;Data Source=" & cube & ";Initial Catalog=Shop")
+                AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Amount]} ON COLUMNS, {[Product].[Bikes].[Road], [Product].[Bikes]} ON ROWS FROM [Sales] WHERE ([Year].[2023])")
+                Assert.Equal(New Object(,) {{"Road", 100.0}, {"Bikes", 100.0}}, ReportJobsTests.Cells(excel, "E2:F3"))
+
+                ' Typed while data entry is off, a value stays in the sheet alone.
+                sheet.Range("F2").Value = 110
+                Assert.Equal(100.0, sheet.Range("F3").Value)
+                addIn.EnableDisableDataentry(New Control("mnuDataEntry"), True)
+                sheet.Range("F2").Value = 120
+                addIn.EnableDisableDataentry(New Control("mnuDataEntry"), False)
+                Assert.Equal(New Object(,) {{"Road", 120.0}, {"Bikes", 120.0}}, ReportJobsTests.Cells(excel, "E2:F3"))
+            End Sub)
+    End Sub
+
+End Class

@@ -1,0 +1,186 @@
+Imports System.Windows.Forms
+Imports Microsoft.Win32
+Imports IAReportClasses
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+Imports Control = IAReportLib.Tests.ReportJobsTests.Control
+
+''' <summary>
+''' The format, help, link and chart jobs of the Excel add-in, behind the licence check, as the ribbon
+''' calls them on a report drawn from the stand-in cube at A1 (Bikes 450.5/4, Parts 12/4).
+''' </summary>
+Public Class FormatsLinksJobsTests
+
+    Private Shared ReadOnly ReporterKey As String = ValmeVex.Client.Environment.Registry.ReporterTopRegKey
+
+    Private Shared Function Sheet(ByVal excel As Excel.Application) As Excel.Worksheet
+        Return CType(excel.ActiveSheet, Excel.Worksheet)
+    End Function
+
+    <Fact>
+    Public Sub CubeFormatsGiveTheValueCellsTheCubesNumberFormat()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                ReportJobsTests.AnswerDialogs(Sub() addIn.EditReport(New Control("mnuCubeFormats")), Sub(d) CType(d, frmCubeFormats).chkCubeFormats.Checked = True)
+                ' Amount's format is #,##0.00; Units has none in the cube.
+                Assert.Equal("#,##0.00", Sheet(excel).Range("B2").NumberFormat)
+                Assert.Equal(New String() {"450.50", "4", "12.00"}, New String() {Sheet(excel).Range("B2").Text, Sheet(excel).Range("C2").Text, Sheet(excel).Range("B3").Text})
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MemberFormatIsViewedThenAppliedToItsRow()
+        Dim saved As Dictionary(Of String, String) = IAReporterClass.UserFormats()
+        Try
+            ReportJobsTests.WithNewReport(
+                Sub(addIn, excel)
+                    Sheet(excel).Range("A2").Select()
+                    ReportJobsTests.AnswerDialogs(Sub() addIn.EditReport(New Control("mnuViewStyles")), Sub(d) CType(d, frmUserFormats).edtFormat.Text = "0.000")
+                    Assert.Equal("0.000", IAReporterClass.UserFormats()("[Product].[Bikes]"))
+
+                    addIn.EditReport(New Control("mnuApplyStyles"))
+                    Assert.Equal(New String() {"450.500", "4.000", "12"}, New String() {Sheet(excel).Range("B2").Text, Sheet(excel).Range("C2").Text, Sheet(excel).Range("B3").Text})
+                End Sub)
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(IAReporterClass.UserFormatsKey, False)
+            For Each pair As KeyValuePair(Of String, String) In saved
+                Registry.CurrentUser.CreateSubKey(IAReporterClass.UserFormatsKey).SetValue(pair.Key, pair.Value)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PersonaliseTurnsTheStartScreenOff()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                ReportJobsTests.AnswerDialogs(Sub() addIn.EditReport(New Control("mnuPersonalise")), Sub(d) d.Controls.OfType(Of CheckBox)().First().Checked = False)
+                Assert.False(CBool(Registry.CurrentUser.OpenSubKey(ReporterKey).GetValue("showStartup")))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensTheHelpFileTheRegistryNames()
+        Dim viewer As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests-help.sh")
+        Dim opened As String = viewer & ".out"
+        IO.File.WriteAllText(viewer, "#!/bin/sh" & vbLf & "echo ""$1"" > """ & opened & """" & vbLf)
+        Process.Start("chmod", "+x " & viewer).WaitForExit()
+        ' Mono's help opens a file with the program MONO_HELP_VIEWER names.
+        Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", viewer)
+        Try
+            ReportJobsTests.WithNewReport(
+                Sub(addIn, excel)
+                    Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("Help", "/tmp/Reporter.chm")
+                    addIn.EditReport(New Control("mnuhelp"))
+                    For i As Integer = 1 To 50
+                        If IO.File.Exists(opened) Then Exit For
+                        Threading.Thread.Sleep(100)
+                    Next
+                    Assert.Equal("/tmp/Reporter.chm", IO.File.ReadAllText(opened).Trim())
+                End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", Nothing)
+            IO.File.Delete(viewer)
+            IO.File.Delete(opened)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheProductAndTheRefusedLicence()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Dim shown As String = Nothing
+                Using answer As New Timer With {.Interval = 100}
+                    AddHandler answer.Tick,
+                        Sub()
+                            For Each about As ValmeVex.Client.UI.HelpAboutForm In Application.OpenForms.OfType(Of ValmeVex.Client.UI.HelpAboutForm)().ToList()
+                                shown = about.Controls.OfType(Of Label)().Single().Text
+                                about.Close()
+                            Next
+                        End Sub
+                    answer.Start()
+                    addIn.EditReport(New Control("mnuAbout"))
+                End Using
+                Assert.StartsWith(ValmeVex.Branding.BrandingManager.IAProductName & vbLf, shown)
+                Assert.Contains(vbLf & "No licence" & vbLf, shown)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RegisterOpensTheRegisterPageTheMachineNames()
+        Dim page As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests-register.sh")
+        Dim opened As String = page & ".out"
+        IO.File.WriteAllText(page, "#!/bin/sh" & vbLf & "touch """ & opened & """" & vbLf)
+        Process.Start("chmod", "+x " & page).WaitForExit()
+        Dim machine As RegistryKey = Registry.LocalMachine.CreateSubKey(ReporterKey)
+        Dim old As Object = machine.GetValue("RegisterPage")
+        machine.SetValue("RegisterPage", " " & page & " ")
+        Try
+            ReportJobsTests.WithNewReport(
+                Sub(addIn, excel)
+                    ' The Help menu's Register item (Excel before 12; the ribbon has none) runs this handler.
+                    GetType(IAReportLib.Report).GetMethod("mnuIAHelpRegister_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(addIn, New Object() {Nothing, False})
+                    For i As Integer = 1 To 50
+                        If IO.File.Exists(opened) Then Exit For
+                        Threading.Thread.Sleep(100)
+                    Next
+                    Assert.True(IO.File.Exists(opened))
+                End Sub)
+        Finally
+            If old Is Nothing Then machine.DeleteValue("RegisterPage", False) Else machine.SetValue("RegisterPage", old)
+            IO.File.Delete(page)
+            IO.File.Delete(opened)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NewWebServicesReportIsRenderedIntoTheWorkbook()
+        IAEngine.AlteRo.Tests.ReportServerHost.Start()
+        Dim folder As String = IO.Path.Combine(IAEngine.AlteRo.Tests.ReportServerHost.Catalog, "Sales")
+        IO.Directory.CreateDirectory(folder)
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Regions.rdl"), IO.Path.Combine(folder, "Regions.rdl"), True)
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("LastWRSLocation", IAEngine.AlteRo.Tests.ReportServerHost.Url)
+                ' The directory dialog: Go lists the server, the folder Sales is opened and its report picked.
+                Using answer As New Timer With {.Interval = 200}
+                    AddHandler answer.Tick,
+                        Sub()
+                            For Each directory As Form In Application.OpenForms.OfType(Of IARepServ.frmDirectory)().ToList()
+                                answer.Stop()
+                                CType(directory.Controls.Find("butGO", True)(0), Button).PerformClick()
+                                Dim tree As TreeView = CType(directory.Controls.Find("trvFolders", True)(0), TreeView)
+                                Dim nodes As New List(Of TreeNode)(tree.Nodes.Cast(Of TreeNode)())
+                                For i As Integer = 0 To Integer.MaxValue
+                                    If i >= nodes.Count Then Exit For
+                                    nodes.AddRange(nodes(i).Nodes.Cast(Of TreeNode)())
+                                Next
+                                tree.SelectedNode = nodes.First(Function(n) TypeOf n.Tag Is IARepServ.IADirectory AndAlso CType(n.Tag, IARepServ.IADirectory).path = "/Sales")
+                                CType(directory.Controls.Find("lstFiles", True)(0), ListView).Items(0).Selected = True
+                                CType(directory.Controls.Find("butOK", True)(0), Button).PerformClick()
+                            Next
+                        End Sub
+                    answer.Start()
+                    addIn.NewReport(New Control("mnuRepServRep"))
+                End Using
+                Dim wrs As clsWRSReport = CType(IAReporterClass.MainReport.WRSReports(0), clsWRSReport)
+                Assert.Equal("/Sales/Regions", wrs.serverFilename)
+                ' The rendered sheet is moved in after the last sheet (as "Sheet1 (2)").
+                Dim book As Excel.Workbook = excel.ActiveWorkbook
+                Assert.Equal("Sales for North Central", CType(book.Sheets(book.Sheets.Count), Excel.Worksheet).Range("A1").Value)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AddChartChartsTheReportsValues()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                addIn.AddChart(New Control("mnuAddChart"))
+                Dim chart As Excel.Chart = excel.ActiveWorkbook.Charts(1)
+                Assert.Equal("Query1", chart.Name)
+                Assert.Equal("Amount", chart.SeriesCollection(1).Name)
+                Assert.Equal(New Object() {"Bikes", "Parts"}, chart.SeriesCollection(1).XValues)
+                Assert.Equal(New Object() {450.5, 12.0}, chart.SeriesCollection(1).Values)
+            End Sub)
+    End Sub
+
+End Class
