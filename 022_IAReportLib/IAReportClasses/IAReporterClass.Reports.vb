@@ -198,11 +198,12 @@ Partial Public Class IAReporterClass
         RaiseIAEvent("onBeforeSliceChange", New ArrayList From {r.name})
     End Sub
 
-    ''' <summary>The slice (a page or filter member) changed: the report is run and drawn again.</summary>
+    ''' <summary>The slice (a page or filter member) changed: the report is run and drawn again, and the WRS reports linked to it rendered.</summary>
     Public Sub DoChangeSlice(ByVal r As clsSubReport)
         r.Command_Renamed.SelectionOutOfSync = True
         r.clearRange(False)
         r.drawReport(False)
+        RenderLinkedReports(r)
         RaiseIAEvent("onAfterSliceChange", New ArrayList From {r.name})
     End Sub
 
@@ -296,6 +297,8 @@ Partial Public Class IAReporterClass
                 r.drawReport(False)
             Case "mnuSort", "mnuFilter", "mnuSubTotal", "mnuInsertions", "mnuSetsAndCalcs", "mnuActions"
                 If r IsNot Nothing Then ShowAnalysisForm(id, r)
+            Case "mnuExceptionStyle"
+                If r IsNot Nothing Then ShowExceptionStyle(r)
             Case Else
                 ShowAdhocForm(-1)
         End Select

@@ -477,34 +477,103 @@ Public Class frmInsertTuple
     End Sub
 End Class
 
-''' <summary>The reporting-services reports of the workbook and the server each comes from.</summary>
+''' <summary>
+''' The links of the report at the active cell to the reporting-services (WRS) reports: OK links a
+''' dimension of the report to a parameter of a WRS report, so that a slice change renders that report
+''' with the member; Remove takes the listed link away.
+''' </summary>
 Public Class frmIARSLinks
     Inherits ReportDialog
-    Private lstLinks As ListBox = AddField("Links", New ListBox, 120)
+    Public lstLinks As ListBox = AddField("Links", New ListBox, 100)
+    Public WithEvents butRemove As Button = AddField("", New Button With {.Text = TerminologyManager._MSG_(TerminologyManager.TextType.BUTTON, "Remove")})
+    Public cboDimension As ComboBox = AddField("Dimension", New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList})
+    Public WithEvents cboReport As ComboBox = AddField("Report", New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList})
+    Public cboParameter As ComboBox = AddField("Parameter", New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList})
+    Public edtPairs As TextBox = AddField("Members", New TextBox With {.Multiline = True}, 60)
+    Private theReport As clsSubReport = CurrentSubReport()
+    Private shownLinks As New List(Of AlteRo.RSLinking)
 
     Public Sub New()
         Text = TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Report Links")
-        If IAReporterClass.MainReport Is Nothing Then Return
-        For Each wrs As clsWRSReport In IAReporterClass.MainReport.WRSReports
-            lstLinks.Items.Add(wrs.name & ": " & wrs.serverURL & " " & wrs.serverFilename)
+        If theReport Is Nothing Then Return
+        For Each d As IADimension In theReport.session.Dimensions
+            If Not d.MeasureType Then cboDimension.Items.Add(d.UniqueName)
         Next
+        For Each wrs As clsWRSReport In IAReporterClass.MainReport.WRSReports
+            cboReport.Items.Add(wrs.name)
+        Next
+        ShowLinks()
+    End Sub
+
+    Private Function WRSReport() As clsWRSReport
+        Return CType(IAReporterClass.MainReport.WRSReports(cboReport.SelectedIndex), clsWRSReport)
+    End Function
+
+    Private Sub ShowLinks()
+        lstLinks.Items.Clear()
+        shownLinks.Clear()
+        For Each wrs As clsWRSReport In IAReporterClass.MainReport.WRSReports
+            Dim links As AlteRo.RSLinking() = AlteRo.RSLinking.FindLinksToRS(theReport.session.Cube.CatalogName, theReport.cubeName, wrs.theRS.Report)
+            If links Is Nothing Then Continue For
+            For Each link As AlteRo.RSLinking In links
+                shownLinks.Add(link)
+                lstLinks.Items.Add(link.Dimension & " -> " & wrs.name & " " & link.ParameterName)
+            Next
+        Next
+    End Sub
+
+    Private Sub cboReport_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboReport.SelectedIndexChanged
+        cboParameter.Items.Clear()
+        cboParameter.Items.AddRange(WRSReport().theRS.ParametersForReport())
+    End Sub
+
+    Private Sub butRemove_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butRemove.Click
+        If lstLinks.SelectedIndex < 0 Then Return
+        AlteRo.RSLinking.DeleteLinkToRS(shownLinks(lstLinks.SelectedIndex))
+        ShowLinks()
+    End Sub
+
+    ''' <summary>The members go to the parameter by the pairs "member,value" (one a line), or as they are when there are none.</summary>
+    Private Sub butOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butOK.Click
+        If theReport Is Nothing OrElse cboDimension.SelectedItem Is Nothing OrElse cboReport.SelectedItem Is Nothing OrElse cboParameter.SelectedItem Is Nothing Then Return
+        Dim wrs As clsWRSReport = WRSReport()
+        Dim link As AlteRo.RSLinking = wrs.theRS.CreateLinkToParameter(theReport.session.Cube.CatalogName, theReport.cubeName, CStr(cboDimension.SelectedItem), wrs.theRS.Report, CStr(cboParameter.SelectedItem))
+        link.UseExactMatch = edtPairs.Text.Trim() = ""
+        If Not link.UseExactMatch Then link.LinkListPairFromText(edtPairs.Text)
     End Sub
 End Class
 
-''' <summary>The web report's properties: the register page (HKLM RegisterPage) it is published to.</summary>
+''' <summary>The properties of the WRS report on the active sheet: its server, report path and parameters ("Name=value;..."); OK renders it again with them.</summary>
 Public Class frmWRSProperties
     Inherits ReportDialog
-    Private edtPage As TextBox = AddField("Page", New TextBox)
+    Public edtServer As TextBox = AddField("Server", New TextBox)
+    Public edtReport As TextBox = AddField("Report", New TextBox)
+    Public edtParameters As TextBox = AddField("Parameters", New TextBox)
+    Private theWRS As clsWRSReport = Reporter.GetWRSReportAtCell()
 
     Public Sub New()
         Text = TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Web Report Properties")
-        Dim page As Object = ""
-        Reporter.fReadValue("HKCU", ValmeVex.Client.Environment.Registry.ReporterTopRegKey, "WebReportPage", "", page)
-        edtPage.Text = CStr(page)
+        If theWRS Is Nothing Then Return
+        edtServer.Text = theWRS.serverURL
+        edtReport.Text = theWRS.serverFilename
+        Dim values As Hashtable = theWRS.theRS.CurrentParameters()
+        If values Is Nothing Then Return
+        For Each pair As DictionaryEntry In values
+            edtParameters.Text &= CStr(pair.Key) & "=" & CStr(pair.Value) & ";"
+        Next
     End Sub
 
     Private Sub butOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butOK.Click
-        Reporter.fWriteValue("HKCU", ValmeVex.Client.Environment.Registry.ReporterTopRegKey, "WebReportPage", edtPage.Text)
+        If theWRS Is Nothing Then Return
+        If edtServer.Text <> theWRS.serverURL Then
+            theWRS.serverURL = edtServer.Text
+            theWRS.theRS.Url = edtServer.Text
+        End If
+        If edtReport.Text <> theWRS.serverFilename Then
+            theWRS.serverFilename = edtReport.Text
+            theWRS.theRS.ChangeReportPath(edtReport.Text)
+        End If
+        Reporter.RenderWRSReport(theWRS, edtParameters.Text)
     End Sub
 End Class
 

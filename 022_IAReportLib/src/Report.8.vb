@@ -348,6 +348,8 @@ finishE:
         System.Windows.Forms.Application.DoEvents()
         Dim theSheet As Object
         Dim sheetNm As String
+        ' The rendered sheets' names and the names they take in the workbook (a clash gets " (2)").
+        Dim movedNames As New System.Collections.Generic.Dictionary(Of String, String)
 
         ' An empty file name means no report was chosen and nothing is changed.
         If repServ.theFilename <> "" Then
@@ -380,6 +382,9 @@ finishE:
                     Catch
                     End Try
                     sheetNm = CStr(theSheet.Name)
+                    theSheet.Move(After:=theWB.Sheets(theWB.Sheets.Count))
+                    movedNames(sheetNm) = CStr(theSheet.Name)
+                    sheetNm = CStr(theSheet.Name)
                     If firstSheetName = "" Then
                         ' Excel sheet names are at most 31 characters, so the first sheet's name
                         ' is cut to match the lookups below.
@@ -388,7 +393,6 @@ finishE:
                         End If
                         firstSheetName = sheetNm
                     End If
-                    theSheet.Move(After:=theWB.Sheets(theWB.Sheets.Count))
                 Next
                 theWB.Activate()
 
@@ -409,7 +413,7 @@ finishE:
                         If sheetName = "" Then
                             targetSheet = CType(iareporter.TheApplication.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
                         ElseIf lastSheet <> sheetName Then
-                            targetSheet = CType(iareporter.TheApplication.Sheets(sheetName), Microsoft.Office.Interop.Excel.Worksheet)
+                            targetSheet = CType(iareporter.TheApplication.Sheets(movedNames(CStr(sheetName))), Microsoft.Office.Interop.Excel.Worksheet)
                         End If
                         ' Hyperlinks are removed before the cell becomes a formula.
                         targetSheet.Cells(row, col).hyperlinks.delete()

@@ -94,6 +94,9 @@ namespace Microsoft.Office.Interop.Excel
             }
         }
 
+        /// <summary>The fill of the cells (Color, an OLE colour, kept with each cell as NumberFormat is).</summary>
+        public Interior Interior { get { return new Interior(this); } }
+
         public void Select()
         {
             Worksheet.Activate();
@@ -147,6 +150,28 @@ namespace Microsoft.Office.Interop.Excel
                 }
             Worksheet.Parent.Saved = false;
             Application.OnSheetChange(this);
+        }
+    }
+
+    public class Interior
+    {
+        private readonly Range fRange;
+        internal Interior(Range aRange) { fRange = aRange; }
+
+        /// <summary>The first cell's fill colour (white, 16777215, when none is set); set, of every cell.</summary>
+        public object Color
+        {
+            get { Cell lCell; return fRange.Worksheet.fCells.TryGetValue((fRange.fRow1, fRange.fColumn1), out lCell) && lCell.Color != null ? lCell.Color : 16777215.0; }
+            set
+            {
+                for (int r = fRange.fRow1; r <= fRange.fRow2; r++)
+                    for (int c = fRange.fColumn1; c <= fRange.fColumn2; c++)
+                    {
+                        Cell lCell;
+                        if (!fRange.Worksheet.fCells.TryGetValue((r, c), out lCell)) fRange.Worksheet.fCells[(r, c)] = lCell = new Cell();
+                        lCell.Color = Convert.ToDouble(value, CultureInfo.InvariantCulture);
+                    }
+            }
         }
     }
 

@@ -224,6 +224,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Value;
         public string Formula;
         public string NumberFormat;
+        public object Color;
     }
 
     /// <summary>The workbook file of the stand-in: an XML list of each sheet's filled cells; an .xls file is read too.</summary>

@@ -134,39 +134,16 @@ Public Class FormatsLinksJobsTests
 
     <Fact>
     Public Sub NewWebServicesReportIsRenderedIntoTheWorkbook()
-        IAEngine.AlteRo.Tests.ReportServerHost.Start()
-        Dim folder As String = IO.Path.Combine(IAEngine.AlteRo.Tests.ReportServerHost.Catalog, "Sales")
-        IO.Directory.CreateDirectory(folder)
-        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Regions.rdl"), IO.Path.Combine(folder, "Regions.rdl"), True)
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("LastWRSLocation", IAEngine.AlteRo.Tests.ReportServerHost.Url)
-                ' The directory dialog: Go lists the server, the folder Sales is opened and its report picked.
-                Using answer As New Timer With {.Interval = 200}
-                    AddHandler answer.Tick,
-                        Sub()
-                            For Each directory As Form In Application.OpenForms.OfType(Of IARepServ.frmDirectory)().ToList()
-                                answer.Stop()
-                                CType(directory.Controls.Find("butGO", True)(0), Button).PerformClick()
-                                Dim tree As TreeView = CType(directory.Controls.Find("trvFolders", True)(0), TreeView)
-                                Dim nodes As New List(Of TreeNode)(tree.Nodes.Cast(Of TreeNode)())
-                                For i As Integer = 0 To Integer.MaxValue
-                                    If i >= nodes.Count Then Exit For
-                                    nodes.AddRange(nodes(i).Nodes.Cast(Of TreeNode)())
-                                Next
-                                tree.SelectedNode = nodes.First(Function(n) TypeOf n.Tag Is IARepServ.IADirectory AndAlso CType(n.Tag, IARepServ.IADirectory).path = "/Sales")
-                                CType(directory.Controls.Find("lstFiles", True)(0), ListView).Items(0).Selected = True
-                                CType(directory.Controls.Find("butOK", True)(0), Button).PerformClick()
-                            Next
-                        End Sub
-                    answer.Start()
-                    addIn.NewReport(New Control("mnuRepServRep"))
-                End Using
-                Dim wrs As clsWRSReport = CType(IAReporterClass.MainReport.WRSReports(0), clsWRSReport)
-                Assert.Equal("/Sales/Regions", wrs.serverFilename)
+                Dim cubeSheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
                 ' The rendered sheet is moved in after the last sheet (as "Sheet1 (2)").
-                Dim book As Excel.Workbook = excel.ActiveWorkbook
-                Assert.Equal("Sales for North Central", CType(book.Sheets(book.Sheets.Count), Excel.Worksheet).Range("A1").Value)
+                Dim rendered As Excel.Worksheet = LinksJobsTests.NewWebReport(addIn, excel)
+                Assert.Equal("/Sales/Regions", CType(IAReporterClass.MainReport.WRSReports(0), clsWRSReport).serverFilename)
+                Assert.Equal("Sales for North Central", rendered.Range("A1").Value)
+                ' Its drill cells become drill formulas there, under the name the sheet took; the cube report keeps its cells.
+                Assert.StartsWith("=IADRILLRS(", CStr(rendered.Range("A2").Formula))
+                Assert.Equal("Bikes", cubeSheet.Range("A2").Value)
             End Sub)
     End Sub
 
