@@ -105,12 +105,38 @@ Public Class FormatsLinksJobsTests
             End Sub)
     End Sub
 
+    ''' <summary>A page that, when the browser opens it (it is run), leaves the file page.out behind.</summary>
+    Private Shared Function PageFile(ByVal name As String) As String
+        Dim page As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests-" & name & ".sh")
+        IO.File.WriteAllText(page, "#!/bin/sh" & vbLf & "touch """ & page & ".out""" & vbLf)
+        Process.Start("chmod", "+x " & page).WaitForExit()
+        Return page
+    End Function
+
+    Private Shared Function Opened(ByVal page As String) As Boolean
+        For i As Integer = 1 To 50
+            If IO.File.Exists(page & ".out") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Opened = IO.File.Exists(page & ".out")
+        IO.File.Delete(page)
+        IO.File.Delete(page & ".out")
+    End Function
+
+    <Fact>
+    Public Sub PortalOpensTheAddressGivenInTheBrowserAndKeepsIt()
+        Dim page As String = PageFile("portal")
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                ReportJobsTests.AnswerDialogs(Sub() addIn.NewReport(New Control("mnuOpenPortal")), Sub(d) d.Controls.OfType(Of TextBox)().Single().Text = page)
+                Assert.True(Opened(page))
+                Assert.Equal(page, Registry.CurrentUser.OpenSubKey(ReporterKey).GetValue("Portal"))
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub RegisterOpensTheRegisterPageTheMachineNames()
-        Dim page As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests-register.sh")
-        Dim opened As String = page & ".out"
-        IO.File.WriteAllText(page, "#!/bin/sh" & vbLf & "touch """ & opened & """" & vbLf)
-        Process.Start("chmod", "+x " & page).WaitForExit()
+        Dim page As String = PageFile("register")
         Dim machine As RegistryKey = Registry.LocalMachine.CreateSubKey(ReporterKey)
         Dim old As Object = machine.GetValue("RegisterPage")
         machine.SetValue("RegisterPage", " " & page & " ")
@@ -119,16 +145,10 @@ Public Class FormatsLinksJobsTests
                 Sub(addIn, excel)
                     ' The Help menu's Register item (Excel before 12; the ribbon has none) runs this handler.
                     GetType(IAReportLib.Report).GetMethod("mnuIAHelpRegister_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(addIn, New Object() {Nothing, False})
-                    For i As Integer = 1 To 50
-                        If IO.File.Exists(opened) Then Exit For
-                        Threading.Thread.Sleep(100)
-                    Next
-                    Assert.True(IO.File.Exists(opened))
+                    Assert.True(Opened(page))
                 End Sub)
         Finally
             If old Is Nothing Then machine.DeleteValue("RegisterPage", False) Else machine.SetValue("RegisterPage", old)
-            IO.File.Delete(page)
-            IO.File.Delete(opened)
         End Try
     End Sub
 
