@@ -14,7 +14,7 @@ Public Class ReportJobsTests
     Private Shared ReadOnly ReporterKey As String = ValmeVex.Client.Environment.Registry.ReporterTopRegKey
     Private Shared ReadOnly CubeFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Shop.cube.xml")
 
-    Friend Class Control
+    Public Class Control
         Implements IRibbonControl
         Private ReadOnly fId As String
         Public Sub New(ByVal id As String)
@@ -49,7 +49,7 @@ Public Class ReportJobsTests
     ''' Starts the add-in behind the check with a library folder holding one saved connection to the
     ''' stand-in cube, and makes a new report at A1 through the ribbon, picking that connection.
     ''' </summary>
-    Friend Shared Sub WithNewReport(ByVal action As Action(Of IAReportLib.Report, Excel.Application))
+    Public Shared Sub WithNewReport(ByVal action As Action(Of IAReportLib.Report, Excel.Application))
         ReportStartupTests.WithCleanSettings(
             Sub()
                 Dim excel As Excel.Application = Nothing

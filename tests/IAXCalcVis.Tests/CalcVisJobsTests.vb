@@ -8,6 +8,7 @@ Imports IAEngine.IAUserSession
 Imports IAReportClasses
 Imports Xunit
 Imports Excel = Microsoft.Office.Interop.Excel
+Imports Control = IAReportLib.Tests.ReportJobsTests.Control
 
 ''' <summary>
 ''' The Calculation Viewer's jobs as Excel drives them: the reporting add-in is started behind its
@@ -17,38 +18,6 @@ Public Class CalcVisJobsTests
 
     Private Shared ReadOnly ReporterKey As String = ValmeVex.Client.Environment.Registry.ReporterTopRegKey
     Private Const ProviderKey As String = "CLSID\{0F3B8C1E-5A1D-4C1B-9E3A-5E1A0C0B0D15}"
-    Private Shared ReadOnly CubeFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Shop.cube.xml")
-
-    Private Class Control
-        Implements IRibbonControl
-        Private ReadOnly fId As String
-        Public Sub New(ByVal id As String)
-            fId = id
-        End Sub
-        Public ReadOnly Property Id As String Implements IRibbonControl.Id
-            Get
-                Return fId
-            End Get
-        End Property
-        Public ReadOnly Property Tag As String Implements IRibbonControl.Tag
-            Get
-                Return ""
-            End Get
-        End Property
-        Public ReadOnly Property Context As Object Implements IRibbonControl.Context
-            Get
-                Return Nothing
-            End Get
-        End Property
-    End Class
-
-    Private Class Ribbon
-        Implements IRibbonUI
-        Public Sub Invalidate() Implements IRibbonUI.Invalidate
-        End Sub
-        Public Sub InvalidateControl(ByVal ControlID As String) Implements IRibbonUI.InvalidateControl
-        End Sub
-    End Class
 
     ''' <summary>Every value and subkey under a key (one entry a key, then one a value), to put back later.</summary>
     Private Shared Sub Snapshot(ByVal root As RegistryKey, ByVal path As String, ByVal saved As List(Of Object()))
@@ -98,9 +67,8 @@ Public Class CalcVisJobsTests
     End Sub
 
     ''' <summary>
-    ''' Starts 022 behind its check on an Excel 2007 stand-in (OnConnection's steps after the check),
-    ''' draws a new report at A1 from a saved connection to the stand-in cube (rows Bikes, Parts; columns
-    ''' Amount, Units), and connects the viewer with the Menus setting on. A message box shown on the way is
+    ''' Starts 022 behind its check and draws a new report at A1 from the stand-in cube as 022's tests do
+    ''' (rows Bikes, Parts; columns Amount, Units), and connects the viewer with the Menus setting on. A message box shown on the way is
     ''' closed, so that no step waits for an answer.
     ''' </summary>
     Private Shared Sub WithReportAndViewer(ByVal action As Action(Of IAXCalcVis.IACalcVis, Excel.Application, IAReportLib.Report))
@@ -115,32 +83,14 @@ Public Class CalcVisJobsTests
                                            End Sub
                     boxes.Start()
                     Try
-                        Dim excel As New Excel.Application("12.0")
-                        excel.Workbooks.Add()
-                        Dim report As New IAReportLib.Report
-                        GetType(IAReportLib.Report).GetField("iareporter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(report, New IAReporterClass)
-                        IAEngine.IAEngine.Startup()
-                        IAReporterClass.OldCulture = Threading.Thread.CurrentThread.CurrentCulture
-                        IAReporterClass.TheApplication = excel
-                        GetType(IAReportLib.Report).GetMethod("checkRegKeys", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(report, Nothing)
-                        IAReporterClass.TheIAForms = New IAForms.IAForms()
-                        IAReporterClass.ShowMenus = True
-                        report.createPopupMenu()
-                        GetType(IAReportLib.Report).GetMethod("Auto_Open", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(report, Nothing)
-                        report.ribbonLoaded(New Ribbon)
-                        Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("FileRoot", library)
-                        Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("Menus", True)
-                        IO.Directory.CreateDirectory(IO.Path.Combine(library, "connections"))
-                        IO.File.WriteAllLines(IO.Path.Combine(library, "connections", "Shop.conn"), New String() {"Provider=MSOLAP.2;Data Source=" & CubeFile & ";Initial Catalog=Shop", "Sales"})
-                        Answer(Sub() report.NewReport(New Control("mnuNewRep")), Sub(d) If d.AcceptButton IsNot Nothing Then d.AcceptButton.PerformClick())
-
-                        Dim viewer As New IAXCalcVis.IACalcVis
-                        viewer.OnConnection(excel, ext_ConnectMode.ext_cm_AfterStartup, viewer, New Object() {})
-                        action(viewer, excel, report)
+                        IAReportLib.Tests.ReportJobsTests.WithNewReport(
+                            Sub(report, excel)
+                                Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("Menus", True)
+                                Dim viewer As New IAXCalcVis.IACalcVis
+                                viewer.OnConnection(excel, ext_ConnectMode.ext_cm_AfterStartup, viewer, New Object() {})
+                                action(viewer, excel, report)
+                            End Sub)
                     Finally
-                        If IAReporterClass.TheAdHocForm IsNot Nothing Then IAReporterClass.TheAdHocForm.Close()
-                        IAReporterClass.TheAdHocForm = Nothing
-                        IAReporterClass.MainReport = Nothing
                         If IO.Directory.Exists(library) Then IO.Directory.Delete(library, True)
                     End Try
                 End Using
