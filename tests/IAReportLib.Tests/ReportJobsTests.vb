@@ -57,6 +57,10 @@ Public Class ReportJobsTests
                 addIn.ribbonLoaded(New Ribbon)
                 Dim library As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests")
                 Registry.CurrentUser.CreateSubKey(ReporterKey).SetValue("FileRoot", library)
+                ' In Excel the engine reads the same user key; a test process reads the service key, given the same library.
+                Dim engine As RegistryKey = IAServiceCore.IAService.OurRootKey.CreateSubKey(IAServiceCore.IAService.OurKey)
+                Dim engineRoot As Object = engine.GetValue("FileRoot")
+                engine.SetValue("FileRoot", library)
                 IO.Directory.CreateDirectory(IO.Path.Combine(library, "connections"))
                 IO.File.WriteAllLines(IO.Path.Combine(library, "connections", "Shop.conn"), New String() {"Provider=MSOLAP.2;Data Source=" & CubeFile & ";Initial Catalog=Shop", "Sales"})
                 Try
@@ -66,6 +70,7 @@ Public Class ReportJobsTests
                     If IAReporterClass.TheAdHocForm IsNot Nothing Then IAReporterClass.TheAdHocForm.Close()
                     IAReporterClass.TheAdHocForm = Nothing
                     IAReporterClass.MainReport = Nothing
+                    If engineRoot Is Nothing Then engine.DeleteValue("FileRoot", False) Else engine.SetValue("FileRoot", engineRoot)
                     IO.Directory.Delete(library, True)
                 End Try
             End Sub)
