@@ -25,9 +25,7 @@ Partial Public Class IAReporterClass
             Case Else : form = New frmRunAction With {.theReport = r}
         End Select
         If form.ShowDialog() <> DialogResult.OK OrElse TypeOf form Is frmRunAction Then Return
-        r.Command_Renamed.SelectionOutOfSync = True
-        r.clearRange(False)
-        r.drawReport(False)
+        r.calculateReport()
     End Sub
 
     ''' <summary>
@@ -61,10 +59,8 @@ Partial Public Class IAReporterClass
         If Not r.Command_Renamed.Result.ResultGrid.SetValue(row, column, CDbl(target.Value), IAAllocationConstants.EQUAL_ALLOCATION, Nothing, Nothing) Then
             MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "The value could not be written back to the cube"), r.title)
         End If
-        ' The report's query runs again as it stands, so that the values written show.
-        r.clearRange(False)
-        r.Command_Renamed.ExecuteMDXString(r.Command_Renamed.MDXString)
-        r.drawReport(False)
+        ' The report is recalculated, so that the values written show.
+        r.calculateReport()
     End Sub
 
 End Class

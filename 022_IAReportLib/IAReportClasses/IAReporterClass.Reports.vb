@@ -200,9 +200,7 @@ Partial Public Class IAReporterClass
 
     ''' <summary>The slice (a page or filter member) changed: the report is run and drawn again, and the WRS reports linked to it rendered.</summary>
     Public Sub DoChangeSlice(ByVal r As clsSubReport)
-        r.Command_Renamed.SelectionOutOfSync = True
-        r.clearRange(False)
-        r.drawReport(False)
+        r.calculateReport()
         RenderLinkedReports(r)
         RaiseIAEvent("onAfterSliceChange", New ArrayList From {r.name})
     End Sub
@@ -388,9 +386,7 @@ Partial Public Class IAReporterClass
                     found = True
                 Next
                 If Not found Then Continue For
-                r.Command_Renamed.SelectionOutOfSync = True
-                r.clearRange(False)
-                r.drawReport(False)
+                r.calculateReport()
             Next
             book.SaveCopyAs(IO.Path.Combine(CStr(outputDir), IO.Path.GetFileNameWithoutExtension(book.Name) & "_" & member.Caption & ".xls"))
         Next
