@@ -307,12 +307,12 @@ namespace Microsoft.Office.Interop.Outlook
         public DateTime EndTime { get { return fMaster.End; } set { fMaster.End = fMaster.Start.Date + value.TimeOfDay; } }
         public Exceptions Exceptions { get; } = new Exceptions();
 
-        /// <summary>The occurrence that starts at aStart: an exception item, created on first access.</summary>
+        /// <summary>The occurrence that starts at aStart: an exception item, created on first access; a deleted occurrence is gone.</summary>
         public AppointmentItem GetOccurrence(DateTime StartDate)
         {
-            foreach (Exception lException in Exceptions)
-                if (lException.OriginalDate == StartDate && !lException.Deleted) return lException.AppointmentItem;
-            if (StartDate.TimeOfDay != fMaster.Start.TimeOfDay || StartDate.Date < PatternStartDate.Date)
+            Exception lKnown = Exceptions.fList.Find(e => e.OriginalDate == StartDate);
+            if (lKnown != null && !lKnown.Deleted) return lKnown.AppointmentItem;
+            if (lKnown != null || StartDate.TimeOfDay != fMaster.Start.TimeOfDay || StartDate.Date < PatternStartDate.Date)
                 throw new COMException("You changed one of the recurrences of this item, and this instance no longer exists.", unchecked((int)0x8004010F));
             AppointmentItem lOccurrence = new AppointmentItem
             {

@@ -157,6 +157,35 @@ namespace Sage.CrmOtlPlugin.Tests
             Assert.Contains("Incorrect recurring appointment pattern type", File.ReadAllText(Path.Combine(f.PluginDir, "skippeditems.log")));
         }
 
+        [Fact]
+        public void SeriesRenamedInCrmKeepsItsMovedAndDeletedOccurrences()
+        {
+            AppointmentItem lSeries = Outlook.Add<AppointmentItem>(OlDefaultFolders.olFolderCalendar, a =>
+            {
+                a.Subject = "Weekly standup"; a.Start = DateTime.Today.AddDays(1).AddHours(8); a.End = a.Start.AddMinutes(30);
+                RecurrencePattern lPattern = a.GetRecurrencePattern();
+                lPattern.RecurrenceType = OlRecurrenceType.olRecursWeekly;
+                lPattern.DayOfWeekMask = (OlDaysOfWeek)(1 << (int)a.Start.DayOfWeek);
+                lPattern.PatternEndDate = a.Start.Date.AddDays(28);
+                lPattern.NoEndDate = false;
+            });
+            AppointmentItem lMoved = lSeries.GetRecurrencePattern().GetOccurrence(lSeries.Start.AddDays(7));
+            lMoved.Start = lMoved.Start.AddHours(2); lMoved.End = lMoved.End.AddHours(2);
+            lMoved.Save();
+            lSeries.GetRecurrencePattern().GetOccurrence(lSeries.Start.AddDays(14)).Delete();
+            Assert.True(Sync());
+
+            CrmRecord lRecord = CrmRecordFor("Weekly standup");
+            lRecord["sageSubject"] = "Weekly standup, renamed";
+            Crm.Touch(lRecord, "admin");
+            Assert.True(Sync());
+
+            Exceptions lExceptions = Find<AppointmentItem>(OlDefaultFolders.olFolderCalendar, "Weekly standup, renamed").GetRecurrencePattern().Exceptions;
+            Assert.Equal(2, lExceptions.Count);
+            Microsoft.Office.Interop.Outlook.Exception lKept = lExceptions.Cast<Microsoft.Office.Interop.Outlook.Exception>().Single(e => !e.Deleted);
+            Assert.Equal(DateTime.Today.AddDays(8).AddHours(10), lKept.AppointmentItem.Start);
+        }
+
         /// <summary>An appointment changed on both sides since the last sync: the CRM wins and the conflict is logged.</summary>
         private void MakeConflict(string aSubject)
         {

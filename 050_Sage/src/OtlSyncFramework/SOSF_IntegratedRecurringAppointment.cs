@@ -103,8 +103,8 @@ namespace Sage.OtlSyncFramework
         protected void SaveExceptionsInOutlook(AppointmentItem aAppointmentItem)
         {
             SOSF_OutlookIntegrator.Logger.Log("MML74", "SaveExceptionsInOutlook - Begin");
-            // Exceptions are matched by original date within a one-minute window; the difference
-            // must be strictly positive, so an exact match of zero does not count.
+            // Exceptions are matched by original date within a one-minute window: the Outlook date
+            // may be up to a minute later than the CRM's, an exact match included.
             TimeSpan lDateTimeMargin = new TimeSpan(0, 1, 0);
             TimeSpan lTimeZeroSpan = new TimeSpan(0, 0, 0);
 
@@ -118,7 +118,7 @@ namespace Sage.OtlSyncFramework
                 {
                     SOSF_IntegratedRecurringAppointmentException lAppointmentException = lException;
                     if (lOutlookException.OriginalDate.Subtract(lAppointmentException.OriginalDateTime) < lDateTimeMargin &&
-                            lOutlookException.OriginalDate.Subtract(lAppointmentException.OriginalDateTime) > lTimeZeroSpan)
+                            lOutlookException.OriginalDate.Subtract(lAppointmentException.OriginalDateTime) >= lTimeZeroSpan)
                     {
                         lIsFoundAmongExceptions = true;
                         lAppointmentException.SaveInOutlook(lOutlookException.AppointmentItem);
@@ -140,7 +140,7 @@ namespace Sage.OtlSyncFramework
                 foreach (Microsoft.Office.Interop.Outlook.Exception lOutlookException in aAppointmentItem.GetRecurrencePattern().Exceptions)
                 {
                     if (lOutlookException.OriginalDate.Subtract(lAppointmentException.OriginalDateTime) < lDateTimeMargin &&
-                        lOutlookException.OriginalDate.Subtract(lAppointmentException.OriginalDateTime) > lTimeZeroSpan)
+                        lOutlookException.OriginalDate.Subtract(lAppointmentException.OriginalDateTime) >= lTimeZeroSpan)
                     {
                         lIsFoundAmongExceptions = true;
                         break;
