@@ -37,6 +37,8 @@ namespace CrmEndpoint
     public class FiledEmail
     {
         public Dictionary<string, string> Fields = new Dictionary<string, string>();
+        /// <summary>The original name of each attached file (the repeated attachment elements, "random=original").</summary>
+        public readonly List<string> Attachments = new List<string>();
         public string this[string aName] { get { string lValue; return Fields.TryGetValue(aName, out lValue) ? lValue : ""; } }
     }
 
@@ -189,7 +191,9 @@ namespace CrmEndpoint
                         foreach (XElement lEmail in XDocument.Parse(aText).Root.Elements("email"))
                         {
                             FiledEmail lFiled = new FiledEmail();
-                            foreach (XElement lField in lEmail.Elements()) lFiled.Fields[lField.Name.LocalName] = lField.Value;
+                            foreach (XElement lField in lEmail.Elements())
+                                if (lField.Name.LocalName == "attachment") lFiled.Attachments.Add(lField.Value.Substring(lField.Value.IndexOf('=') + 1));
+                                else lFiled.Fields[lField.Name.LocalName] = lField.Value;
                             Emails.Add(lFiled);
                         }
                         return Encoding.UTF8.GetByteCount(aText).ToString();
