@@ -122,6 +122,9 @@ namespace OutlookHost
                     : lItem is _AppointmentItem ? lItem.Subject + " " + ((_AppointmentItem)lItem).Start.ToString("g") + (((_AppointmentItem)lItem).IsRecurring ? " (recurring)" : "")
                     : lItem is TaskItem ? lItem.Subject + " due " + ((TaskItem)lItem).DueDate.ToString("d") : lItem.Subject;
                 Console.WriteLine("  " + i++ + ". " + lName + (lID == null ? "" : "  [SOSFITEMID " + lID.Value + "]"));
+                if (lItem is _AppointmentItem && ((_AppointmentItem)lItem).IsRecurring)
+                    foreach (Microsoft.Office.Interop.Outlook.Exception e in ((_AppointmentItem)lItem).GetRecurrencePattern().Exceptions)
+                        Console.WriteLine("     exception " + e.OriginalDate.ToString("g") + (e.Deleted ? " deleted" : " moved to " + e.AppointmentItem.Start.ToString("g")));
             }
         }
 
@@ -143,7 +146,7 @@ namespace OutlookHost
         ///   | task SUBJECT | contact FIRST LAST EMAIL | edit FOLDER N SUBJECT | delete FOLDER N
         ///   | crm | crmtask SUBJECT | crmappointment SUBJECT | crmcontact FIRST LAST EMAIL | crmedit ID TEXT
         ///   | crmdelete ID | set CRM-PLUGIN-PROPERTY VALUE | wait SECONDS | answer yes|no | messages | pages | quit
-        ///   | weekly SUBJECT
+        ///   | weekly SUBJECT | occurrence N DAYS delete|move HOURS | attach N FILENAME
         /// </summary>
         public static void Main(string[] aArgs)
         {
@@ -200,6 +203,15 @@ namespace OutlookHost
                             case "contact":
                                 lHost.Add<ContactItem>(OlDefaultFolders.olFolderContacts, c => { c.FirstName = lArgs[1]; c.LastName = lArgs[2]; c.Email1Address = lArgs.Length > 3 ? lArgs[3] : ""; });
                                 break;
+                            case "occurrence": // occurrence N DAYS delete|move HOURS: the occurrence DAYS after the start of calendar item N
+                                AppointmentItem lSeries = (AppointmentItem)lHost.Folder(OlDefaultFolders.olFolderCalendar).Items[int.Parse(lArgs[1])];
+                                AppointmentItem lOccurrence = lSeries.GetRecurrencePattern().GetOccurrence(lSeries.Start.AddDays(int.Parse(lArgs[2])));
+                                if (lArgs[3] == "delete") lOccurrence.Delete();
+                                else { lOccurrence.Start = lOccurrence.Start.AddHours(int.Parse(lArgs[4])); lOccurrence.End = lOccurrence.End.AddHours(int.Parse(lArgs[4])); lOccurrence.Save(); }
+                                break;
+                            case "attach": // attach N FILENAME: a file attached to inbox item N
+                                ((MailItem)lHost.Folder(OlDefaultFolders.olFolderInbox).Items[int.Parse(lArgs[1])]).Attachments.Add(lArgs[2], System.Text.Encoding.UTF8.GetBytes("content of " + lArgs[2]));
+                                break;
                             case "edit":
                                 OutlookItem lEdited = (OutlookItem)lHost.Folder(ParseFolder(lArgs[1])).Items[int.Parse(lArgs[2])];
                                 lEdited.Subject = string.Join(" ", lArgs.Skip(3));
@@ -211,7 +223,7 @@ namespace OutlookHost
                             case "crm":
                                 foreach (CrmEndpoint.CrmRecord r in lCrm.Records)
                                     Console.WriteLine("  " + r.Kind + " " + r.ID + (r.Deleted ? " (deleted)" : "") + ": " + r["sageSubject"] + r["sagePersonFirstName"] + " " + r["sagePersonLastName"] + " otl id " + r["sageOtlUniqueID"]);
-                                foreach (CrmEndpoint.FiledEmail e in lCrm.Emails) Console.WriteLine("  E-mail: " + e["comm_note"] + " from " + e["comm_from"]);
+                                foreach (CrmEndpoint.FiledEmail e in lCrm.Emails) Console.WriteLine("  E-mail: " + e["comm_note"] + " from " + e["comm_from"] + (e.Attachments.Count == 0 ? "" : ", attachments " + string.Join(", ", e.Attachments)));
                                 break;
                             case "crmtask": lCrm.AddTask(lRest, DateTime.Today.AddDays(2), "admin"); break;
                             case "crmappointment": lCrm.AddAppointment(lRest, DateTime.Today.AddDays(2).AddHours(9), DateTime.Today.AddDays(2).AddHours(10), "user@example.com", "admin"); break;
