@@ -219,6 +219,7 @@ namespace IAEngine.Tests
         {
             IASession s = Session();
             IACommand c = BikesByAmount(s);
+            c.RowPageSize = 7;
             Assert.True(c.Execute());
             string file = Path.Combine(Root, "query.xml");
             c.SaveXML(file);
@@ -228,6 +229,7 @@ namespace IAEngine.Tests
             Assert.Null(loaded.LoadXML(file, true));
             Assert.True(loaded.Execute());
             Assert.Equal(c.MDXString, loaded.MDXString);
+            Assert.Equal(7, loaded.RowPageSize);
         }
 
         [Fact]

@@ -30,22 +30,29 @@ namespace IAEngine.Tests
             IAMemberSet byAmount = s.CreateMemberSet();
             byAmount.Add(s.LookupMember("[Measures].[Amount]"));
             c.Axes[IAAxisConstants.AXIS_ROWS].SetSortInfo(IASortTypeConstants.SORTTYPE_BASC, byAmount, null);
-            c.RowPageSize = 1;
-            Assert.True(c.Execute());
-            Assert.Contains("SUBSET", c.MDXString);
-            Assert.DoesNotContain("SUBSET", c.PreSubsetMDXString);
             IADataStatusConstants st;
-            Assert.Equal(150, c.Result.ResultGrid.GetValue(0, 0, out st));
-            Assert.False(c.PreviousRows());
+            c.RowPageSize = 1;
+            // The registry's Paging option, read once at start.
+            bool paging = IACommand.IsPaging;
+            IACommand.IsPaging = true;
+            try
+            {
+                Assert.True(c.Execute());
+                Assert.Contains("SUBSET", c.MDXString);
+                Assert.DoesNotContain("SUBSET", c.PreSubsetMDXString);
+                Assert.Equal(150, c.Result.ResultGrid.GetValue(0, 0, out st));
+                Assert.False(c.PreviousRows());
 
-            c.AdvanceRows();
-            Assert.True(c.Execute());
-            Assert.Equal("200.50", c.Result.ResultGrid.GetFormattedValue(0, 0, out st));
-            Assert.True(c.PreviousRows());
+                c.AdvanceRows();
+                Assert.True(c.Execute());
+                Assert.Equal("200.50", c.Result.ResultGrid.GetFormattedValue(0, 0, out st));
+                Assert.True(c.PreviousRows());
 
-            IARecordSet rows = c.Result.ResultGrid.GetDrillThrough(0, 0, 10);
-            Assert.Equal(1, rows.RecordCount);
-            Assert.Equal("Mountain", rows.Fields["[Product].[Item]"].Value);
+                IARecordSet rows = c.Result.ResultGrid.GetDrillThrough(0, 0, 10);
+                Assert.Equal(1, rows.RecordCount);
+                Assert.Equal("Mountain", rows.Fields["[Product].[Item]"].Value);
+            }
+            finally { IACommand.IsPaging = paging; }
         }
 
         [Fact]

@@ -33,6 +33,11 @@ namespace IAEngine.IAUserCommand
 		/// </summary>
 		public static bool IsPaging = IAServiceCore.IAService.IsPaging();
 
+		/// <summary>
+		/// Rows and columns a page of a new command holds while paging is on.
+		/// </summary>
+		public const int DefaultPageSize = 50;
+
 		private IASession _theSession;
 		private IAAxes _theAxes;
 		private IAResult _theResult;
@@ -43,7 +48,7 @@ namespace IAEngine.IAUserCommand
 		private bool _noSubset;
 		private string _queryName = "";
 		private string _queryTitle = "";
-		private int _rowPageSize, _columnPageSize;
+		private int _rowPageSize = DefaultPageSize, _columnPageSize = DefaultPageSize;
 		private int _onRowPage = 1, _onColumnPage = 1;
 		private DimensionMovedAxis _onMoved;
 
@@ -158,7 +163,7 @@ namespace IAEngine.IAUserCommand
 			{
 				_theAxes._prepareForExecute();
 				_thePreSubsetMDXString = _select(true);
-				bool paged = _rowPageSize > 0 || _columnPageSize > 0;
+				bool paged = IsPaging && (_rowPageSize > 0 || _columnPageSize > 0);
 				return _execute(paged ? _select(false) : _thePreSubsetMDXString, false);
 			}
 			catch (Exception e)
@@ -333,9 +338,8 @@ namespace IAEngine.IAUserCommand
 		#region paging
 
 		/// <summary>
-		/// Rows (or columns) per page; 0 leaves that axis whole. No file of the suite sets a size:
-		/// the host that shows the pages sets it, and the registry's Paging option only says whether
-		/// the page count is shown.
+		/// Rows (or columns) per page while IsPaging is on; 0 leaves that axis whole. The sizes are
+		/// kept with the saved command.
 		/// </summary>
 		public int RowPageSize { get { return _rowPageSize; } set { _rowPageSize = value; _onRowPage = 1; } }
 		public int ColumnPageSize { get { return _columnPageSize; } set { _columnPageSize = value; _onColumnPage = 1; } }
@@ -368,7 +372,7 @@ namespace IAEngine.IAUserCommand
 
 		internal void Subset(IAAxisConstants anAxis, out int at, out int len)
 		{
-			len = _noSubset ? 0 : anAxis == IAAxisConstants.AXIS_ROWS ? _rowPageSize : anAxis == IAAxisConstants.AXIS_COLUMNS ? _columnPageSize : 0;
+			len = _noSubset || !IsPaging ? 0 : anAxis == IAAxisConstants.AXIS_ROWS ? _rowPageSize : anAxis == IAAxisConstants.AXIS_COLUMNS ? _columnPageSize : 0;
 			at = len * ((anAxis == IAAxisConstants.AXIS_ROWS ? _onRowPage : _onColumnPage) - 1);
 		}
 
@@ -416,6 +420,7 @@ namespace IAEngine.IAUserCommand
 			_xmlw._node("Command", "version", XMLVersion.ToString());
 			_xmlw._attr("Query", "name", _queryName);
 			_xmlw._attr("Title", "text", _queryTitle);
+			_xmlw._attr("Paging", "rows", _rowPageSize.ToString(), "columns", _columnPageSize.ToString());
 			_theAxes._xmlsave(_xmlw);
 			_xmlw._end();
 		}
@@ -431,6 +436,12 @@ namespace IAEngine.IAUserCommand
 			{
 				if (_xmlr._match("Query", "name", out s)) _queryName = s;
 				if (_xmlr._match("Title", "text", out s)) _queryTitle = s;
+				string rows, columns;
+				if (_xmlr._match_multi("Paging", "rows", out rows, "columns", out columns))
+				{
+					_rowPageSize = Convert.ToInt32(rows);
+					_columnPageSize = Convert.ToInt32(columns);
+				}
 				_theAxes = new IAAxes(this);
 				_theAxes._xmlload(_xmlr, _errors);
 				_selectionOutOfSync = true;
