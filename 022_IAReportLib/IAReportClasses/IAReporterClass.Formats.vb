@@ -37,12 +37,12 @@ Partial Public Class IAReporterClass
         form.ShowDialog()
     End Sub
 
-    ''' <summary>A chart of the report on a new chart sheet named after the report, from the report's drawn cells.</summary>
+    ''' <summary>A chart of the report on a new chart sheet named after the report, from the report's drawn grid.</summary>
     Public Sub AddChart(ByVal r As clsSubReport)
         If r.drawnRows = 0 Then Return
         Dim source As Worksheet = r.Worksheet
         Dim chart As Chart = TheApplication.ActiveWorkbook.Charts.Add()
-        chart.SetSourceData(source.Range(source.Cells(r.topRow, r.leftColumn), source.Cells(r.topRow + r.drawnRows - 1, r.leftColumn + r.drawnColumns - 1)))
+        chart.SetSourceData(source.Range(source.Cells(r.topRow + r.pageRows, r.leftColumn), source.Cells(r.topRow + r.drawnRows - 1, r.leftColumn + r.drawnColumns - 1)))
         chart.Name = r.title
     End Sub
 

@@ -220,6 +220,12 @@ Partial Public Class IAReporterClass
         If args.Count > 0 Then first = args(0)
         If args.Count > 1 Then second = args(1)
         If args.Count > 2 Then third = args(2)
+        ' A member cell as the report draws it, =ROWMEMBERNAME("report",dimension,row), gives the unique name of that member.
+        Dim position As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(formula, "^=(ROW|COL)MEMBER(?:NAME|CODE)\(""(?:[^""]|"""")*"",\s*(\d+),\s*(\d+)\)$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If Not position.Success Then Return
+        Dim functions As New IAReportFunctions
+        Dim dimension As Integer = CInt(position.Groups(2).Value), index As Integer = CInt(position.Groups(3).Value)
+        second = If(position.Groups(1).Value.ToUpperInvariant() = "ROW", functions.ROWMEMBERCODE(first, dimension, index), functions.COLMEMBERCODE(first, dimension, index))
     End Sub
 #End Region
 

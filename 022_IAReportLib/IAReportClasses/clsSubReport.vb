@@ -41,7 +41,8 @@ Public Class clsSubReport
     Public maxColPages As Integer = 1
     Public theReportType As eReportType = eReportType.reportStandard
 
-    ' The extent last drawn, for clearRange; and the member drawn in each header cell (row, column).
+    ' The extent last drawn, for clearRange (the rows of the filter dimensions' pages, then the grid); and the member drawn in each header cell (row, column).
+    Public pageRows As Integer
     Public drawnRows As Integer
     Public headerRows As Integer
     Public headerColumns As Integer
@@ -91,6 +92,8 @@ Public Class clsSubReport
         title = newTitle
         Command_Renamed.QueryName = newName
         Command_Renamed.QueryTitle = newTitle
+        ' The report's formulas name it: they are drawn again under the new name.
+        drawReport(False)
     End Sub
 
     ''' <summary>Runs the command on the server; the page counts follow from the result.</summary>
@@ -116,7 +119,12 @@ Public Class clsSubReport
         drawReport(False)
     End Sub
 
-    ''' <summary>Draws the report from the result grid into its sheet, running the command first if its selections changed.</summary>
+    ''' <summary>
+    ''' Draws the report into its sheet, running the command first if its selections changed: a row
+    ''' for each filter dimension (=DIMENSIONNAME and its =PAGEVALUE), the column headers
+    ''' (=COLMEMBERNAME), the row headers (=ROWMEMBERNAME) and the cells (=CELLVALUEXY), as the report
+    ''' functions that answer them. A static report (dataOnly) keeps only the values.
+    ''' </summary>
     Public Sub drawReport(Optional ByVal applyStyle As Boolean = False)
         If Command_Renamed Is Nothing Then Return
         If Command_Renamed.Result Is Nothing OrElse Command_Renamed.SelectionOutOfSync Then
@@ -133,37 +141,64 @@ Public Class clsSubReport
         Dim events As Boolean = sheet.Application.EnableEvents
         sheet.Application.EnableEvents = False
         levelLookups.Clear()
+        Dim functions As New IAReportFunctions
+        pageRows = 0
+        For Each selection As IADimSelection In Command_Renamed.Axes(AxisFilter).DimSelections
+            If Not selection.isInQuery Then Continue For
+            Dim dimName As String = selection.Dimension.UniqueName
+            DrawCell(sheet.Cells(topRow + pageRows, leftColumn), functions.DIMENSIONNAME(name, dimName), "DIMENSIONNAME", dimName)
+            DrawCell(sheet.Cells(topRow + pageRows, leftColumn + 1), functions.PAGEVALUE(name, dimName), "PAGEVALUE", dimName)
+            pageRows += 1
+        Next
         Dim rowCount As Integer = values.GetLength(0)
         Dim colCount As Integer = values.GetLength(1)
         Dim rowTuples As IAResultCoordinates = ResultAxisCoordinates(AxisRows)
         Dim colTuples As IAResultCoordinates = ResultAxisCoordinates(AxisColumns)
+        headerRows = pageRows + colLevels
+        headerColumns = rowLevels
         For c As Integer = 0 To colCount - 1
             For l As Integer = 0 To colLevels - 1
-                Dim cell As Range = sheet.Cells(topRow + l, leftColumn + rowLevels + c)
-                cell.Value = colHeaders(l, c)
+                Dim cell As Range = sheet.Cells(topRow + pageRows + l, leftColumn + rowLevels + c)
+                DrawCell(cell, colHeaders(l, c), "COLMEMBERNAME", l + 1, c + 1)
                 RememberMember(cell, colTuples, c, l)
             Next
         Next
         For r As Integer = 0 To rowCount - 1
             For l As Integer = 0 To rowLevels - 1
-                Dim cell As Range = sheet.Cells(topRow + colLevels + r, leftColumn + l)
-                cell.Value = rowHeaders(r, l)
+                Dim cell As Range = sheet.Cells(topRow + headerRows + r, leftColumn + l)
+                DrawCell(cell, rowHeaders(r, l), "ROWMEMBERNAME", l + 1, r + 1)
                 RememberMember(cell, rowTuples, r, l)
             Next
             For c As Integer = 0 To colCount - 1
-                sheet.Cells(topRow + colLevels + r, leftColumn + rowLevels + c).Value = values(r, c)
+                DrawCell(sheet.Cells(topRow + headerRows + r, leftColumn + rowLevels + c), values(r, c), "CELLVALUEXY", r + 1, c + 1)
             Next
         Next
-        headerRows = colLevels
-        headerColumns = rowLevels
-        drawnRows = colLevels + rowCount
-        drawnColumns = rowLevels + colCount
+        drawnRows = headerRows + rowCount
+        drawnColumns = Math.Max(rowLevels + colCount, If(pageRows > 0, 2, 0))
         firstDraw = False
         sheet.Application.EnableEvents = events
         applyFormats(applyStyle OrElse alwaysApplyStyle)
         If IAReporterClass.MainReport IsNot Nothing Then IAReporterClass.MainReport.saveInfo(New IAReporterClass().GetConnectionSheet(), False)
     End Sub
 
+    ''' <summary>A cell as the report function =FUNC("report",...) that answers it, or its value alone in a static report.</summary>
+    Private Sub DrawCell(ByVal cell As Range, ByVal value As Object, ByVal func As String, ByVal ParamArray args() As Object)
+        If dataOnly Then
+            cell.Value = value
+            Return
+        End If
+        Dim text As New List(Of String) From {Quoted(name)}
+        For Each arg As Object In args
+            text.Add(If(TypeOf arg Is String, Quoted(CStr(arg)), CStr(arg)))
+        Next
+        cell.Formula = "=" & func & "(" & String.Join(",", text) & ")"
+    End Sub
+
+    Private Shared Function Quoted(ByVal text As String) As String
+        Return """" & text.Replace("""", """""") & """"
+    End Function
+
+    Private Const AxisFilter As IAAxisConstants = IAAxisConstants.AXIS_FILTER
     Private Const AxisColumns As IAAxisConstants = IAAxisConstants.AXIS_COLUMNS
     Private Const AxisRows As IAAxisConstants = IAAxisConstants.AXIS_ROWS
 

@@ -136,7 +136,8 @@ namespace Microsoft.Office.Interop.Excel
             catch (TargetInvocationException) { throw new FormulaError("#VALUE!"); }
             catch (FormatException) { throw new FormulaError("#VALUE!"); }
             catch (InvalidCastException) { throw new FormulaError("#VALUE!"); }
-            return lResult;
+            // Excel keeps every number a function gives back as a double.
+            return lResult is decimal || lResult is int || lResult is float ? Convert.ToDouble(lResult) : lResult;
         }
 
         private static double Number(object aValue)

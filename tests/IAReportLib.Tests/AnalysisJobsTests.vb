@@ -38,10 +38,8 @@ Public Class AnalysisJobsTests
     Public Sub DrillThroughListsTheCubeRowsBehindTheDataCell()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                ' A data cell of a dynamic report holds its value formula.
-                CType(excel.ActiveSheet, Excel.Worksheet).Range("B2").Formula = "=CELLVALUEXY(""Query1"",""I1"",""I1"")"
                 Dim rows As New List(Of String)
-                Click(excel, addIn.pumDrillToDetail, "B2",
+                Click(excel, addIn.pumDrillToDetail, "B3",
                     Sub(d)
                         For Each row As DataGridViewRow In d.Controls.OfType(Of DataGridView)().Single().Rows
                             If Not row.IsNewRow Then rows.Add(String.Join(" ", row.Cells.Cast(Of DataGridViewCell)().Select(Function(c) Convert.ToString(c.Value))))
@@ -55,8 +53,8 @@ Public Class AnalysisJobsTests
     Public Sub DrillAcrossShowsTheMemberWithItsChildren()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                Click(excel, addIn.pumDrillAcross, "A2")
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B5"))
+                Click(excel, addIn.pumDrillAcross, "A3")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A3:B6"))
             End Sub)
     End Sub
 
@@ -66,8 +64,8 @@ Public Class AnalysisJobsTests
             Sub(addIn, excel)
                 Click(excel, addIn.pumDrillModeParent, "A2")
                 Assert.Equal(clsSubReport.eDrillModes.eParentOnly, IAReporterClass.MainReport.itemByName("Query1").drillMode)
-                Click(excel, addIn.pumDrillInto, "A2")
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B5"))
+                Click(excel, addIn.pumDrillInto, "A3")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A3:B6"))
             End Sub)
     End Sub
 
@@ -75,11 +73,9 @@ Public Class AnalysisJobsTests
     Public Sub CollapseParentTakesTheChildrenAwayAgain()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                Click(excel, addIn.pumDrillInto, "A2")
-                ' A row header of a dynamic report holds its member formula.
-                CType(excel.ActiveSheet, Excel.Worksheet).Range("A3").Formula = "=ROWMEMBERNAME(""Query1"",""[Product].[Bikes].[Road]"")"
-                Click(excel, addIn.pumDrillCollapseParent, "A3")
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B4"))
+                Click(excel, addIn.pumDrillInto, "A3")
+                Click(excel, addIn.pumDrillCollapseParent, "A4")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A3:B5"))
             End Sub)
     End Sub
 
@@ -89,12 +85,12 @@ Public Class AnalysisJobsTests
             Sub(addIn, excel)
                 Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
                 Click(excel, addIn.pumReportTypeSatic, "A2")
-                sheet.Range("B2").Value = 0
+                sheet.Range("B3").Value = 0
                 addIn.EditReport(New Control("mnuRecalculateRep"))
-                Assert.Equal(0.0, sheet.Range("B2").Value)
+                Assert.Equal(0.0, sheet.Range("B3").Value)
                 Click(excel, addIn.pumReportTypeDynamic, "A2")
                 addIn.EditReport(New Control("mnuRecalculateRep"))
-                Assert.Equal(450.5, sheet.Range("B2").Value)
+                Assert.Equal(450.5, sheet.Range("B3").Value)
             End Sub)
     End Sub
 
@@ -102,8 +98,8 @@ Public Class AnalysisJobsTests
     Public Sub InsertedColumnTupleIsDrawnBesideTheReport()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                Click(excel, addIn.pumInsertColumn, "B1", Sub(d) CType(d, frmInsertTuple).edtMember.Text = "[Measures].[Amount]")
-                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units", "Amount"}, {"Bikes", 450.5, 4.0, 450.5}}, ReportJobsTests.Cells(excel, "A1:D2"))
+                Click(excel, addIn.pumInsertColumn, "B2", Sub(d) CType(d, frmInsertTuple).edtMember.Text = "[Measures].[Amount]")
+                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units", "Amount"}, {"Bikes", 450.5, 4.0, 450.5}}, ReportJobsTests.Cells(excel, "A2:D3"))
             End Sub)
     End Sub
 
@@ -113,17 +109,17 @@ Public Class AnalysisJobsTests
             Sub(addIn, excel)
                 CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
                 ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuSort")), Sub(d) CType(d, frmSortFilter).cboType.SelectedItem = IAEngine.IAEngineEnum.IASortTypeConstants.SORTTYPE_BASC)
-                Assert.Equal(New Object(,) {{"Parts", 12.0}, {"Bikes", 450.5}}, ReportJobsTests.Cells(excel, "A2:B3"))
+                Assert.Equal(New Object(,) {{"Parts", 12.0}, {"Bikes", 450.5}}, ReportJobsTests.Cells(excel, "A3:B4"))
 
                 ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuFilter")),
                     Sub(d)
                         CType(d, frmSortFilter).cboType.SelectedItem = IAEngine.IAEngineEnum.IAFilterTypeConstants.FILTERTYPE_TOPCOUNT
                         CType(d, frmSortFilter).edtValue.Text = "1"
                     End Sub)
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:B3"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A3:B4"))
 
                 ReportJobsTests.AnswerDialogs(Sub() addIn.SortFilterTotals(New Control("mnuSubTotal")), Sub(d) CType(d, frmSubTotals).lstTotals.SetItemChecked(0, True))
-                Assert.Equal(462.5, ReportJobsTests.Cells(excel, "A2:B4").Cast(Of Object)().OfType(Of Double)().Max())
+                Assert.Equal(462.5, ReportJobsTests.Cells(excel, "A3:B5").Cast(Of Object)().OfType(Of Double)().Max())
             End Sub)
     End Sub
 
@@ -137,7 +133,7 @@ Public Class AnalysisJobsTests
                         CType(d, frmSetsAndCalcs).edtName.Text = "Twice"
                         CType(d, frmSetsAndCalcs).edtExpression.Text = "[Measures].[Amount] * 2"
                     End Sub)
-                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units", "Twice"}, {"Bikes", 450.5, 4.0, 901.0}}, ReportJobsTests.Cells(excel, "A1:D2"))
+                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units", "Twice"}, {"Bikes", 450.5, 4.0, 901.0}}, ReportJobsTests.Cells(excel, "A2:D3"))
             End Sub)
     End Sub
 
@@ -147,10 +143,10 @@ Public Class AnalysisJobsTests
             Sub(addIn, excel)
                 CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
                 AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Units]} ON COLUMNS, {[Product].[Bikes].Children} ON ROWS FROM [Sales]")
-                Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A1:B3"))
+                Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A2:B4"))
                 ' Recalculated, the report runs the query it was given.
                 addIn.EditReport(New Control("mnuRecalculateRep"))
-                Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A1:B3"))
+                Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A2:B4"))
             End Sub)
     End Sub
 
@@ -158,10 +154,10 @@ Public Class AnalysisJobsTests
     Public Sub RedoDrillsAgainAfterUndo()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                Click(excel, addIn.pumDrillInto, "A2")
+                Click(excel, addIn.pumDrillInto, "A3")
                 addIn.EditReport(New Control("mnuUndo"))
                 addIn.EditReport(New Control("mnuRedo"))
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, ReportJobsTests.Cells(excel, "A2:B5"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, ReportJobsTests.Cells(excel, "A3:B6"))
             End Sub)
     End Sub
 
@@ -176,15 +172,15 @@ Public Class AnalysisJobsTests
                 sheet.Range("E1").Select()
                 ReportJobsTests.AnswerDialogs(Sub() addIn.NewReport(New Control("mnuNewRep")), Sub(d) d.Controls.OfType(Of TextBox)().ElementAt(1).Text = "Provider=MSOLAP.2;Data Source=" & cube & ";Initial Catalog=Shop")
                 AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Amount]} ON COLUMNS, {[Product].[Bikes].[Road], [Product].[Bikes]} ON ROWS FROM [Sales] WHERE ([Year].[2023])")
-                Assert.Equal(New Object(,) {{"Road", 100.0}, {"Bikes", 100.0}}, ReportJobsTests.Cells(excel, "E2:F3"))
+                Assert.Equal(New Object(,) {{"Road", 100.0}, {"Bikes", 100.0}}, ReportJobsTests.Cells(excel, "E3:F4"))
 
                 ' Typed while data entry is off, a value stays in the sheet alone.
-                sheet.Range("F2").Value = 110
-                Assert.Equal(100.0, sheet.Range("F3").Value)
+                sheet.Range("F3").Value = 110
+                Assert.Equal(100.0, sheet.Range("F4").Value)
                 addIn.EnableDisableDataentry(New Control("mnuDataEntry"), True)
-                sheet.Range("F2").Value = 120
+                sheet.Range("F3").Value = 120
                 addIn.EnableDisableDataentry(New Control("mnuDataEntry"), False)
-                Assert.Equal(New Object(,) {{"Road", 120.0}, {"Bikes", 120.0}}, ReportJobsTests.Cells(excel, "E2:F3"))
+                Assert.Equal(New Object(,) {{"Road", 120.0}, {"Bikes", 120.0}}, ReportJobsTests.Cells(excel, "E3:F4"))
             End Sub)
     End Sub
 

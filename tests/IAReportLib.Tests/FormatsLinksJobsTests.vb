@@ -23,8 +23,8 @@ Public Class FormatsLinksJobsTests
             Sub(addIn, excel)
                 ReportJobsTests.AnswerDialogs(Sub() addIn.EditReport(New Control("mnuCubeFormats")), Sub(d) CType(d, frmCubeFormats).chkCubeFormats.Checked = True)
                 ' Amount's format is #,##0.00; Units has none in the cube.
-                Assert.Equal("#,##0.00", Sheet(excel).Range("B2").NumberFormat)
-                Assert.Equal(New String() {"450.50", "4", "12.00"}, New String() {Sheet(excel).Range("B2").Text, Sheet(excel).Range("C2").Text, Sheet(excel).Range("B3").Text})
+                Assert.Equal("#,##0.00", Sheet(excel).Range("B3").NumberFormat)
+                Assert.Equal(New String() {"450.50", "4", "12.00"}, New String() {Sheet(excel).Range("B3").Text, Sheet(excel).Range("C3").Text, Sheet(excel).Range("B4").Text})
             End Sub)
     End Sub
 
@@ -34,12 +34,12 @@ Public Class FormatsLinksJobsTests
         Try
             ReportJobsTests.WithNewReport(
                 Sub(addIn, excel)
-                    Sheet(excel).Range("A2").Select()
+                    Sheet(excel).Range("A3").Select()
                     ReportJobsTests.AnswerDialogs(Sub() addIn.EditReport(New Control("mnuViewStyles")), Sub(d) CType(d, frmUserFormats).edtFormat.Text = "0.000")
                     Assert.Equal("0.000", IAReporterClass.UserFormats()("[Product].[Bikes]"))
 
                     addIn.EditReport(New Control("mnuApplyStyles"))
-                    Assert.Equal(New String() {"450.500", "4.000", "12"}, New String() {Sheet(excel).Range("B2").Text, Sheet(excel).Range("C2").Text, Sheet(excel).Range("B3").Text})
+                    Assert.Equal(New String() {"450.500", "4.000", "12"}, New String() {Sheet(excel).Range("B3").Text, Sheet(excel).Range("C3").Text, Sheet(excel).Range("B4").Text})
                 End Sub)
         Finally
             Registry.CurrentUser.DeleteSubKeyTree(IAReporterClass.UserFormatsKey, False)
@@ -163,7 +163,7 @@ Public Class FormatsLinksJobsTests
                 Assert.Equal("Sales for North Central", rendered.Range("A1").Value)
                 ' Its drill cells become drill formulas there, under the name the sheet took; the cube report keeps its cells.
                 Assert.StartsWith("=IADRILLRS(", CStr(rendered.Range("A2").Formula))
-                Assert.Equal("Bikes", cubeSheet.Range("A2").Value)
+                Assert.Equal("Bikes", cubeSheet.Range("A3").Value)
             End Sub)
     End Sub
 

@@ -98,9 +98,9 @@ Public Class LibraryJobsTests
         IAReporterClass.MainReport = Nothing
         Assert.Empty(AnswerStore(Sub() addIn.NewReport(New Control("mnuOpenRep")), fromCentral, "Book1.xls"))
         Assert.Equal("Book1.xls", excel.ActiveWorkbook.Name)
-        CType(excel.ActiveSheet, Excel.Worksheet).Range("A1:C3").Value = Nothing
+        CType(excel.ActiveSheet, Excel.Worksheet).Range("A1:C4").Value = Nothing
         addIn.EditReport(New Control("mnuRedrawRep"))
-        Assert.Equal(New Object(,) {{Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, ReportJobsTests.Cells(excel, "A1:C3"))
+        Assert.Equal(New Object(,) {{Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, ReportJobsTests.Cells(excel, "A2:C4"))
     End Sub
 
     <Fact>

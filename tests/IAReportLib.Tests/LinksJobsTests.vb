@@ -52,8 +52,6 @@ Public Class LinksJobsTests
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
                 Dim report As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
-                IAReporterClass.TheAdHocForm.lstFilter.SelectedItem = "[Year]"
-                IAReporterClass.TheAdHocForm.butToFilter.PerformClick()
                 Dim web As Excel.Worksheet = NewWebReport(addIn, excel)
                 Assert.Equal("Sales for North Central", web.Range("A1").Value)
                 Menu(addIn, "mnuIAEditReportQueryLinksIAToRSLinks_Click",
@@ -66,10 +64,9 @@ Public Class LinksJobsTests
                      End Sub)
 
                 ' The slice goes from all years to 2023, which the link gives Region S.
-                report.Range("E1").Formula = "=PAGEVALUE(""Query1"",""[Year]"")"
-                report.Range("E1").Select()
+                report.Range("B1").Select()
                 Assert.Empty(ReportStartupTests.AnswerMessageBoxes(Sub() addIn.Navigate(New Control("mnuMemChild"))))
-                Assert.Equal(100.0, report.Range("B2").Value)
+                Assert.Equal(100.0, report.Range("B3").Value)
                 Assert.Equal("Sales for South Central", web.Range("A1").Value)
 
                 Menu(addIn, "mnuIAEditReportQueryLinksIAToRSLinks_Click",
@@ -97,7 +94,7 @@ Public Class LinksJobsTests
                 Assert.StartsWith(IAEngine.AlteRo.Tests.ReportServerHost.Url & " /Sales/Regions ", shown)
                 Assert.Contains("Region=N;", shown)
                 Assert.Equal("Sales for South Central", web.Range("A1").Value)
-                Assert.Equal(450.5, report.Range("B2").Value)
+                Assert.Equal(450.5, report.Range("B3").Value)
             End Sub)
     End Sub
 
@@ -113,7 +110,7 @@ Public Class LinksJobsTests
                 Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
                 ' Only Parts' amount (12) lies in the range; red is 255.
                 Assert.Equal(New Object() {16777215.0, 16777215.0, 255.0, 16777215.0},
-                             New Object() {sheet.Range("B2").Interior.Color, sheet.Range("C2").Interior.Color, sheet.Range("B3").Interior.Color, sheet.Range("C3").Interior.Color})
+                             New Object() {sheet.Range("B3").Interior.Color, sheet.Range("C3").Interior.Color, sheet.Range("B4").Interior.Color, sheet.Range("C4").Interior.Color})
             End Sub)
     End Sub
 

@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports IAEngine.IAUserCommand
 Imports IAReportClasses
 Imports Xunit
 Imports Excel = Microsoft.Office.Interop.Excel
@@ -11,14 +12,11 @@ Imports Control = IAReportLib.Tests.ReportJobsTests.Control
 ''' </summary>
 Public Class NavigationJobsTests
 
-    ''' <summary>The year goes to the report's filter in the layout pane; E1 holds its page formula and is selected.</summary>
+    ''' <summary>The cell of the year's page member, B1 as the report is drawn, is selected.</summary>
     Private Shared Function SelectYearSlice(ByVal excel As Excel.Application) As Excel.Worksheet
-        Dim pane As frmLayout = IAReporterClass.TheAdHocForm
-        pane.lstFilter.SelectedItem = "[Year]"
-        pane.butToFilter.PerformClick()
         Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
-        sheet.Range("E1").Formula = "=PAGEVALUE(""Query1"",""[Year]"")"
-        sheet.Range("E1").Select()
+        Assert.Equal("=PAGEVALUE(""Query1"",""[Year]"")", sheet.Range("B1").Formula)
+        sheet.Range("B1").Select()
         Return sheet
     End Function
 
@@ -47,7 +45,7 @@ Public Class NavigationJobsTests
                 Dim bikes As New List(Of Object)
                 For Each id As String In New String() {"mnuMemChild", "mnuMemNext", "mnuMemPrev", "mnuMemParent"}
                     Navigate(addIn, id)
-                    bikes.Add(sheet.Range("B2").Value)
+                    bikes.Add(sheet.Range("B3").Value)
                 Next
                 ' All years, then 2023, 2024, 2023 and all years again.
                 Assert.Equal(New Object() {100.0, 350.5, 100.0, 450.5}, bikes.ToArray())
@@ -64,7 +62,7 @@ Public Class NavigationJobsTests
                 sheet.Range("A2").Select()
                 messages.AddRange(ReportStartupTests.AnswerMessageBoxes(Sub() addIn.Navigate(New Control("mnuMemNext"))))
                 Assert.Equal(New String() {"The slice member has no child members.", "Select a cell of a report that has a slice member."}, messages.ToArray())
-                Assert.Equal(100.0, sheet.Range("B2").Value)
+                Assert.Equal(100.0, sheet.Range("B3").Value)
             End Sub)
     End Sub
 
@@ -74,29 +72,42 @@ Public Class NavigationJobsTests
             Sub(addIn, excel)
                 Dim sheet As Excel.Worksheet = SelectYearSlice(excel)
                 addIn.RibbonDoPageMemberChange(New Control("mnuNavMember"), "2024")
-                Assert.Equal(New Object(,) {{"Bikes", 350.5, 3.0}, {"Parts", Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:C3"))
+                Assert.Equal(New Object(,) {{"Bikes", 350.5, 3.0}, {"Parts", "", ""}}, ReportJobsTests.Cells(excel, "A3:C4"))
             End Sub)
     End Sub
 
     <Fact>
     Public Sub PagesOfAReportPagedByRowsAreSteppedThrough()
-        ReportJobsTests.WithNewReport(
-            Sub(addIn, excel)
-                ' One row a page, on the report's command, where the engine reads the page size.
-                IAReporterClass.MainReport.itemByName("Query1").Command_Renamed.RowPageSize = 1
-                Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
-                sheet.Range("A1").Select()
-                Dim shown As New List(Of Object)
-                For Each id As String In New String() {"mnuPageNext", "mnuPagePrev", "mnuPageNext", "mnuPageFirst", "mnuPageNext", "mnuPageTop"}
-                    Navigate(addIn, id)
+        ' With the store's Paging option on, a report of one item more than a page holds.
+        Dim items As IEnumerable(Of Integer) = Enumerable.Range(1, IACommand.DefaultPageSize + 1)
+        Dim cube As String = IO.Path.Combine(IO.Path.GetTempPath(), "Pages.cube.xml")
+        IO.File.WriteAllText(cube, "<Olap><Catalog Name=""Shop""><Cube Name=""Sales""><Dimension Name=""Item""><Level Name=""Item""/>" &
+            String.Concat(items.Select(Function(i) "<Member Name=""I" & i & """/>")) & "</Dimension><Measure Name=""Amount""/>" &
+            String.Concat(items.Select(Function(i) "<Row Item=""I" & i & """ Amount=""" & i & """/>")) & "</Cube></Catalog></Olap>")
+        Dim paging As Boolean = IACommand.IsPaging
+        IACommand.IsPaging = True
+        Try
+            ReportJobsTests.WithNewReport(
+                Sub(addIn, excel)
+                    Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
+                    Assert.Equal("I50", sheet.Cells(IACommand.DefaultPageSize + 1, 1).Value)
+                    Assert.Null(sheet.Cells(IACommand.DefaultPageSize + 2, 1).Value)
+                    sheet.Range("A1").Select()
+                    Dim shown As New List(Of Object)
+                    For Each id As String In New String() {"mnuPageNext", "mnuPagePrev", "mnuPageNext", "mnuPageFirst", "mnuPageNext", "mnuPageTop"}
+                        Navigate(addIn, id)
+                        shown.Add(sheet.Range("A2").Value)
+                    Next
+                    addIn.DoPageChange(New Control("mnuPageNumber"), "Page 2")
                     shown.Add(sheet.Range("A2").Value)
-                Next
-                addIn.DoPageChange(New Control("mnuPageNumber"), "Page 2")
-                shown.Add(sheet.Range("A2").Value)
-                Assert.Equal(New Object() {"Parts", "Bikes", "Parts", "Bikes", "Parts", "Bikes", "Parts"}, shown.ToArray())
-                Assert.Null(sheet.Range("A3").Value)
-                Assert.Equal("Page 2", IARibbonProperties.UniqueInstance().PageNumberValue)
-            End Sub)
+                    Assert.Equal(New Object() {"I51", "I1", "I51", "I1", "I51", "I1", "I51"}, shown.ToArray())
+                    Assert.Null(sheet.Range("A3").Value)
+                    Assert.Equal("Page 2", IARibbonProperties.UniqueInstance().PageNumberValue)
+                End Sub, cube)
+        Finally
+            IACommand.IsPaging = paging
+            IO.File.Delete(cube)
+        End Try
     End Sub
 
 End Class

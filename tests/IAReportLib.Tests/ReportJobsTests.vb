@@ -49,7 +49,7 @@ Public Class ReportJobsTests
     ''' Starts the add-in behind the check with a library folder holding one saved connection to the
     ''' stand-in cube, and makes a new report at A1 through the ribbon, picking that connection.
     ''' </summary>
-    Public Shared Sub WithNewReport(ByVal action As Action(Of IAReportLib.Report, Excel.Application))
+    Public Shared Sub WithNewReport(ByVal action As Action(Of IAReportLib.Report, Excel.Application), Optional ByVal cube As String = Nothing)
         ReportStartupTests.WithCleanSettings(
             Sub()
                 Dim excel As Excel.Application = Nothing
@@ -62,7 +62,7 @@ Public Class ReportJobsTests
                 Dim engineRoot As Object = engine.GetValue("FileRoot")
                 engine.SetValue("FileRoot", library)
                 IO.Directory.CreateDirectory(IO.Path.Combine(library, "connections"))
-                IO.File.WriteAllLines(IO.Path.Combine(library, "connections", "Shop.conn"), New String() {"Provider=MSOLAP.2;Data Source=" & CubeFile & ";Initial Catalog=Shop", "Sales"})
+                IO.File.WriteAllLines(IO.Path.Combine(library, "connections", "Shop.conn"), New String() {"Provider=MSOLAP.2;Data Source=" & If(cube, CubeFile) & ";Initial Catalog=Shop", "Sales"})
                 Try
                     AnswerDialogs(Sub() addIn.NewReport(New Control("mnuNewRep")))
                     action(addIn, excel)
@@ -107,7 +107,8 @@ Public Class ReportJobsTests
     Public Sub NewReportFromACubeIsDrawnIntoTheSheet()
         WithNewReport(
             Sub(addIn, excel)
-                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, Cells(excel, "A1:C3"))
+                ' The year, not on an axis, is the report's page: its name and member above the grid.
+                Assert.Equal(New Object(,) {{"Year", "[Year].[All Year]", Nothing}, {Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, Cells(excel, "A1:C4"))
                 Assert.Equal("Query1", New IAReporterClass().GetReportAtCell(Nothing))
                 Assert.True(IAReporterClass.TheAdHocForm.Visible)
             End Sub)
@@ -118,16 +119,17 @@ Public Class ReportJobsTests
         WithNewReport(
             Sub(addIn, excel)
                 Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
-                sheet.Range("B2").Value = 0
+                sheet.Range("B3").Value = 0
                 addIn.EditReport(New Control("mnuRecalculateRep"))
-                Assert.Equal(450.5, sheet.Range("B2").Value)
+                Assert.Equal(450.5, sheet.Range("B3").Value)
 
                 AnswerDialogs(Sub() addIn.EditReport(New Control("mnuRenameRep")), Sub(d) If TypeOf d Is frmRename Then CType(d, frmRename).edtName.Text = "Sales" : CType(d, frmRename).edtTitle.Text = "Sales by product")
                 Assert.Equal("Sales by product", IAReporterClass.MainReport.itemByName("Sales").title)
+                Assert.Equal(450.5, sheet.Range("B3").Value)
 
                 AnswerDialogs(Sub() addIn.EditReport(New Control("mnuDeleteRep")))
                 Assert.Equal(0, IAReporterClass.MainReport.totalCount)
-                Assert.Null(sheet.Range("B2").Value)
+                Assert.Null(sheet.Range("B3").Value)
             End Sub)
     End Sub
 
@@ -136,15 +138,15 @@ Public Class ReportJobsTests
         WithNewReport(
             Sub(addIn, excel)
                 Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
-                sheet.Range("A2").Select()
+                sheet.Range("A3").Select()
                 ' Behind the check the popup items are enabled, as a licensed start leaves them.
                 Dim drillInto As CommandBarButton = excel.CommandBars("Cell").Controls.Cast(Of CommandBarControl)().OfType(Of CommandBarButton)().Single(Function(c) c.Tag = "pumDrillInto")
                 drillInto.Enabled = True
                 AnswerDialogs(Sub() drillInto.Execute())
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, Cells(excel, "A2:B5"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, Cells(excel, "A3:B6"))
 
                 addIn.EditReport(New Control("mnuUndo"))
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {Nothing, Nothing}}, Cells(excel, "A2:B4"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {Nothing, Nothing}}, Cells(excel, "A3:B5"))
             End Sub)
     End Sub
 
@@ -154,9 +156,9 @@ Public Class ReportJobsTests
             Sub(addIn, excel)
                 Dim insertRow As CommandBarButton = addIn.pumInsertRow
                 insertRow.Enabled = True
-                CType(excel.ActiveSheet, Excel.Worksheet).Range("A3").Select()
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A4").Select()
                 AnswerDialogs(Sub() insertRow.Execute(), Sub(d) CType(d, frmInsertTuple).edtMember.Text = "[Product].[Bikes].[Road]")
-                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {"Road", 250.0}}, Cells(excel, "A2:B4"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {"Road", 250.0}}, Cells(excel, "A3:B5"))
             End Sub)
     End Sub
 
@@ -198,7 +200,7 @@ Public Class ReportJobsTests
                 Assert.Empty(ReportStartupTests.AnswerMessageBoxes(Sub() addIn.ReportSet(New Control("mnuRunRepSet"))))
 
                 Assert.Equal(New String() {"Book1_2023.xls", "Book1_2024.xls"}, IO.Directory.GetFiles(output).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
-                Assert.Equal(350.5, CType(excel.ActiveSheet, Excel.Worksheet).Range("B2").Value)
+                Assert.Equal(350.5, CType(excel.ActiveSheet, Excel.Worksheet).Range("B3").Value)
             End Sub)
     End Sub
 
@@ -208,7 +210,7 @@ Public Class ReportJobsTests
             Sub(addIn, excel)
                 CType(excel.ActiveSheet, Excel.Worksheet).Range("E1").Select()
                 AnswerDialogs(Sub() addIn.NewReport(New Control("mnuNewRep")))
-                Assert.Equal("Bikes", CType(excel.ActiveSheet, Excel.Worksheet).Range("E2").Value)
+                Assert.Equal("Bikes", CType(excel.ActiveSheet, Excel.Worksheet).Range("E3").Value)
 
                 AnswerDialogs(Sub() addIn.EditReport(New Control("mnuChangeMainRep")), Sub(d) d.Controls.OfType(Of ListBox)().Single().SelectedItem = "Query2")
                 Assert.Equal("Query2", IAReporterClass.MainReport.getMainReport().name)

@@ -85,6 +85,8 @@ Public Class ReportStartupTests
     Friend Shared Function StartBehindTheCheck(ByRef excel As Excel.Application) As IAReportLib.Report
         excel = New Excel.Application("12.0")
         excel.Workbooks.Add()
+        ' Setup installs the worksheet functions that answer the reports' formulas.
+        excel.AddIns.Add("VelviBex.XLLFunctions").Installed = True
         Dim addIn As New IAReportLib.Report
         Dim reporter As New IAReporterClass
         GetType(IAReportLib.Report).GetField("iareporter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(addIn, reporter)

@@ -99,7 +99,7 @@ Public Class CalcVisJobsTests
 
     ''' <summary>
     ''' The report with the session's calculated member Avg Price = Amount / Units added to its columns and
-    ''' recalculated, so that D2 is Avg Price of Bikes (450.5 / 4).
+    ''' recalculated, so that D3 is Avg Price of Bikes (450.5 / 4).
     ''' </summary>
     Private Shared Sub WithCalculatedMember(ByVal action As Action(Of Excel.Application))
         WithReportAndViewer(
@@ -109,7 +109,7 @@ Public Class CalcVisJobsTests
                     "[Measures].[Amount] / [Measures].[Units]", "", 0, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, True, "Avg Price", Nothing)
                 query.Command_Renamed.Axes(IAAxisConstants.AXIS_COLUMNS).DimSelections(0).AddMember(avg)
                 report.EditReport(New Control("mnuRecalculateRep"))
-                Assert.Equal(112.625, CType(excel.ActiveSheet, Excel.Worksheet).Range("D2").Value)
+                Assert.Equal(112.625, CType(excel.ActiveSheet, Excel.Worksheet).Range("D3").Value)
                 action(excel)
             End Sub)
     End Sub
@@ -181,7 +181,7 @@ Public Class CalcVisJobsTests
     Public Sub ViewShowsTheTupleBehindAReportCell()
         WithReportAndViewer(
             Sub(viewer, excel, report)
-                ViewCalculation(excel, "B2",
+                ViewCalculation(excel, "B3",
                     Sub(f)
                         Dim tree As TreeView = Find(Of TreeView)(f, "trvTuple")
                         Assert.Equal(New String() {"Row", "Column", "Slice"}, tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
@@ -191,10 +191,10 @@ Public Class CalcVisJobsTests
             End Sub)
     End Sub
 
-    ''' <summary>Views the calculated cell D2 and hands the viewer, with Avg Price selected in its tree, to look.</summary>
+    ''' <summary>Views the calculated cell D3 and hands the viewer, with Avg Price selected in its tree, to look.</summary>
     Private Shared Sub ViewCalculatedMember(ByVal look As Action(Of Form, TreeView))
         WithCalculatedMember(
-            Sub(excel) ViewCalculation(excel, "D2",
+            Sub(excel) ViewCalculation(excel, "D3",
                 Sub(f)
                     Dim tree As TreeView = Find(Of TreeView)(f, "trvTuple")
                     tree.SelectedNode = tree.Nodes(1).Nodes(0)
@@ -297,7 +297,7 @@ Public Class CalcVisJobsTests
     Public Sub CopyWritesTheTreeAndValuesIntoTheSheetAfterOK()
         WithCalculatedMember(
             Sub(excel)
-                ViewCalculation(excel, "D2",
+                ViewCalculation(excel, "D3",
                     Sub(f)
                         Dim tree As TreeView = Find(Of TreeView)(f, "trvTuple")
                         tree.SelectedNode = tree.Nodes(1).Nodes(0)
