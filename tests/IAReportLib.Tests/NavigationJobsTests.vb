@@ -94,13 +94,14 @@ Public Class NavigationJobsTests
                     Assert.Null(sheet.Cells(IACommand.DefaultPageSize + 2, 1).Value)
                     sheet.Range("A1").Select()
                     Dim shown As New List(Of Object)
-                    For Each id As String In New String() {"mnuPageNext", "mnuPagePrev", "mnuPageNext", "mnuPageFirst", "mnuPageNext", "mnuPageTop"}
+                    ' Next on the last page stays there.
+                    For Each id As String In New String() {"mnuPageNext", "mnuPageNext", "mnuPagePrev", "mnuPageNext", "mnuPageFirst", "mnuPageNext", "mnuPageTop"}
                         Navigate(addIn, id)
                         shown.Add(sheet.Range("A2").Value)
                     Next
                     addIn.DoPageChange(New Control("mnuPageNumber"), "Page 2")
                     shown.Add(sheet.Range("A2").Value)
-                    Assert.Equal(New Object() {"I51", "I1", "I51", "I1", "I51", "I1", "I51"}, shown.ToArray())
+                    Assert.Equal(New Object() {"I51", "I51", "I1", "I51", "I1", "I51", "I1", "I51"}, shown.ToArray())
                     Assert.Null(sheet.Range("A3").Value)
                     Assert.Equal("Page 2", IARibbonProperties.UniqueInstance().PageNumberValue)
                 End Sub, cube)

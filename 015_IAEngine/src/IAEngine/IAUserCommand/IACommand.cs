@@ -348,8 +348,16 @@ namespace IAEngine.IAUserCommand
 		public int OnColumnPage() { return _onColumnPage; }
 		public void AdvanceToRowPage(int aPage) { _onRowPage = Math.Max(1, aPage); _selectionOutOfSync = true; }
 		public void AdvanceToColumnPage(int aPage) { _onColumnPage = Math.Max(1, aPage); _selectionOutOfSync = true; }
-		public void AdvanceRows() { AdvanceToRowPage(_onRowPage + 1); }
-		public void AdvanceColumns() { AdvanceToColumnPage(_onColumnPage + 1); }
+		public void AdvanceRows() { if (_isFullPage(IAAxisConstants.AXIS_ROWS, _rowPageSize)) AdvanceToRowPage(_onRowPage + 1); }
+		public void AdvanceColumns() { if (_isFullPage(IAAxisConstants.AXIS_COLUMNS, _columnPageSize)) AdvanceToColumnPage(_onColumnPage + 1); }
+
+		/// <summary>
+		/// Only a full page of a paged axis can have a page after it.
+		/// </summary>
+		private bool _isFullPage(IAAxisConstants anAxis, int aPageSize)
+		{
+			return IsPaging && aPageSize > 0 && _theResult != null && _theResult.ResultAxes[anAxis].ResultCoordinates.Count >= aPageSize;
+		}
 		public void BackStepRows() { AdvanceToRowPage(_onRowPage - 1); }
 		public void BackStepColumns() { AdvanceToColumnPage(_onColumnPage - 1); }
 		/// <summary>
