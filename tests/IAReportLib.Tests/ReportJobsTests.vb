@@ -122,6 +122,7 @@ Public Class ReportJobsTests
                 sheet.Range("B3").Value = 0
                 addIn.EditReport(New Control("mnuRecalculateRep"))
                 Assert.Equal(450.5, sheet.Range("B3").Value)
+                Assert.Equal("=CELLVALUEXY(""Query1"",1,1)", sheet.Range("B3").Formula)
 
                 AnswerDialogs(Sub() addIn.EditReport(New Control("mnuRenameRep")), Sub(d) If TypeOf d Is frmRename Then CType(d, frmRename).edtName.Text = "Sales" : CType(d, frmRename).edtTitle.Text = "Sales by product")
                 Assert.Equal("Sales by product", IAReporterClass.MainReport.itemByName("Sales").title)
