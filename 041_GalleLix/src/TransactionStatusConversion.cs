@@ -7,7 +7,7 @@ using Sage.Web.Services.Framework.Data;
 
 /// <summary>
 /// This is a static-only mapping between transaction statuses. It is abstract so it cannot be
-/// created, and any status other than the three listed throws ArgumentOutOfRangeException in both
+/// created, and any status not listed throws ArgumentOutOfRangeException in both
 /// directions.
 /// </summary>
 internal abstract class TransactionStatusConversion
@@ -37,6 +37,7 @@ internal abstract class TransactionStatusConversion
                 return TransactionStatus.Success;
             case ERPTransactionStatusEnum.RecoverableError:
                 return TransactionStatus.RecoverableError;
+            case ERPTransactionStatusEnum.UnrecoverableError:
             case ERPTransactionStatusEnum.FatalError:
                 return TransactionStatus.FatalError;
             default:
