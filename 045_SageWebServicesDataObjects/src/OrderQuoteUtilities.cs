@@ -1099,7 +1099,7 @@ namespace Sage.Web.Services.DataObjects
                 oLine.Item = singleStockItem;
 
                 // Get the unit of measure.
-                componentUnits = Utilities.GetNamedValue(SOPOrderQuoteLine.VALUE_SELLINGPRICEUNIT, oOrderQuoteLine.ChangeList).ToString();
+                componentUnits = Convert.ToString(Utilities.GetNamedValue(SOPOrderQuoteLine.VALUE_SELLINGPRICEUNIT, oOrderQuoteLine.ChangeList));
                 if (string.IsNullOrEmpty(componentUnits))
                 {
                     throw new Exception(string.Format("Unit of measure must be specified."));
