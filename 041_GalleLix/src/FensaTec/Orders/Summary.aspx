@@ -15,7 +15,7 @@
 <p>deliveryDate: <asp:TextBox ID="tx_deliveryDate" runat="server" /></p>
 <p>deliveryTime: <asp:TextBox ID="tx_deliveryTime" runat="server" /></p>
 <p>customerRef: <asp:TextBox ID="tx_customerRef" runat="server" /></p>
-<p>shippingAddress: <asp:TextBox ID="tx_shippingAddress" runat="server" /></p>
+<p>shippingAddress: <asp:TextBox ID="tx_shippingAddress" runat="server" TextMode="MultiLine" /></p>
 <crm:LineItemsTable ID="uc_LineItems" runat="server" />
 <asp:ImageButton ID="bt_continue" runat="server" AlternateText="Continue" OnClick="bt_continue_Click" />
 </asp:Content>
