@@ -154,10 +154,14 @@ namespace Sage.ObjectStore
             StringBuilder sql = new StringBuilder("SELECT ");
             sql.Append(string.Join(", ", _mapping.Fields.Where(f => f.Selected).Select(f => f.Sql).ToArray()));
             sql.Append(" FROM ").Append(Mapping.Quote(_mapping.TableName));
+            HashSet<string> tables = new HashSet<string>(StringComparer.OrdinalIgnoreCase) { _mapping.TableName };
             foreach (Join join in _joins)
             {
+                // A join adds whichever of its two tables the query does not have yet.
+                string table = tables.Contains(join.Table2) ? join.Table1 : join.Table2;
+                tables.Add(table);
                 sql.Append(join.Type == JoinType.Inner ? " INNER JOIN " : join.Type == JoinType.Left ? " LEFT JOIN " : " RIGHT JOIN ");
-                sql.Append(Mapping.Quote(join.Table2)).Append(" ON ")
+                sql.Append(Mapping.Quote(table)).Append(" ON ")
                    .Append(Mapping.Quote(join.Table1)).Append('.').Append(Mapping.Quote(join.Column1)).Append(" = ")
                    .Append(Mapping.Quote(join.Table2)).Append('.').Append(Mapping.Quote(join.Column2));
             }
