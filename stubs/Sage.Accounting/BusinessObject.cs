@@ -185,14 +185,19 @@ namespace Sage.Common.DataAccess
         {
             get
             {
-                if (!_found && _parent == null)
-                {
-                    Find();
-                }
+                FindOnce();
                 return (T)Items[index];
             }
         }
-        public new T First { get { return (T)base.First; } }
+        public new T First { get { FindOnce(); return (T)base.First; } }
+
+        private void FindOnce()
+        {
+            if (!_found && _parent == null)
+            {
+                Find();
+            }
+        }
 
         public override void Find()
         {
@@ -375,7 +380,7 @@ namespace Sage.Common.DataAccess
 
         public static void Save(BusinessObject item)
         {
-            using (SqliteConnection connection = ObjectStoreDatabase.Open())
+            using (ObjectStoreDatabase.Open(out SqliteConnection connection))
             {
                 List<Field> fields = item.Fields.Where(f => f.Name != item.KeyColumn && f.Name != "OpLock").ToList();
                 Ensure(connection, item.TableName, item.KeyColumn, fields.Select(f => f.Name));
@@ -402,7 +407,7 @@ namespace Sage.Common.DataAccess
 
         public static void Delete(BusinessObject item)
         {
-            using (SqliteConnection connection = ObjectStoreDatabase.Open())
+            using (ObjectStoreDatabase.Open(out SqliteConnection connection))
             {
                 Ensure(connection, item.TableName, item.KeyColumn, new string[0]);
                 Run(connection, "DELETE FROM " + Q(item.TableName) + " WHERE " + Q(item.KeyColumn) + " = @p0", item.PrimaryKey.GetInt64());
@@ -421,7 +426,7 @@ namespace Sage.Common.DataAccess
         {
             T owner = new T();
             List<T> found = new List<T>();
-            using (SqliteConnection connection = ObjectStoreDatabase.Open())
+            using (ObjectStoreDatabase.Open(out SqliteConnection connection))
             using (SqliteCommand command = connection.CreateCommand())
             {
                 HashSet<string> columns = Ensure(connection, owner.TableName, owner.KeyColumn, new string[0]);

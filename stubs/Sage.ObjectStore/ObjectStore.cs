@@ -35,6 +35,16 @@ namespace Sage.ObjectStore
             set { _path = value; }
         }
 
+        /// <summary>The connection of the open PersistentObjectTransaction of this thread, if any.</summary>
+        [ThreadStatic] internal static SqliteConnection Shared;
+
+        /// <summary>The open transaction's connection, else a new one; what it gives back closes only a new one.</summary>
+        public static IDisposable Open(out SqliteConnection connection)
+        {
+            connection = Shared ?? Open();
+            return Shared == null ? connection : null;
+        }
+
         public static SqliteConnection Open()
         {
             SqliteConnection connection = new SqliteConnection("Data Source=" + Path);
@@ -266,7 +276,7 @@ namespace Sage.ObjectStore
             Mapping mapping = Mapping.For(owner.GetType());
             _items.Clear();
 
-            using (SqliteConnection connection = ObjectStoreDatabase.Open())
+            using (ObjectStoreDatabase.Open(out SqliteConnection connection))
             using (SqliteCommand command = connection.CreateCommand())
             {
                 command.CommandText = new SqlBuilder(mapping, Joins, _query, command).Build();
@@ -341,10 +351,41 @@ namespace Sage.ObjectStore.Builder
 
 namespace Sage.ObjectStore
 {
-    /// <summary>Groups writes; each write of this stand-in is stored at once, so Commit has nothing left to do.</summary>
+    /// <summary>Groups writes in one SQLite transaction, rolled back unless committed; one opened inside another joins it.</summary>
     public class PersistentObjectTransaction : IDisposable
     {
-        public void Commit() { }
-        public void Dispose() { }
+        private readonly SqliteTransaction _transaction;
+        private bool _committed;
+
+        public PersistentObjectTransaction()
+        {
+            if (ObjectStoreDatabase.Shared == null)
+            {
+                ObjectStoreDatabase.Shared = ObjectStoreDatabase.Open();
+                _transaction = ObjectStoreDatabase.Shared.BeginTransaction();
+            }
+        }
+
+        public void Commit()
+        {
+            if (_transaction != null && !_committed)
+            {
+                _transaction.Commit();
+                _committed = true;
+            }
+        }
+
+        public void Dispose()
+        {
+            if (_transaction != null && ObjectStoreDatabase.Shared != null)
+            {
+                if (!_committed)
+                {
+                    _transaction.Rollback();
+                }
+                ObjectStoreDatabase.Shared.Dispose();
+                ObjectStoreDatabase.Shared = null;
+            }
+        }
     }
 }
