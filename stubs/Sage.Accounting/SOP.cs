@@ -405,7 +405,7 @@ namespace Sage.Accounting.SOP
         {
             if (LineType == LineTypeEnum.Standard || LineType == LineTypeEnum.Charge)
             {
-                decimal unit = UnitSellingPrice - UnitDiscountValue;
+                decimal unit = UnitSellingPrice - (UnitDiscountPercent != 0 ? Math.Round(UnitSellingPrice * UnitDiscountPercent / 100, 2) : UnitDiscountValue);
                 LineTotalValue = Math.Round(unit * (LineType == LineTypeEnum.Charge ? 1 : LineQuantity), 2);
                 LineTaxValue = Math.Round(LineTotalValue * (TaxCode == null ? 0 : TaxCode.TaxRate) / 100, 2);
             }
