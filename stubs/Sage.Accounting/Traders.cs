@@ -60,6 +60,16 @@ namespace Sage.Accounting.TradeLedger
 
         public abstract TraderContacts TraderContacts { get; }
 
+        /// <summary>The contacts of the trader; a new trader has its default contact, as the ERP gives it.</summary>
+        protected TC WithDefaultContact<TC>(TC contacts) where TC : TraderContacts
+        {
+            if (IsNew && contacts.IsEmpty)
+            {
+                contacts.AddNew().IsDefaultContact = true;
+            }
+            return contacts;
+        }
+
         public void SetDefaultContact(TraderContact contact)
         {
             foreach (TraderContact other in TraderContacts)
@@ -193,7 +203,7 @@ namespace Sage.Accounting.SalesLedger
         public string DefaultNominalCostCentre { get { return Get<string>(); } set { Set(value); } }
         public Customer CustomerDocumentTerms { get { return this; } }
         public long OrderValueDiscountID { get { return OrderValueDiscountDbKey; } }
-        public CustomerContacts Contacts { get { return Children<CustomerContacts>("SLCustomerAccountID"); } }
+        public CustomerContacts Contacts { get { return WithDefaultContact(Children<CustomerContacts>("SLCustomerAccountID")); } }
         public override TraderContacts TraderContacts { get { return Contacts; } }
         protected override string DeleteLogName { get { return Sage.Accounting.Integration.CRM.DeleteLog.DELMSG_CUSTOMERACCOUNT; } }
     }
@@ -230,7 +240,7 @@ namespace Sage.Accounting.PurchaseLedger
         public long PLSupplierAccount { get { return PrimaryKey.GetInt64(); } }
         public override string Reference { get { return Get<string>("SupplierAccountNumber"); } set { Set(value, "SupplierAccountNumber"); } }
         public override string Name { get { return Get<string>("SupplierAccountName"); } set { Set(value, "SupplierAccountName"); } }
-        public SupplierContacts Contacts { get { return Children<SupplierContacts>("PLSupplierAccountID"); } }
+        public SupplierContacts Contacts { get { return WithDefaultContact(Children<SupplierContacts>("PLSupplierAccountID")); } }
         public override TraderContacts TraderContacts { get { return Contacts; } }
         protected override string DeleteLogName { get { return Sage.Accounting.Integration.CRM.DeleteLog.DELMSG_SUPPLIERACCOUNT; } }
     }
