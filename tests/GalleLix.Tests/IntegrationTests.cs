@@ -4,7 +4,10 @@ using System.Linq;
 using System.Xml;
 using Mono.Data.Sqlite;
 using Sage.Accounting;
+using Sage.Accounting.PriceBook;
+using Sage.Accounting.SalesLedger;
 using Sage.Accounting.SystemManager;
+using Sage.Accounting.TradeLedger;
 using Sage.ObjectStore;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.OrderProcessing.OrderCreation;
@@ -45,6 +48,14 @@ namespace GalleLix.Tests
                 "INSERT INTO SLCustomerAccount VALUES (3, NULL, 'CRA001', 'Crane & Co', 'CRANE', 50, 100, '1100', '', '', 0, '2022-05-06 00:00:00', NULL, 0);");
         }
 
+        /// <summary>One transaction of the entity as the CRM sends it; the result of the entity itself.</summary>
+        protected TransactionResult Execute(string entity, string xml)
+        {
+            XmlDocument document = new XmlDocument();
+            document.LoadXml(xml);
+            return _integration.ExecuteTransactions(entity, new[] { new Transaction { Instance = document.DocumentElement } }, _header).First();
+        }
+
         private static void Run(string sql)
         {
             using (SqliteConnection connection = ObjectStoreDatabase.Open())
@@ -77,18 +88,15 @@ namespace GalleLix.Tests
 
         private TransactionResult ExecuteAccount(string xml)
         {
-            XmlDocument document = new XmlDocument();
-            document.LoadXml(xml);
-            return _integration.ExecuteTransactions("account", new[] { new Transaction { Instance = document.DocumentElement } }, _header).Single();
+            CurrencyISOCode pound = new CurrencyISOCode { Code = "GBP", Name = "Pound" };
+            pound.Update();
+            new FinancialCurrency { CurrencyISOCode = pound, CoreCurrencyRate = 1 }.Update();
+            return Execute("account", xml);
         }
 
         [Fact]
         public void AccountsAreCreatedUpdatedAndDeletedAndComeBackInTheChangeLog()
         {
-            CurrencyISOCode pound = new CurrencyISOCode { Code = "GBP", Name = "Pound" };
-            pound.Update();
-            new FinancialCurrency { CurrencyISOCode = pound, CoreCurrencyRate = 1 }.Update();
-
             TransactionResult created = ExecuteAccount("<account state='created' crmid='101'><type>customer</type><name>Dale Ltd</name><reference>DAL001</reference><currencyid>GBP</currencyid><creditlimit>300</creditlimit></account>");
             Assert.Equal(TransactionStatus.Success, created.Status);
             Assert.Equal(TransactionAction.Created, created.Action);
@@ -102,6 +110,29 @@ namespace GalleLix.Tests
             Assert.Equal(TransactionAction.Deleted, deleted.Action);
             ChangeLog after = _integration.GetChangeLog(new CyraliaSessionContext(1, "Demo"), "account", log.ChangeLogInstances.Last().Token, null);
             Assert.Equal("Deleted", after.ChangeLogInstances.Last().Instance.Attributes["state"].Value);
+        }
+
+        [Fact]
+        public void ACustomerIsCreatedWithItsContacts()
+        {
+            TransactionResult created = ExecuteAccount("<account state='created' crmid='102'><type>customer</type><name>Eve Ltd</name><reference>EVE001</reference>" +
+                "<currencyid>GBP</currencyid><people><person state='created' crmid='p1'><firstname>Ann</firstname><lastname>Lee</lastname></person>" +
+                "<person state='created' crmid='p2'><firstname>Bob</firstname><lastname>Ray</lastname></person></people></account>");
+            Assert.True(created.Status == TransactionStatus.Success, created.Message);
+
+            CustomerContacts contacts = CustomerFactory.Factory.Fetch("EVE001").Contacts;
+            Assert.Equal(new[] { "Ann", "Bob" }, contacts.Cast<TraderContact>().Select(c => c.FirstName).ToArray());
+        }
+
+        [Fact]
+        public void TheAccountChangeLogCarriesSuppliers()
+        {
+            new PriceBand { Name = "Standard", ThisIsTheStandardBand = true }.Update();
+            Assert.Equal(TransactionStatus.Success, ExecuteAccount("<account state='created' crmid='103'><type>supplier</type><name>Parts Ltd</name>" +
+                "<reference>PAR001</reference><currencyid>GBP</currencyid></account>").Status);
+
+            ChangeLog log = _integration.GetChangeLog(new CyraliaSessionContext(1, "Demo"), "account", null, null);
+            Assert.Contains(log.ChangeLogInstances, e => e.Instance.OuterXml.Contains("Parts Ltd"));
         }
 
         [Fact]

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using Sage.Accounting.OrderProcessing;
 using Sage.Accounting.PriceBook;
+using Sage.Accounting.SOP;
 using Sage.Accounting.Stock;
 using Sage.Accounting.SystemManager;
 using ErpTaxCode = Sage.Accounting.TaxModule.TaxCode;
@@ -92,6 +93,30 @@ namespace GalleLix.Tests
                 new Sage.Web.Services.PriceServiceInformation { CustomerAccountNumber = "TRA001", StockItemCode = "WIDGET", Quantity = 3 });
             Assert.Equal(8m, price.PriceBeforeDiscount);
             Assert.Equal(0m, price.DiscountPercent);
+        }
+
+        [Fact]
+        public void AFailedOrderAnswersTheErpsMessageAndLeavesNoQuote()
+        {
+            TransactionResult result = Execute("orders", _stock.OrderXml().Replace("<uomid>" + _stock.Each.PrimaryKey.GetInt64() + "</uomid>", ""));
+            Assert.Equal(TransactionStatus.FatalError, result.Status);
+            Assert.Equal("Unit of measure must be specified.", result.Message);
+            SOPOrderReturns documents = new SOPOrderReturns();
+            documents.Find();
+            Assert.True(documents.IsEmpty);
+        }
+
+        [Fact]
+        public void AQuoteTakesTheCustomersLineDiscountOffEachUnit()
+        {
+            _stock.Customer.LineDiscountPercent = 5;
+            _stock.Customer.Update();
+            TransactionResult result = Execute("quotes", _stock.OrderXml().Replace("orders", "quotes").Replace("orderitems", "quoteitems").Replace("<listprice>8<", "<listprice>10<"));
+            Assert.True(result.Status == TransactionStatus.Success, result.Message);
+
+            SOPOrderReturn quote = new SOPOrderReturns().First;
+            Assert.Equal(28.5m, quote.TotalNetValue);
+            Assert.Equal(5.7m, quote.TotalTaxValue);
         }
 
         [Fact]

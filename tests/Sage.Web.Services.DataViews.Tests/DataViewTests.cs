@@ -116,6 +116,27 @@ namespace Sage.Web.Services.DataViews.Tests
         }
 
         [Fact]
+        public void CustomerProjectsViewGivesARowForEachBillLineOfTheCustomersProjects()
+        {
+            Run("CREATE TABLE SLCustomerAccount (SLCustomerAccountID INTEGER, CustomerAccountNumber TEXT);" +
+                "CREATE TABLE BLContract (BLContractID INTEGER, SLCustomerID INTEGER, PCProjectItemID INTEGER, PriceQuoted NUMERIC, Quantity NUMERIC, BillableValue NUMERIC, OutstandingToBill NUMERIC);" +
+                "CREATE TABLE PCProjectItem (PCProjectItemID INTEGER, Title TEXT, Code TEXT, PCProjectItemTypeID INTEGER, ProjectStatusID INTEGER);" +
+                "CREATE TABLE PCProjectItemStatus (PCProjectItemStatusID INTEGER, Description TEXT);" +
+                "CREATE TABLE BLBillLine (BLBillLineID INTEGER, BLContractID INTEGER, BLBillID INTEGER, Description TEXT, TotalNetValue NUMERIC, TotalTaxValue NUMERIC, Quantity NUMERIC);" +
+                "CREATE TABLE BLBill (BLBillID INTEGER, BillNumber TEXT);" +
+                "INSERT INTO SLCustomerAccount VALUES (1, 'ABB001'), (2, 'BRO001'); INSERT INTO PCProjectItem VALUES (7, 'Quay wall', 'P7', 0, 1);" +
+                "INSERT INTO PCProjectItemStatus VALUES (1, 'Live'); INSERT INTO BLContract VALUES (3, 1, 7, 900, 3, 900, 300);" +
+                "INSERT INTO BLBill VALUES (5, 'B005'); INSERT INTO BLBillLine VALUES (51, 3, 5, 'Stage 1', 300, 60, 1), (52, 3, 5, 'Stage 2', 300, 60, 1);");
+
+            ERPDataList result = Fetch("CustomerProjectsDataView", new List<OrderBy> { new OrderBy("Description", true) }, Filter("intforeignid", FilterOperator.Equal, "1"));
+
+            Assert.Equal(new[] { "Stage 1", "Stage 2" }, result.DataList.Select(r => (string)r.DataList["Description"]).ToArray());
+            Assert.Equal("Quay wall", result.DataList[0].DataList["ProjectTitle"]);
+            Assert.Equal("B005", result.DataList[0].DataList["BillNumber"]);
+            Assert.Equal(900.0, Convert.ToDouble(result.DataList[0].DataList["PriceQuoted"]));
+        }
+
+        [Fact]
         public void RegistryServesEveryViewWithItsSchema()
         {
             List<string> names = DataViewFactory.Factory.GetAllViewNames();
