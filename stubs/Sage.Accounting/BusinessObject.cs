@@ -203,13 +203,17 @@ namespace Sage.Common.DataAccess
         {
             _found = true;
             Items.Clear();
-            Items.AddRange(Store.Find<T>(Query));
+            Items.AddRange(FindItems());
         }
+
+        /// <summary>The objects the query finds, and a new one: of type T, or of the type a derived collection holds.</summary>
+        protected virtual IEnumerable<T> FindItems() { return Store.Find<T>(Query); }
+        protected virtual T NewItem() { return new T(); }
 
         /// <summary>A new object of the collection; a child collection's object refers to its parent.</summary>
         public virtual T AddNew()
         {
-            T item = new T();
+            T item = NewItem();
             if (_parent != null)
             {
                 item.F(_parentColumn).ValueRaw = _parent.PrimaryKey.GetInt64();

@@ -2,6 +2,7 @@
 // delivery addresses. Called members only; kept in the SQLite store (customers in SLCustomerAccount, as the
 // data views read them).
 using System;
+using System.Collections.Generic;
 using Sage.Accounting.Common;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.SystemManager;
@@ -165,6 +166,13 @@ namespace Sage.Accounting.TradeLedger
         public TraderContact AddNew(Trader trader) { return AddNew(); }
     }
 
+    /// <summary>The contacts of one kind of trader, kept in that kind's table.</summary>
+    public class TraderContacts<TC> : TraderContacts where TC : TraderContact, new()
+    {
+        protected override IEnumerable<TraderContact> FindItems() { return Store.Find<TC>(Query); }
+        protected override TraderContact NewItem() { return new TC(); }
+    }
+
     /// <summary>The ledger's account-reference numbering.</summary>
     public abstract class TradeLedger : BusinessObject
     {
@@ -213,7 +221,7 @@ namespace Sage.Accounting.SalesLedger
         public override string TableName { get { return "SLCustomerContact"; } }
     }
 
-    public class CustomerContacts : TraderContacts { }
+    public class CustomerContacts : TraderContacts<CustomerContact> { }
 
     public class Customers : BusinessObjectCollection<Customer> { }
     public class CustomersFactory : CollectionFactory<Customers, CustomersFactory> { }
@@ -250,7 +258,7 @@ namespace Sage.Accounting.PurchaseLedger
         public override string TableName { get { return "PLSupplierContact"; } }
     }
 
-    public class SupplierContacts : TraderContacts { }
+    public class SupplierContacts : TraderContacts<SupplierContact> { }
 
     public class Suppliers : BusinessObjectCollection<Supplier> { }
     public class SuppliersFactory : CollectionFactory<Suppliers, SuppliersFactory> { }
