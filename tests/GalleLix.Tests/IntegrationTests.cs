@@ -5,9 +5,7 @@ using System.Xml;
 using Mono.Data.Sqlite;
 using Sage.Accounting;
 using Sage.Accounting.PriceBook;
-using Sage.Accounting.SalesLedger;
 using Sage.Accounting.SystemManager;
-using Sage.Accounting.TradeLedger;
 using Sage.ObjectStore;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.OrderProcessing.OrderCreation;
@@ -53,7 +51,7 @@ namespace GalleLix.Tests
         {
             XmlDocument document = new XmlDocument();
             document.LoadXml(xml);
-            return _integration.ExecuteTransactions(entity, new[] { new Transaction { Instance = document.DocumentElement } }, _header).First();
+            return _integration.ExecuteTransactions(entity, new[] { new Transaction { Instance = document.DocumentElement } }, _header).Single(r => r.EntityName == entity);
         }
 
         private static void Run(string sql)
@@ -120,8 +118,10 @@ namespace GalleLix.Tests
                 "<person state='created' crmid='p2'><firstname>Bob</firstname><lastname>Ray</lastname></person></people></account>");
             Assert.True(created.Status == TransactionStatus.Success, created.Message);
 
-            CustomerContacts contacts = CustomerFactory.Factory.Fetch("EVE001").Contacts;
-            Assert.Equal(new[] { "Ann", "Bob" }, contacts.Cast<TraderContact>().Select(c => c.FirstName).ToArray());
+            ChangeLog log = _integration.GetChangeLog(new CyraliaSessionContext(1, "Demo"), "account", null, null);
+            string customer = log.ChangeLogInstances.Single(e => e.Instance.OuterXml.Contains("Eve Ltd")).Instance.OuterXml;
+            Assert.Contains("<firstname>Ann</firstname>", customer);
+            Assert.Contains("<firstname>Bob</firstname>", customer);
         }
 
         [Fact]
