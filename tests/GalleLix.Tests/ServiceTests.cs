@@ -33,6 +33,7 @@ namespace GalleLix.Tests
             SoapSite.Post("SageSLX.asmx", "http://www.erp-vendor.example/", "HelloWorld", "");
             ObjectStoreDatabase.Path = System.IO.Path.Combine(SoapSite.Folder, "erp.sqlite");
             new Company { Name = "Demo" }.Update();
+            new Company { Name = "demodata_2" }.Update();
             ErpStore.SeedCustomerAccounts();
             Stock = new StockedCompany();
             SqliteConnection.ClearAllPools();
@@ -92,6 +93,19 @@ namespace GalleLix.Tests
                 "</Instance></OrderQuote>", Header(ns, "order"));
             Assert.Contains("<EntityName>orders</EntityName>", order);
             Assert.DoesNotContain("FatalError", order);
+        }
+
+        [Fact]
+        public void TheOrderSummaryOffersTheShippingAddressLineByLineWithItsPostcode()
+        {
+            Sage.Accounting.SalesLedger.Customer customer = _site.Stock.Customer;
+            customer.MainAddress.AddressLine1 = "4 Quay St";
+            customer.MainAddress.PostCode = "HU1 2AB";
+            customer.Update();
+            SqliteConnection.ClearAllPools();
+
+            string page = SoapSite.Get("FensaTec/Orders/Summary.aspx", "account_id=" + customer.PrimaryKey.GetInt64() + "&order_id=1");
+            Assert.Matches("<textarea [^>]*tx_shippingAddress[^>]*>\\s*4 Quay St(\\r?\\n){4}HU1 2AB</textarea>", page);
         }
 
         [Fact]
