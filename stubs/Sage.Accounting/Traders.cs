@@ -2,6 +2,7 @@
 // delivery addresses. Called members only; kept in the SQLite store (customers in SLCustomerAccount, as the
 // data views read them).
 using System;
+using System.Collections.Generic;
 using Sage.Accounting.Common;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.SystemManager;
@@ -59,6 +60,16 @@ namespace Sage.Accounting.TradeLedger
         }
 
         public abstract TraderContacts TraderContacts { get; }
+
+        /// <summary>The contacts of the trader; a new trader has its default contact, as the ERP gives it.</summary>
+        protected TC WithDefaultContact<TC>(TC contacts) where TC : TraderContacts
+        {
+            if (IsNew && contacts.IsEmpty)
+            {
+                contacts.AddNew().IsDefaultContact = true;
+            }
+            return contacts;
+        }
 
         public void SetDefaultContact(TraderContact contact)
         {
@@ -155,6 +166,13 @@ namespace Sage.Accounting.TradeLedger
         public TraderContact AddNew(Trader trader) { return AddNew(); }
     }
 
+    /// <summary>The contacts of one kind of trader, kept in that kind's table.</summary>
+    public class TraderContacts<TC> : TraderContacts where TC : TraderContact, new()
+    {
+        protected override IEnumerable<TraderContact> FindItems() { return Store.Find<TC>(Query); }
+        protected override TraderContact NewItem() { return new TC(); }
+    }
+
     /// <summary>The ledger's account-reference numbering.</summary>
     public abstract class TradeLedger : BusinessObject
     {
@@ -193,7 +211,7 @@ namespace Sage.Accounting.SalesLedger
         public string DefaultNominalCostCentre { get { return Get<string>(); } set { Set(value); } }
         public Customer CustomerDocumentTerms { get { return this; } }
         public long OrderValueDiscountID { get { return OrderValueDiscountDbKey; } }
-        public CustomerContacts Contacts { get { return Children<CustomerContacts>("SLCustomerAccountID"); } }
+        public CustomerContacts Contacts { get { return WithDefaultContact(Children<CustomerContacts>("SLCustomerAccountID")); } }
         public override TraderContacts TraderContacts { get { return Contacts; } }
         protected override string DeleteLogName { get { return Sage.Accounting.Integration.CRM.DeleteLog.DELMSG_CUSTOMERACCOUNT; } }
     }
@@ -203,7 +221,7 @@ namespace Sage.Accounting.SalesLedger
         public override string TableName { get { return "SLCustomerContact"; } }
     }
 
-    public class CustomerContacts : TraderContacts { }
+    public class CustomerContacts : TraderContacts<CustomerContact> { }
 
     public class Customers : BusinessObjectCollection<Customer> { }
     public class CustomersFactory : CollectionFactory<Customers, CustomersFactory> { }
@@ -230,7 +248,7 @@ namespace Sage.Accounting.PurchaseLedger
         public long PLSupplierAccount { get { return PrimaryKey.GetInt64(); } }
         public override string Reference { get { return Get<string>("SupplierAccountNumber"); } set { Set(value, "SupplierAccountNumber"); } }
         public override string Name { get { return Get<string>("SupplierAccountName"); } set { Set(value, "SupplierAccountName"); } }
-        public SupplierContacts Contacts { get { return Children<SupplierContacts>("PLSupplierAccountID"); } }
+        public SupplierContacts Contacts { get { return WithDefaultContact(Children<SupplierContacts>("PLSupplierAccountID")); } }
         public override TraderContacts TraderContacts { get { return Contacts; } }
         protected override string DeleteLogName { get { return Sage.Accounting.Integration.CRM.DeleteLog.DELMSG_SUPPLIERACCOUNT; } }
     }
@@ -240,7 +258,7 @@ namespace Sage.Accounting.PurchaseLedger
         public override string TableName { get { return "PLSupplierContact"; } }
     }
 
-    public class SupplierContacts : TraderContacts { }
+    public class SupplierContacts : TraderContacts<SupplierContact> { }
 
     public class Suppliers : BusinessObjectCollection<Supplier> { }
     public class SuppliersFactory : CollectionFactory<Suppliers, SuppliersFactory> { }
