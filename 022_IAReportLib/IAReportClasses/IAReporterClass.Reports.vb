@@ -297,6 +297,27 @@ Partial Public Class IAReporterClass
                 If r IsNot Nothing Then ShowAnalysisForm(id, r)
             Case "mnuExceptionStyle"
                 If r IsNot Nothing Then ShowExceptionStyle(r)
+            Case "mnuSaveReportConnection", "mnuChangeRepConnection"
+                ' Saved under the name given, or picked from the saved ones; the report then follows that file.
+                If r Is Nothing Then Return
+                Dim manager As frmConnectionManager = If(id = "mnuSaveReportConnection", New frmConnectionManager(r.connectionString, r.cubeName), New frmConnectionManager)
+                If manager.ShowDialog() <> DialogResult.OK OrElse manager.selectedConnection = "" Then Return
+                r.connectionFile = manager.selectedName
+                If id = "mnuChangeRepConnection" Then
+                    r.reconnect(manager.selectedConnection, manager.selectedCube)
+                    r.calculateReport()
+                End If
+                MainReport.saveInfo(GetConnectionSheet(), False)
+            Case "mnuBreakLink"
+                If r Is Nothing Then Return
+                r.connectionFile = ""
+                MainReport.saveInfo(GetConnectionSheet(), False)
+            Case "mnuSaveReportView"
+                ' The reports as they stand go into the connection sheet, and the workbook is saved (a new one into the local library, FileRoot).
+                If r Is Nothing Then Return
+                MainReport.saveInfo(GetConnectionSheet(), False)
+                Dim book As Workbook = TheApplication.ActiveWorkbook
+                If book.Path <> "" Then book.Save() Else book.SaveAs(IO.Path.Combine(IO.Path.GetDirectoryName(ConnectionsFolder()), book.Name & ".xls"))
             Case Else
                 ShowAdhocForm(-1)
         End Select

@@ -275,6 +275,8 @@ Public Class frmConnectionManager
     Public forEdit As Boolean
     Public selectedConnection As String = ""
     Public selectedCube As String = ""
+    ''' <summary>The name of the saved connection picked or saved.</summary>
+    Public selectedName As String = ""
     Private WithEvents lstConnections As ListBox = AddField("Connections", New ListBox, 100)
     Private edtName As TextBox = AddField("Name", New TextBox)
     Private edtConnection As TextBox = AddField("Connection", New TextBox)
@@ -290,12 +292,28 @@ Public Class frmConnectionManager
         If lstConnections.Items.Count > 0 Then lstConnections.SelectedIndex = 0
     End Sub
 
+    ''' <summary>The manager opened on a report's connection, to save it under the name given.</summary>
+    Public Sub New(ByVal connection As String, ByVal cube As String)
+        Me.New()
+        edtName.Text = cube
+        edtConnection.Text = connection
+        edtCube.Text = cube
+    End Sub
+
+    ''' <summary>A saved connection's string and cube, or Nothing when there is no such file.</summary>
+    Public Shared Function ReadConnection(ByVal name As String) As String()
+        Dim file As String = IO.Path.Combine(IAReporterClass.ConnectionsFolder(), name & ".conn")
+        If Not IO.File.Exists(file) Then Return Nothing
+        Dim lines As String() = IO.File.ReadAllLines(file)
+        Return New String() {lines(0), If(lines.Length > 1, lines(1), "")}
+    End Function
+
     Private Sub lstConnections_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lstConnections.SelectedIndexChanged
         If lstConnections.SelectedItem Is Nothing Then Return
-        Dim lines As String() = IO.File.ReadAllLines(IO.Path.Combine(IAReporterClass.ConnectionsFolder(), CStr(lstConnections.SelectedItem) & ".conn"))
+        Dim saved As String() = ReadConnection(CStr(lstConnections.SelectedItem))
         edtName.Text = CStr(lstConnections.SelectedItem)
-        edtConnection.Text = lines(0)
-        edtCube.Text = If(lines.Length > 1, lines(1), "")
+        edtConnection.Text = saved(0)
+        edtCube.Text = saved(1)
     End Sub
 
     Private Sub butOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles butOK.Click
@@ -305,6 +323,7 @@ Public Class frmConnectionManager
         End If
         selectedConnection = edtConnection.Text
         selectedCube = edtCube.Text
+        selectedName = edtName.Text.Trim()
     End Sub
 End Class
 

@@ -6,7 +6,7 @@ Imports Microsoft.Office.Interop.Excel
 ''' The reports of the workbook: the live sub-reports (queries), the reporting-services reports, the
 ''' workbook's password. The connection sheet keeps them with the workbook: one column per report,
 ''' row 1 the report's name (see 022's deleteQueryFromHSheet), then its sheet, top-left cell, title,
-''' connection, cube, flags and the command as XML.
+''' connection, cube, flags, the command as XML and the saved connection it follows.
 ''' </summary>
 Public Class clsMainReport
 
@@ -18,7 +18,7 @@ Public Class clsMainReport
     Public reportSetMembers As New List(Of String)
 
     Private Const RowName As Integer = 1, RowSheet As Integer = 2, RowTop As Integer = 3, RowLeft As Integer = 4, RowTitle As Integer = 5
-    Private Const RowConnection As Integer = 6, RowCube As Integer = 7, RowFlags As Integer = 8, RowCommand As Integer = 9
+    Private Const RowConnection As Integer = 6, RowCube As Integer = 7, RowFlags As Integer = 8, RowCommand As Integer = 9, RowConnectionFile As Integer = 10
 
     Public Sub Add(ByVal report As clsSubReport)
         If reports.Count = 0 Then report.isMain = True
@@ -137,6 +137,7 @@ Public Class clsMainReport
             sheet.Cells(RowCube, column).Value = r.cubeName
             sheet.Cells(RowFlags, column).Value = String.Join(";", r.isMain, r.dataOnly, CInt(r.drillMode), CInt(r.theReportType), r.cubeFormats)
             sheet.Cells(RowCommand, column).Value = IO.File.ReadAllText(tempFile)
+            sheet.Cells(RowConnectionFile, column).Value = r.connectionFile
             IO.File.Delete(tempFile)
             column += 1
         Next
@@ -157,6 +158,10 @@ Public Class clsMainReport
             r.title = CStr(If(sheet.Cells(RowTitle, column).Value, ""))
             r.connectionString = CStr(sheet.Cells(RowConnection, column).Value)
             r.cubeName = CStr(sheet.Cells(RowCube, column).Value)
+            ' A report that follows its saved connection connects as the file says now.
+            r.connectionFile = CStr(If(sheet.Cells(RowConnectionFile, column).Value, ""))
+            Dim saved As String() = If(r.connectionFile = "", Nothing, frmConnectionManager.ReadConnection(r.connectionFile))
+            If saved IsNot Nothing Then r.connectionString = saved(0) : r.cubeName = saved(1)
             Dim flags As String() = CStr(sheet.Cells(RowFlags, column).Value).Split(";"c)
             r.isMain = CBool(flags(0))
             r.dataOnly = CBool(flags(1))

@@ -28,6 +28,8 @@ Public Class clsSubReport
     Public leftColumn As Integer = 1
     Public connectionString As String = ""
     Public cubeName As String = ""
+    ''' <summary>The saved connection (FileRoot\connections\name.conn) the report follows when its workbook opens; "" for none.</summary>
+    Public connectionFile As String = ""
     Public isMain As Boolean
     Public Command_Renamed As IACommand
     Public dataOnly As Boolean
@@ -225,8 +227,15 @@ Public Class clsSubReport
         restore(redoStack.Pop())
     End Sub
 
-    Private Sub restore(ByVal xml As String)
-        Dim s As IASession = session
+    ''' <summary>The report's command on another connection (a cube of the same dimensions), run when next drawn.</summary>
+    Public Sub reconnect(ByVal newConnection As String, ByVal newCube As String)
+        connectionString = newConnection
+        cubeName = newCube
+        restore(commandXml(), IAReporterClass.OpenSession(newConnection, newCube))
+    End Sub
+
+    Private Sub restore(ByVal xml As String, Optional ByVal s As IASession = Nothing)
+        If s Is Nothing Then s = session
         Command_Renamed = New IACommand()
         Command_Renamed.Session = s
         Command_Renamed.LoadXML(xml)

@@ -50,6 +50,9 @@ namespace Microsoft.Office.Interop.Excel
             Saved = true;
         }
 
+        /// <summary>Saves the workbook to its own file (one SaveAs or Open gave it).</summary>
+        public void Save() { SaveAs(FullName); }
+
         public void SaveCopyAs(object Filename) { WorkbookFile.Save(this, System.IO.Path.GetFullPath(Convert.ToString(Filename))); }
 
         public void Close([Optional] object SaveChanges)
