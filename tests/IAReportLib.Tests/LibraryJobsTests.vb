@@ -114,6 +114,36 @@ Public Class LibraryJobsTests
     End Sub
 
     <Fact>
+    Public Sub ReportWhoseLinkIsBrokenKeepsItsConnectionWhenTheFileChanges()
+        WithReportAndServers(
+            Sub(addIn, excel)
+                ReportJobsTests.AnswerDialogs(Sub() addIn.NewReport(New Control("mnuSaveReportConnection")), Sub(d) d.Controls.OfType(Of TextBox)().First().Text = "Linked")
+                addIn.NewReport(New Control("mnuBreakLink"))
+                File.WriteAllLines(Path.Combine(Library, "connections", "Linked.conn"), New String() {ReportJobsTests.OtherCubeConnection(), "Budget"})
+                Assert.Empty(AnswerStore(Sub() addIn.NewReport(New Control("mnuSave")), False))
+                ReopenAndDraw(addIn, excel, False)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SavedReportViewIsShownWhenTheWorkbookIsOpenedAgain()
+        WithReportAndServers(
+            Sub(addIn, excel)
+                Dim sheet As Excel.Worksheet = NavigationJobsTests.SelectYearSlice(excel)
+                addIn.RibbonDoPageMemberChange(New Control("mnuNavMember"), "2024")
+                sheet.Range("A1").Select()
+                addIn.NewReport(New Control("mnuSaveReportView"))
+                Assert.True(File.Exists(Path.Combine(Library, "Book1.xls")))
+                excel.ActiveWorkbook.Close()
+                IAReporterClass.MainReport = Nothing
+                Assert.Empty(AnswerStore(Sub() addIn.NewReport(New Control("mnuOpenRep")), False, "Book1.xls"))
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A1:C3").Value = Nothing
+                addIn.EditReport(New Control("mnuRedrawRep"))
+                Assert.Equal(New Object(,) {{"Bikes", 350.5, 3.0}, {"Parts", Nothing, Nothing}}, ReportJobsTests.Cells(excel, "A2:C3"))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ReportIsSavedToTheCentralLibraryAndOpenedFromIt()
         WithReportAndServers(
             Sub(addIn, excel)

@@ -12,7 +12,7 @@ Imports Control = IAReportLib.Tests.ReportJobsTests.Control
 Public Class NavigationJobsTests
 
     ''' <summary>The year goes to the report's filter in the layout pane; E1 holds its page formula and is selected.</summary>
-    Private Shared Function SelectYearSlice(ByVal excel As Excel.Application) As Excel.Worksheet
+    Friend Shared Function SelectYearSlice(ByVal excel As Excel.Application) As Excel.Worksheet
         Dim pane As frmLayout = IAReporterClass.TheAdHocForm
         pane.lstFilter.SelectedItem = "[Year]"
         pane.butToFilter.PerformClick()

@@ -231,4 +231,36 @@ Public Class ReportJobsTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub SavedReportConnectionIsListedAndOpenedByNewReport()
+        WithNewReport(
+            Sub(addIn, excel)
+                ' Without the library's own connection, the dialog holds only the report's.
+                IO.File.Delete(IO.Path.Combine(IAReporterClass.ConnectionsFolder(), "Shop.conn"))
+                AnswerDialogs(Sub() addIn.NewReport(New Control("mnuSaveReportConnection")), Sub(d) d.Controls.OfType(Of TextBox)().First().Text = "Copy")
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("E1").Select()
+                Dim listed As Object() = Nothing
+                AnswerDialogs(Sub() addIn.NewReport(New Control("mnuNewRep")), Sub(d) listed = d.Controls.OfType(Of ListBox)().Single().Items.Cast(Of Object)().ToArray())
+                Assert.Equal(New Object() {"Copy"}, listed)
+                Assert.Equal(450.5, CType(excel.ActiveSheet, Excel.Worksheet).Range("F2").Value)
+            End Sub)
+    End Sub
+
+    ''' <summary>A second cube: the stand-in cube named Budget, with another amount for the mountain bikes; its connection string.</summary>
+    Friend Shared Function OtherCubeConnection() As String
+        Dim cube As String = IO.Path.Combine(IO.Path.GetTempPath(), "IAReportLibTests", "Budget.cube.xml")
+        IO.File.WriteAllText(cube, IO.File.ReadAllText(CubeFile).Replace("Amount=""200.5""", "Amount=""300""").Replace("Cube Name=""Sales""", "Cube Name=""Budget"""))
+        Return "Provider=MSOLAP.2;Data Source=" & cube & ";Initial Catalog=Shop"
+    End Function
+
+    <Fact>
+    Public Sub ChangedReportConnectionRunsTheReportOnTheOtherCube()
+        WithNewReport(
+            Sub(addIn, excel)
+                IO.File.WriteAllLines(IO.Path.Combine(IAReporterClass.ConnectionsFolder(), "Budget.conn"), New String() {OtherCubeConnection(), "Budget"})
+                AnswerDialogs(Sub() addIn.NewReport(New Control("mnuChangeRepConnection")), Sub(d) d.Controls.OfType(Of ListBox)().Single().SelectedItem = "Budget")
+                Assert.Equal(New Object(,) {{"Bikes", 550.0, 4.0}, {"Parts", 12.0, 4.0}}, Cells(excel, "A2:C3"))
+            End Sub)
+    End Sub
+
 End Class
