@@ -13,7 +13,7 @@ Imports Control = IAReportLib.Tests.ReportJobsTests.Control
 Public Class NavigationJobsTests
 
     ''' <summary>The cell of the year's page member, B1 as the report is drawn, is selected.</summary>
-    Private Shared Function SelectYearSlice(ByVal excel As Excel.Application) As Excel.Worksheet
+    Friend Shared Function SelectYearSlice(ByVal excel As Excel.Application) As Excel.Worksheet
         Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
         Assert.Equal("=PAGEVALUE(""Query1"",""[Year]"")", sheet.Range("B1").Formula)
         sheet.Range("B1").Select()
