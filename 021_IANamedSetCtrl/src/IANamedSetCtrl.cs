@@ -130,8 +130,8 @@ namespace IANamedSetCtrl
 		}
 
 		/// <summary>
-		/// Assigning null is ignored. TheHierarchy must be set first, because its name is passed to
-		/// the editor's connect call.
+		/// Assigning null is ignored. TheHierarchy must be set first, because the editor is connected
+		/// to its dimension alone.
 		/// </summary>
 		public IANamedSet theSet
 		{
@@ -146,7 +146,7 @@ namespace IANamedSetCtrl
 					p_theSet = value;
 					edtSetName.Text = p_theSet.Caption;
 					iamdx.theMDX = p_theSet.ExpressionString;
-					iamdx.connect(p_theSet.Session, p_theHierarchy.Name);
+					iamdx.connect(p_theSet.Session, p_theHierarchy.Dimension.Name);
 				}
 			}
 		}

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using IAEngine.IAEngineEnum;
 using IAEngine.IAUserCommand;
@@ -92,7 +93,26 @@ namespace IADimensionTree.Tests
                 .OfType<Button>().First(b => b.Text.Replace("&", "") == text).PerformClick();
         }
 
-        // Runs act on the dialog of type T once the caller has opened it modally.
+        // Drags the node of the editor's tree (trvCube or trvFunctions) into its text at the caret, as
+        // the mouse does; the tree's DoDragDrop loop waits for a real button, so the item it would carry
+        // is handed on as its ItemDrag handler does.
+        public static void Drag(TalteTo.TalteTo editor, string tree, TreeNode node, int caret)
+        {
+            Control edt = editor.Controls.Find("edtMDX", true)[0];
+            ((RichTextBox)edt).SelectionStart = caret;
+            Raise(editor.Controls.Find(tree, true)[0], "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0));
+            typeof(TalteTo.TalteTo).GetField("dragItem", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(editor, node.Tag);
+            DragEventArgs e = new DragEventArgs(new DataObject(node.Tag), 1, 0, 0, DragDropEffects.All, DragDropEffects.Copy);
+            Raise(edt, "OnDragEnter", e);
+            Raise(edt, "OnDragDrop", e);
+        }
+
+        static void Raise(Control c, string on, EventArgs e)
+        {
+            c.GetType().GetMethod(on, BindingFlags.NonPublic | BindingFlags.Instance, null, new[] { e.GetType() }, null).Invoke(c, new object[] { e });
+        }
+
+        // Runs act on the dialog of type T once the caller has opened it modally; a failing act closes it.
         public static void OnDialog<T>(Action<T> act) where T : Form
         {
             Timer t = new Timer();
@@ -102,7 +122,7 @@ namespace IADimensionTree.Tests
                 T f = Application.OpenForms.OfType<T>().FirstOrDefault(x => x.Visible);
                 if (f == null) return;
                 t.Stop();
-                try { act(f); } catch (Exception e) { Messages.Add(e.ToString()); }
+                try { act(f); } catch (Exception e) { Messages.Add(e.ToString()); f.Close(); }
             };
             t.Start();
         }

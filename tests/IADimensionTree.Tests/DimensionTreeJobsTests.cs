@@ -125,10 +125,17 @@ namespace IADimensionTree.Tests
             ControlHost.OnDialog<frmNamedSet>(d =>
             {
                 d.Controls.Find("edtSetName", true)[0].Text = "Cycles";
-                ControlHost.Find<TalteTo.TalteTo>(d).theMDX = "{[Product].[Bikes].Children}";
+                TalteTo.TalteTo editor = ControlHost.Find<TalteTo.TalteTo>(d);
+                editor.theMDX = "{.Children}";
+                TreeNode product = ((TreeView)d.Controls.Find("trvCube", true)[0]).Nodes[0].Nodes.Cast<TreeNode>().Single();
+                Assert.Equal("Product", product.Text);
+                TreeNode all = product.Nodes[0].Nodes[0].Nodes[0];
+                all.Expand();
+                ControlHost.Drag(editor, "trvCube", all.Nodes.Cast<TreeNode>().First(n => n.Text == "Bikes"), 1);
                 ControlHost.Click(d, "OK");
             });
             Menu("Edit", setNode);
+            Assert.Empty(ControlHost.Messages);
             IANamedSet set = h.Session.NamedSets["Cycles"];
             Assert.Equal("{[Product].[Bikes].Children}", set.ExpressionString);
             Assert.Same(set, setNode.Tag);
