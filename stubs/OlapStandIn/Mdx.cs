@@ -183,12 +183,25 @@ namespace OlapStandIn
     /// <summary>One MDX statement run against the session's current catalog.</summary>
     public partial class MdxQuery
     {
-        public static readonly string[] FunctionNames =
+        /// <summary>
+        /// The functions run here as the FUNCTIONS rowset lists them: name | interface, the kind of value it
+        /// gives (the category 015 files it under) | parameter list, "(none)" for a method that takes none.
+        /// </summary>
+        public static readonly string[] Functions =
         {
-            "MEMBERS", "ALLMEMBERS", "CHILDREN", "SIBLINGS", "PARENT", "FIRSTCHILD", "LASTCHILD", "CURRENTMEMBER", "DEFAULTMEMBER",
-            "NAME", "UNIQUENAME", "CAPTION", "PROPERTIES", "CROSSJOIN", "NONEMPTYCROSSJOIN", "UNION", "EXCEPT", "INTERSECT", "DISTINCT",
-            "HIERARCHIZE", "FILTER", "SUBSET", "HEAD", "TAIL", "TOPCOUNT", "BOTTOMCOUNT", "ORDER", "DESCENDANTS", "ADDCALCULATEDMEMBERS",
-            "IIF", "ISEMPTY", "COUNT", "SUM", "AVG", "MIN", "MAX", "AGGREGATE", "INSTR", "LCASE"
+            "MEMBERS|Set|(none)", "ALLMEMBERS|Set|(none)", "CHILDREN|Set|(none)", "SIBLINGS|Set|(none)",
+            "CROSSJOIN|Set|Set1, Set2", "NONEMPTYCROSSJOIN|Set|Set1, Set2", "UNION|Set|Set1, Set2[, ALL]", "EXCEPT|Set|Set1, Set2",
+            "INTERSECT|Set|Set1, Set2", "DISTINCT|Set|Set", "HIERARCHIZE|Set|Set[, POST]", "FILTER|Set|Set, Logical_Expression",
+            "SUBSET|Set|Set, Start[, Count]", "HEAD|Set|Set[, Count]", "TAIL|Set|Set[, Count]", "TOPCOUNT|Set|Set, Count[, Numeric_Expression]",
+            "BOTTOMCOUNT|Set|Set, Count[, Numeric_Expression]", "ORDER|Set|Set, Value_Expression[, ASC | DESC | BASC | BDESC]",
+            "DESCENDANTS|Set|Member[, Level[, Flag]]", "ADDCALCULATEDMEMBERS|Set|Set",
+            "PARENT|Member|(none)", "FIRSTCHILD|Member|(none)", "LASTCHILD|Member|(none)", "LEAD|Member|Index", "LAG|Member|Index",
+            "CURRENTMEMBER|Member|(none)", "DEFAULTMEMBER|Member|(none)", "DIMENSION|Dimension|(none)", "HIERARCHY|Hierarchy|(none)",
+            "LEVEL|Level|(none)", "NAME|String|(none)", "UNIQUENAME|String|(none)", "CAPTION|String|(none)", "PROPERTIES|String|Property_Name",
+            "LCASE|String|String", "ORDINAL|Numeric|(none)", "VALUE|Numeric|(none)", "INSTR|Numeric|[Start, ]String1, String2",
+            "COUNT|Numeric|Set[, EXCLUDEEMPTY]", "SUM|Numeric|Set[, Numeric_Expression]", "AVG|Numeric|Set[, Numeric_Expression]",
+            "MIN|Numeric|Set[, Numeric_Expression]", "MAX|Numeric|Set[, Numeric_Expression]", "AGGREGATE|Numeric|Set[, Numeric_Expression]",
+            "IIF|Numeric|Logical_Expression, True_Expression, False_Expression", "ISEMPTY|Logical|Value_Expression"
         };
 
         readonly OlapSession session;

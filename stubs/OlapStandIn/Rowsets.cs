@@ -183,8 +183,8 @@ namespace OlapStandIn
                         yield return new object[] { c.Catalog.Name, null, c.Name, c.Name, c.Description, false, c.Name };
                     break;
                 case "FUNCTIONS":
-                    foreach (string f in MdxQuery.FunctionNames)
-                        yield return new object[] { f, null, null, 0, 1, null, "MDX" };
+                    foreach (string[] f in MdxQuery.Functions.Select(x => x.Split('|')))
+                        yield return new object[] { f[0], null, f[2], 0, 1, f[1], "MDX" };
                     break;
                 case "SETS":
                     foreach (OlapCube c in Cubes(R))

@@ -93,6 +93,26 @@ namespace IADimensionTree.Tests
         }
 
         [Fact]
+        public void FunctionsAreListedByCategoryAndDropWithTheirParameters()
+        {
+            string[] categories = null;
+            string text = null;
+            ControlHost.OnDialog<frmMDX>(d =>
+            {
+                TreeView functions = (TreeView)d.Controls.Find("trvFunctions", true)[0];
+                categories = functions.Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray();
+                d.talteTo1.theMDX = "";
+                ControlHost.Drag(d.talteTo1, "trvFunctions", functions.Nodes.Cast<TreeNode>().First(n => n.Text == "Set").Nodes.Cast<TreeNode>().First(n => n.Text == "TOPCOUNT"), 0);
+                text = d.talteTo1.theMDX;
+                ControlHost.Click(d, "Cancel");
+            });
+            Menu("MDX Selection", Node("All Product", "Parts"));
+            Assert.Empty(ControlHost.Messages);
+            Assert.Equal(new[] { "Set", "Member", "Dimension", "Hierarchy", "Level", "String", "Numeric", "Logical" }, categories);
+            Assert.Equal(" TOPCOUNT(Set, Count[, Numeric_Expression]) ", text);
+        }
+
+        [Fact]
         public void NewCalculationIsMadeThroughTheCalculatedMemberDialog()
         {
             ControlHost.OnDialog<frmCalcMem>(d =>
