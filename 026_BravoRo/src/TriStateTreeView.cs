@@ -54,9 +54,9 @@ namespace BravoRo
 					renderer.SetParameters(VisualStyleElement.Button.CheckBox.UncheckedNormal);
 					renderer.DrawBackground(g, bounds);
 				}
-				// The same bitmap is drawn over and added again; each Add stores the image as it
-				// is at that moment.
-				StateImageList.Images.Add(bitmap, Color.Transparent);
+				// The same bitmap is drawn over for each state, and the image list keeps the image
+				// it is given, not a copy: so each state goes in as a bitmap of its own.
+				StateImageList.Images.Add((Bitmap)bitmap.Clone(), Color.Transparent);
 
 				if (renderer == null)
 					ControlPaint.DrawMixedCheckBox(g, bounds, ButtonState.Checked);
@@ -65,7 +65,7 @@ namespace BravoRo
 					renderer.SetParameters(VisualStyleElement.Button.CheckBox.CheckedNormal);
 					renderer.DrawBackground(g, bounds);
 				}
-				StateImageList.Images.Add(bitmap, Color.Transparent);
+				StateImageList.Images.Add((Bitmap)bitmap.Clone(), Color.Transparent);
 
 				if (renderer == null)
 					ControlPaint.DrawMixedCheckBox(g, bounds, ButtonState.Pushed);
@@ -74,7 +74,7 @@ namespace BravoRo
 					renderer.SetParameters(VisualStyleElement.Button.CheckBox.MixedNormal);
 					renderer.DrawBackground(g, bounds);
 				}
-				StateImageList.Images.Add(bitmap, Color.Transparent);
+				StateImageList.Images.Add((Bitmap)bitmap.Clone(), Color.Transparent);
 			}
 		}
 

@@ -1,3 +1,5 @@
+using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 using Xunit;
 
@@ -48,6 +50,20 @@ namespace BravoRo.Tests
                 tree.SetNodeState(root, CheckState.Unchecked);
                 Assert.Empty(tree.CheckedLeafNodes);
                 Assert.Equal(4, tree.AllLeafNodes.Count);
+            }
+        }
+
+        [Fact]
+        public void TheThreeCheckStatesHaveTheirOwnPictures()
+        {
+            using (Form form = new Form())
+            {
+                TriStateTreeView tree = new TriStateTreeView();
+                form.Controls.Add(tree);
+                form.Show();
+                string[] pictures = tree.StateImageList.Images.Cast<Image>().Select(i => new Bitmap(i)).Select(b =>
+                    string.Join(",", Enumerable.Range(0, b.Width * b.Height).Select(k => b.GetPixel(k % b.Width, k / b.Width).ToArgb()))).ToArray();
+                Assert.Equal(3, pictures.Distinct().Count());
             }
         }
 
