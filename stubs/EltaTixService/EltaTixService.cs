@@ -47,7 +47,8 @@ namespace EltaTixServer
         StringWriter sw = new StringWriter();
         using (XmlWriter w = XmlWriter.Create(sw, new XmlWriterSettings { OmitXmlDeclaration = true }))
           _xs.Serialize(w, _e);
-        File.AppendAllText(LogFile, sw + Environment.NewLine);
+        // Line breaks in the event's text go in as character references, so the event stays one line.
+        File.AppendAllText(LogFile, sw.ToString().Replace("\r", "&#xD;").Replace("\n", "&#xA;") + Environment.NewLine);
       }
     }
 

@@ -2,12 +2,41 @@ using System;
 using System.IO;
 using DrameVo;
 using EltaTix;
+using IAEngine.AlteRo.Tests;
 using IAServiceCore;
+using Microsoft.Win32;
 using Xunit;
 
 namespace DrameVo.Tests
 {
-    public class IALogTests
+    // The stand-in log service hosted in this process, and what 019 finds it and its file by: the first
+    // *.cfg under <FileRoot>/Config naming its address, and LocalLogFile. The values are put back after.
+    public class LogService : IDisposable
+    {
+        static readonly string[] Seeded = { "FileRoot", "LocalLogFile" };
+        readonly object[] old = new object[Seeded.Length];
+
+        public LogService()
+        {
+            RegistryKey key = IAService.OurRootKey.CreateSubKey(IAService.OurKey);
+            for (int i = 0; i < Seeded.Length; i++) old[i] = key.GetValue(Seeded[i]);
+            string root = Path.Combine(Path.GetTempPath(), "DrameVoTests");
+            Directory.CreateDirectory(Path.Combine(root, "Config"));
+            ReportServerHost.Start("/IALoggingService");
+            File.WriteAllText(Path.Combine(root, "Config", "services.cfg"), ReportServerHost.Url + "/EltaTixService.asmx\n");
+            key.SetValue("FileRoot", root);
+            key.SetValue("LocalLogFile", Path.Combine(root, "Log"));
+        }
+
+        public void Dispose()
+        {
+            RegistryKey key = IAService.OurRootKey.CreateSubKey(IAService.OurKey);
+            for (int i = 0; i < Seeded.Length; i++)
+                if (old[i] == null) key.DeleteValue(Seeded[i], false); else key.SetValue(Seeded[i], old[i]);
+        }
+    }
+
+    public class IALogTests : IClassFixture<LogService>
     {
         // Mono's default hash codes may be negative, which the dump's code markers don't take.
         class Node
@@ -21,11 +50,6 @@ namespace DrameVo.Tests
         [Fact]
         public void EventsAreAppendedToTheDailyLocalFile()
         {
-            // The same values the IAServiceCore tests seed.
-            string root = Path.Combine(Path.GetTempPath(), "IAStoreTests");
-            var key = IAService.OurRootKey.CreateSubKey(IAService.OurKey);
-            key.SetValue("FileRoot", root);
-            key.SetValue("LocalLogFile", Path.Combine(root, "Log"));
             string mark = Guid.NewGuid().ToString("N");
 
             IALog.Debug("debug " + mark, "DrameVo.Tests");
@@ -35,6 +59,20 @@ namespace DrameVo.Tests
             Assert.Contains("DBUG;;DrameVo.Tests;", text);
             Assert.Contains(";debug " + mark + ";", text);
             Assert.Contains("MDXSchema;;DrameVo.Tests;" + System.Net.Dns.GetHostName(), text);
+        }
+
+        [Fact]
+        public void SendingAndReadingGoOnAfterAnExceptionEvent()
+        {
+            string mark = Guid.NewGuid().ToString("N");
+            // The event carries the stack of its caller, one line a frame.
+            IALog.SendException("failed " + mark, "boom");
+            IALog.Stat("after " + mark);
+
+            LogEvent[] last = IALog.LastEvents(2);
+            Assert.Equal("failed " + mark, last[0].Message);
+            Assert.Contains("\n  at DrameVo.Tests.IALogTests.SendingAndReadingGoOnAfterAnExceptionEvent", last[0].ExStack);
+            Assert.Equal("after " + mark, last[1].Message);
         }
 
         [Fact]

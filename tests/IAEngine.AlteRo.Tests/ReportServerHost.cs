@@ -11,9 +11,10 @@ namespace IAEngine.AlteRo.Tests
 {
     /// <summary>
     /// The stand-in report server (stubs/ReportServer: its .asmx, web.config and assemblies, copied
-    /// beside the tests) hosted by ASP.NET in this process, reached over HTTP on 127.0.0.1 through an
-    /// HttpListener that hands each request to it, so the engine's SOAP client calls it as it calls
-    /// the web host. Catalog is the folder that holds its items.
+    /// beside the tests; or another stand-in web service under its own virtual path) hosted by ASP.NET
+    /// in this process, reached over HTTP on 127.0.0.1 through an HttpListener that hands each request
+    /// to it, so the engine's SOAP client calls it as it calls the web host. Catalog is the folder that
+    /// holds its items.
     /// </summary>
     public class ReportServerHost : MarshalByRefObject
     {
@@ -22,8 +23,9 @@ namespace IAEngine.AlteRo.Tests
         public static string Url;
         public static string Catalog;
         static int _port;
+        static string _vpath;
 
-        public static void Start()
+        public static void Start(string vpath = "/ReportServer")
         {
             if (_site != null) return;
             string test = AppDomain.CurrentDomain.BaseDirectory;
@@ -41,8 +43,9 @@ namespace IAEngine.AlteRo.Tests
             free.Start();
             _port = ((IPEndPoint)free.LocalEndpoint).Port;
             free.Stop();
-            Url = "http://127.0.0.1:" + _port + "/ReportServer";
-            _site = (ReportServerHost)ApplicationHost.CreateApplicationHost(typeof(ReportServerHost), "/ReportServer", dir);
+            _vpath = vpath;
+            Url = "http://127.0.0.1:" + _port + vpath;
+            _site = (ReportServerHost)ApplicationHost.CreateApplicationHost(typeof(ReportServerHost), vpath, dir);
             _site.Port = _port;
             _listener = new HttpListener();
             _listener.Prefixes.Add(Url + "/");
@@ -64,7 +67,7 @@ namespace IAEngine.AlteRo.Tests
                 c.Request.InputStream.CopyTo(body);
                 int status;
                 string type;
-                byte[] answer = _site.Process(c.Request.Url.AbsolutePath.Substring("/ReportServer/".Length), c.Request.Url.Query.TrimStart('?'),
+                byte[] answer = _site.Process(c.Request.Url.AbsolutePath.Substring(_vpath.Length + 1), c.Request.Url.Query.TrimStart('?'),
                     c.Request.HttpMethod, c.Request.ContentType, c.Request.Headers["SOAPAction"], body.ToArray(), out status, out type);
                 c.Response.StatusCode = status;
                 if (type != null) c.Response.ContentType = type;
