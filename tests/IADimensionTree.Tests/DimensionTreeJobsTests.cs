@@ -93,6 +93,26 @@ namespace IADimensionTree.Tests
         }
 
         [Fact]
+        public void FunctionsAreListedByCategoryAndDropWithTheirParameters()
+        {
+            string[] categories = null;
+            string text = null;
+            ControlHost.OnDialog<frmMDX>(d =>
+            {
+                TreeView functions = (TreeView)d.Controls.Find("trvFunctions", true)[0];
+                categories = functions.Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray();
+                d.talteTo1.theMDX = "";
+                ControlHost.Drag(d.talteTo1, "trvFunctions", functions.Nodes.Cast<TreeNode>().First(n => n.Text == "Set").Nodes.Cast<TreeNode>().First(n => n.Text == "TOPCOUNT"), 0);
+                text = d.talteTo1.theMDX;
+                ControlHost.Click(d, "Cancel");
+            });
+            Menu("MDX Selection", Node("All Product", "Parts"));
+            Assert.Empty(ControlHost.Messages);
+            Assert.Equal(new[] { "Set", "Member", "Dimension", "Hierarchy", "Level", "String", "Numeric", "Logical" }, categories);
+            Assert.Equal(" TOPCOUNT(Set, Count[, Numeric_Expression]) ", text);
+        }
+
+        [Fact]
         public void NewCalculationIsMadeThroughTheCalculatedMemberDialog()
         {
             ControlHost.OnDialog<frmCalcMem>(d =>
@@ -125,10 +145,17 @@ namespace IADimensionTree.Tests
             ControlHost.OnDialog<frmNamedSet>(d =>
             {
                 d.Controls.Find("edtSetName", true)[0].Text = "Cycles";
-                ControlHost.Find<TalteTo.TalteTo>(d).theMDX = "{[Product].[Bikes].Children}";
+                TalteTo.TalteTo editor = ControlHost.Find<TalteTo.TalteTo>(d);
+                editor.theMDX = "{.Children}";
+                TreeNode product = ((TreeView)d.Controls.Find("trvCube", true)[0]).Nodes[0].Nodes.Cast<TreeNode>().Single();
+                Assert.Equal("Product", product.Text);
+                TreeNode all = product.Nodes[0].Nodes[0].Nodes[0];
+                all.Expand();
+                ControlHost.Drag(editor, "trvCube", all.Nodes.Cast<TreeNode>().First(n => n.Text == "Bikes"), 1);
                 ControlHost.Click(d, "OK");
             });
             Menu("Edit", setNode);
+            Assert.Empty(ControlHost.Messages);
             IANamedSet set = h.Session.NamedSets["Cycles"];
             Assert.Equal("{[Product].[Bikes].Children}", set.ExpressionString);
             Assert.Same(set, setNode.Tag);
