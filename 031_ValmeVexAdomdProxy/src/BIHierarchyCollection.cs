@@ -16,7 +16,7 @@ namespace ValmeVex.AdomdProxy
 		{
 			get
 			{
-				base.ReadAllData(false);
+				ReadAllData(false);
 				return base.IndexedCollection[index];
 			}
 		}

@@ -24,7 +24,7 @@ namespace ValmeVex.AdomdProxy
 			{
 				// A positional read needs every level loaded first, so that the indexes match the
 				// server order.
-				base.ReadAllData(false);
+				ReadAllData(false);
 				return base.IndexedCollection[index];
 			}
 		}
