@@ -37,7 +37,7 @@ namespace Sage.MMSAdmin.WebService.Tests
             int port = ((IPEndPoint)listener.LocalEndpoint).Port;
             listener.Stop();
             string url = "http://127.0.0.1:" + port + "/cyralia/CyraliaAdminService.asmx";
-            WebHost(root, site, "start -p " + port + " /cyralia:" + site);
+            WebHost(root, "start -p " + port + " /cyralia:" + site);
             try
             {
                 Assert.Contains("<ConfigDBParametersGetResult>localhost</ConfigDBParametersGetResult><DB>CyraliaConfig</DB>", Soap(url, "ConfigDBParametersGet", ""));
@@ -52,15 +52,13 @@ namespace Sage.MMSAdmin.WebService.Tests
             }
             finally
             {
-                WebHost(root, site, "stop -p " + port);
+                WebHost(root, "stop -p " + port);
             }
         }
 
-        static void WebHost(string root, string site, string arguments)
+        static void WebHost(string root, string arguments)
         {
-            var start = new ProcessStartInfo("bash", Path.Combine(root, "stubs", "WebHost", "run") + " " + arguments) { UseShellExecute = false };
-            start.EnvironmentVariables["WEBHOST_DIR"] = site + ".host";
-            using (Process host = Process.Start(start))
+            using (Process host = Process.Start(new ProcessStartInfo("bash", Path.Combine(root, "stubs", "WebHost", "run") + " " + arguments) { UseShellExecute = false }))
                 Assert.True(host.WaitForExit(60000));
         }
 
