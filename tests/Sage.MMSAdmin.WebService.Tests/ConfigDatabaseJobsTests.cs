@@ -23,14 +23,7 @@ namespace Sage.MMSAdmin.WebService.Tests
         {
             string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."));
             string site = Path.Combine(Path.GetTempPath(), "ConfigDatabaseJobsTests");
-            if (Directory.Exists(site))
-                Directory.Delete(site, true);
-            Directory.CreateDirectory(Path.Combine(site, "bin"));
-            foreach (string f in Directory.GetFiles(Path.Combine(root, "002_part", "src")))
-                if (f.EndsWith(".asmx") || f.EndsWith("web.config"))
-                    File.Copy(f, Path.Combine(site, Path.GetFileName(f)));
-            foreach (string f in Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
-                File.Copy(f, Path.Combine(site, "bin", Path.GetFileName(f)));
+            SoapHost.CopySite(site);
 
             var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();

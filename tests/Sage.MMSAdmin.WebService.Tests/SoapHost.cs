@@ -35,22 +35,28 @@ namespace Sage.MMSAdmin.WebService.Tests
                 }
                 if (_site == null)
                 {
-                    string test = AppDomain.CurrentDomain.BaseDirectory;
-                    string source = Path.GetFullPath(Path.Combine(test, "..", "..", "..", "..", "002_part", "src"));
-                    string dir = Path.Combine(test, "site");
-                    if (Directory.Exists(dir))
-                        Directory.Delete(dir, true);
-                    Directory.CreateDirectory(Path.Combine(dir, "bin"));
-                    foreach (string f in Directory.GetFiles(source))
-                        if (f.EndsWith(".asmx") || f.EndsWith("web.config"))
-                            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)));
-                    foreach (string f in Directory.GetFiles(test, "*.dll"))
-                        File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)));
+                    string dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "site");
+                    CopySite(dir);
                     _dir = dir;
                     _site = (SoapHost)ApplicationHost.CreateApplicationHost(typeof(SoapHost), "/site", dir);
                 }
                 return _site;
             }
+        }
+
+        /// <summary>A fresh copy of the site in dir: 002's .asmx files and web.config, the built assemblies in bin.</summary>
+        public static void CopySite(string dir)
+        {
+            string test = AppDomain.CurrentDomain.BaseDirectory;
+            string source = Path.GetFullPath(Path.Combine(test, "..", "..", "..", "..", "002_part", "src"));
+            if (Directory.Exists(dir))
+                Directory.Delete(dir, true);
+            Directory.CreateDirectory(Path.Combine(dir, "bin"));
+            foreach (string f in Directory.GetFiles(source))
+                if (f.EndsWith(".asmx") || f.EndsWith("web.config"))
+                    File.Copy(f, Path.Combine(dir, Path.GetFileName(f)));
+            foreach (string f in Directory.GetFiles(test, "*.dll"))
+                File.Copy(f, Path.Combine(dir, "bin", Path.GetFileName(f)));
         }
 
         public override object InitializeLifetimeService() { return null; }
