@@ -3,6 +3,7 @@
 // data views read them).
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using Sage.Accounting.Common;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.SystemManager;
@@ -101,7 +102,7 @@ namespace Sage.Accounting.TradeLedger
         public CountryCode CountryCode { get { return AddressCountryCode; } }
     }
 
-    /// <summary>A phone number, e-mail address or web site of a contact.</summary>
+    /// <summary>A phone number, e-mail address or web site of a contact; it refers to its contact by kind and contact table (e.g. EmailSLCustomerContactID), as customer and supplier contacts are numbered apart.</summary>
     public class TraderContactValue : BusinessObject
     {
         public string Kind { get { return Get<string>(); } set { Set(value); } }
@@ -117,17 +118,17 @@ namespace Sage.Accounting.TradeLedger
     public class TraderContact : BusinessObject
     {
         public string ContactName { get { return Get<string>(); } set { Set(value); } }
-        public string FirstName { get { return Get<string>(); } set { Set(value); } }
-        public string MiddleName { get { return Get<string>(); } set { Set(value); } }
-        public string LastName { get { return Get<string>(); } set { Set(value); } }
+        public string FirstName { get { return Get<string>(); } set { Set(value); NameFromNames(); } }
+        public string MiddleName { get { return Get<string>(); } set { Set(value); NameFromNames(); } }
+        public string LastName { get { return Get<string>(); } set { Set(value); NameFromNames(); } }
         public bool IsDefaultContact { get { return Get<bool>(); } set { Set(value); } }
         public bool SuppressIsOnlyTraderContactException { get; set; }
         public Salutation Salutation { get { return GetRef<Salutation>("SalutationID"); } set { SetRef(value, "SalutationID"); } }
-        public TraderContactValues Emails { get { return Children<TraderContactValues>("EmailContactID"); } }
-        public TraderContactValues Telephones { get { return Children<TraderContactValues>("TelephoneContactID"); } }
-        public TraderContactValues Faxes { get { return Children<TraderContactValues>("FaxContactID"); } }
-        public TraderContactValues Mobiles { get { return Children<TraderContactValues>("MobileContactID"); } }
-        public TraderContactValues Websites { get { return Children<TraderContactValues>("WebsiteContactID"); } }
+        public TraderContactValues Emails { get { return Children<TraderContactValues>("Email" + KeyColumn); } }
+        public TraderContactValues Telephones { get { return Children<TraderContactValues>("Telephone" + KeyColumn); } }
+        public TraderContactValues Faxes { get { return Children<TraderContactValues>("Fax" + KeyColumn); } }
+        public TraderContactValues Mobiles { get { return Children<TraderContactValues>("Mobile" + KeyColumn); } }
+        public TraderContactValues Websites { get { return Children<TraderContactValues>("Website" + KeyColumn); } }
         public TraderContactValue DefaultEmail { get { return Preferred(Emails); } }
         public TraderContactValue DefaultTelephone { get { return Preferred(Telephones); } }
         public TraderContactValue DefaultFax { get { return Preferred(Faxes); } }
@@ -146,6 +147,12 @@ namespace Sage.Accounting.TradeLedger
                 }
                 return address;
             }
+        }
+
+        /// <summary>The contact's name: its first, middle and last names, those it has, with a space between.</summary>
+        private void NameFromNames()
+        {
+            ContactName = string.Join(" ", new[] { FirstName, MiddleName, LastName }.Where(name => name.Length > 0).ToArray());
         }
 
         private static TraderContactValue Preferred(TraderContactValues values)
@@ -170,7 +177,17 @@ namespace Sage.Accounting.TradeLedger
     public class TraderContacts<TC> : TraderContacts where TC : TraderContact, new()
     {
         protected override IEnumerable<TraderContact> FindItems() { return Store.Find<TC>(Query); }
-        protected override TraderContact NewItem() { return new TC(); }
+
+        /// <summary>A new contact, with one preferred value of each kind, as the ERP gives every contact.</summary>
+        protected override TraderContact NewItem()
+        {
+            TC contact = new TC();
+            foreach (TraderContactValues values in new[] { contact.Emails, contact.Telephones, contact.Faxes, contact.Mobiles, contact.Websites })
+            {
+                values.AddNew().IsPreferredValue = true;
+            }
+            return contact;
+        }
     }
 
     /// <summary>The ledger's account-reference numbering.</summary>

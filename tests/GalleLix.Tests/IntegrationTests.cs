@@ -5,7 +5,9 @@ using System.Xml;
 using Mono.Data.Sqlite;
 using Sage.Accounting;
 using Sage.Accounting.PriceBook;
+using Sage.Accounting.SalesLedger;
 using Sage.Accounting.SystemManager;
+using Sage.Accounting.TradeLedger;
 using Sage.ObjectStore;
 using Sage.Web.Services.DataObjects;
 using Sage.Web.Services.OrderProcessing.OrderCreation;
@@ -46,12 +48,16 @@ namespace GalleLix.Tests
                 "INSERT INTO SLCustomerAccount VALUES (3, NULL, 'CRA001', 'Crane & Co', 'CRANE', 50, 100, '1100', '', '', 0, '2022-05-06 00:00:00', NULL, 0);");
         }
 
+        /// <summary>The results of the last transaction: the entity's own and those of its parts.</summary>
+        protected TransactionResult[] _results;
+
         /// <summary>One transaction of the entity as the CRM sends it; the result of the entity itself.</summary>
         protected TransactionResult Execute(string entity, string xml)
         {
             XmlDocument document = new XmlDocument();
             document.LoadXml(xml);
-            return _integration.ExecuteTransactions(entity, new[] { new Transaction { Instance = document.DocumentElement } }, _header).Single(r => r.EntityName == entity);
+            _results = _integration.ExecuteTransactions(entity, new[] { new Transaction { Instance = document.DocumentElement } }, _header);
+            return _results.Single(r => r.EntityName == entity);
         }
 
         private static void Run(string sql)
@@ -114,7 +120,9 @@ namespace GalleLix.Tests
         public void ACustomerIsCreatedWithItsContacts()
         {
             TransactionResult created = ExecuteAccount("<account state='created' crmid='102'><type>customer</type><name>Eve Ltd</name><reference>EVE001</reference>" +
-                "<currencyid>GBP</currencyid><people><person state='created' crmid='p1'><firstname>Ann</firstname><lastname>Lee</lastname></person>" +
+                "<currencyid>GBP</currencyid><people><person state='created' crmid='p1'><firstname>Ann</firstname><lastname>Lee</lastname>" +
+                "<emails><email state='created'><type>business</type><emailaddress>ann@eve.example</emailaddress></email></emails>" +
+                "<phones><phone state='created'><type>business</type><countrycode>44</countrycode><areacode>01904</areacode><number>555123</number></phone></phones></person>" +
                 "<person state='created' crmid='p2'><firstname>Bob</firstname><lastname>Ray</lastname></person></people></account>");
             Assert.True(created.Status == TransactionStatus.Success, created.Message);
 
@@ -122,6 +130,14 @@ namespace GalleLix.Tests
             string customer = log.ChangeLogInstances.Single(e => e.Instance.OuterXml.Contains("Eve Ltd")).Instance.OuterXml;
             Assert.Contains("<firstname>Ann</firstname>", customer);
             Assert.Contains("<firstname>Bob</firstname>", customer);
+
+            // Each person's result carries the id of its own contact, which holds what the person brought.
+            CustomerContact[] contacts = CustomerFactory.Factory.Fetch("EVE001").Contacts.Cast<CustomerContact>().ToArray();
+            Func<string, CustomerContact> contactOf = crmID => contacts.Single(c => c.PrimaryKey.GetInt64().ToString() == _results.Single(r => r.CRMID == crmID).ID);
+            TraderContactValue phone = contactOf("p1").DefaultTelephone;
+            Assert.Equal("ann@eve.example", contactOf("p1").DefaultEmail.Value);
+            Assert.Equal("44 01904 555123", phone.ValueCountryCode + " " + phone.ValueAreaCode + " " + phone.ValueSubscriberNumber);
+            Assert.Equal("Bob", contactOf("p2").FirstName);
         }
 
         [Fact]
