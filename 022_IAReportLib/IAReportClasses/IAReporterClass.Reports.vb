@@ -276,6 +276,8 @@ Partial Public Class IAReporterClass
         Dim r As clsSubReport = GetActiveSubReport()
         Select Case id
             Case "mnuUndo", "mnuRedo"
+                ' With the active cell in no report (a step shrank the report away from it), the report last worked on.
+                If r Is Nothing AndAlso MainReport IsNot Nothing Then r = MainReport.itemByName(CurrentReport)
                 If r Is Nothing Then Return
                 r.clearRange(False)
                 If id = "mnuUndo" Then r.undo() Else r.redo()
@@ -284,14 +286,18 @@ Partial Public Class IAReporterClass
                 If r Is Nothing Then Return
                 Dim mdx As String = InputBox("MDX", r.title, r.Command_Renamed.MDXString)
                 If mdx = "" Then Return
-                r.clearRange(False)
-                r.pushUndo()
                 ' A command without axes takes its axes from the query's result, so that the report is run again as the query says.
                 Dim custom As New IACommand()
                 custom.Session = r.session
                 custom.QueryName = r.name
                 custom.QueryTitle = r.title
-                If Not custom.ExecuteMDXString(mdx) Then Return
+                ' A query the cube refuses leaves the report as it was, and the user is told why.
+                If Not custom.ExecuteMDXString(mdx) Then
+                    MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.MESSAGE, "The query failed") & vbCrLf & custom.ErrorMessage, BrandingManagerName())
+                    Return
+                End If
+                r.clearRange(False)
+                r.pushUndo()
                 For Each axis As IAAxis In New IAAxis() {custom.Axes(IAAxisConstants.AXIS_ROWS), custom.Axes(IAAxisConstants.AXIS_COLUMNS), custom.Axes(IAAxisConstants.AXIS_FILTER)}
                     For Each selection As IADimSelection In axis.DimSelections
                         selection.isInQuery = selection.MemberSet IsNot Nothing AndAlso selection.MemberSet.Count > 0

@@ -6,7 +6,8 @@ Imports Microsoft.Office.Interop.Excel
 ''' The reports of the workbook: the live sub-reports (queries), the reporting-services reports, the
 ''' workbook's password. The connection sheet keeps them with the workbook: one column per report,
 ''' row 1 the report's name (see 022's deleteQueryFromHSheet), then its sheet, top-left cell, title,
-''' connection, cube, flags, the command as XML and the saved connection it follows.
+''' connection, cube, flags, the command as XML, the saved connection it follows, the extent last drawn
+''' and the member of each header cell (so that the cell commands find them before a redraw).
 ''' </summary>
 Public Class clsMainReport
 
@@ -19,6 +20,7 @@ Public Class clsMainReport
 
     Private Const RowName As Integer = 1, RowSheet As Integer = 2, RowTop As Integer = 3, RowLeft As Integer = 4, RowTitle As Integer = 5
     Private Const RowConnection As Integer = 6, RowCube As Integer = 7, RowFlags As Integer = 8, RowCommand As Integer = 9, RowConnectionFile As Integer = 10
+    Private Const RowDrawn As Integer = 11, RowMembers As Integer = 12
 
     Public Sub Add(ByVal report As clsSubReport)
         If reports.Count = 0 Then report.isMain = True
@@ -138,6 +140,8 @@ Public Class clsMainReport
             sheet.Cells(RowFlags, column).Value = String.Join(";", r.isMain, r.dataOnly, CInt(r.drillMode), CInt(r.theReportType), r.cubeFormats)
             sheet.Cells(RowCommand, column).Value = IO.File.ReadAllText(tempFile)
             sheet.Cells(RowConnectionFile, column).Value = r.connectionFile
+            sheet.Cells(RowDrawn, column).Value = String.Join(";", r.pageRows, r.drawnRows, r.headerRows, r.headerColumns, r.drawnColumns)
+            sheet.Cells(RowMembers, column).Value = String.Join(vbLf, r.levelLookups.Select(Function(p) p.Key & "=" & p.Value))
             IO.File.Delete(tempFile)
             column += 1
         Next
@@ -168,6 +172,11 @@ Public Class clsMainReport
             r.drillMode = CType(CInt(flags(2)), clsSubReport.eDrillModes)
             r.theReportType = CType(CInt(flags(3)), clsSubReport.eReportType)
             r.cubeFormats = CBool(flags(4))
+            Dim drawn As String() = CStr(sheet.Cells(RowDrawn, column).Value).Split(";"c)
+            r.pageRows = CInt(drawn(0)) : r.drawnRows = CInt(drawn(1)) : r.headerRows = CInt(drawn(2)) : r.headerColumns = CInt(drawn(3)) : r.drawnColumns = CInt(drawn(4))
+            For Each cellMember As String In CStr(If(sheet.Cells(RowMembers, column).Value, "")).Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+                r.levelLookups(cellMember.Substring(0, cellMember.IndexOf("="c))) = cellMember.Substring(cellMember.IndexOf("="c) + 1)
+            Next
             r.Command_Renamed = New IACommand()
             r.Command_Renamed.Session = IAReporterClass.OpenSession(r.connectionString, r.cubeName)
             r.Command_Renamed.LoadXML(CStr(sheet.Cells(RowCommand, column).Value))

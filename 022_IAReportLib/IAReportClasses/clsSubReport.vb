@@ -43,7 +43,7 @@ Public Class clsSubReport
     Public maxColPages As Integer = 1
     Public theReportType As eReportType = eReportType.reportStandard
 
-    ' The extent last drawn, for clearRange (the rows of the filter dimensions' pages, then the grid); and the member drawn in each header cell (row, column).
+    ' The extent last drawn, for clearRange (the rows of the filter dimensions' pages, then the grid); and the member drawn in each header cell (row, column). Both are kept with the workbook (clsMainReport).
     Public pageRows As Integer
     Public drawnRows As Integer
     Public headerRows As Integer
@@ -51,7 +51,7 @@ Public Class clsSubReport
     Public drawnColumns As Integer
     Private undoStack As New Stack(Of String)
     Private redoStack As New Stack(Of String)
-    Private levelLookups As New Dictionary(Of String, String)
+    Friend levelLookups As New Dictionary(Of String, String)
 
     Public ReadOnly Property session() As IASession
         Get

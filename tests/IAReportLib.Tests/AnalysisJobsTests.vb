@@ -13,14 +13,14 @@ Imports Control = IAReportLib.Tests.ReportJobsTests.Control
 Public Class AnalysisJobsTests
 
     ''' <summary>A popup item, enabled as a licensed start leaves it, clicked on the cell.</summary>
-    Private Shared Sub Click(ByVal excel As Excel.Application, ByVal item As CommandBarButton, ByVal address As String, Optional ByVal fill As Action(Of ReportDialog) = Nothing)
+    Friend Shared Sub Click(ByVal excel As Excel.Application, ByVal item As CommandBarButton, ByVal address As String, Optional ByVal fill As Action(Of ReportDialog) = Nothing)
         CType(excel.ActiveSheet, Excel.Worksheet).Range(address).Select()
         item.Enabled = True
         ReportStartupTests.AnswerMessageBoxes(Sub() ReportJobsTests.AnswerDialogs(Sub() item.Execute(), fill))
     End Sub
 
-    ''' <summary>Runs a step, typing the text into each input box it shows and pressing OK.</summary>
-    Private Shared Sub AnswerInputBox(ByVal action As Action, ByVal text As String)
+    ''' <summary>Runs a step, typing the text into each input box it shows and pressing OK; returns the texts of the messages it shows.</summary>
+    Private Shared Function AnswerInputBox(ByVal action As Action, ByVal text As String) As List(Of String)
         Using answer As New Timer With {.Interval = 100}
             AddHandler answer.Tick,
                 Sub()
@@ -30,9 +30,9 @@ Public Class AnalysisJobsTests
                     Next
                 End Sub
             answer.Start()
-            Assert.Empty(ReportStartupTests.AnswerMessageBoxes(action))
+            Return ReportStartupTests.AnswerMessageBoxes(action)
         End Using
-    End Sub
+    End Function
 
     <Fact>
     Public Sub DrillThroughListsTheCubeRowsBehindTheDataCell()
@@ -142,11 +142,35 @@ Public Class AnalysisJobsTests
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
                 CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
-                AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Units]} ON COLUMNS, {[Product].[Bikes].Children} ON ROWS FROM [Sales]")
+                Assert.Empty(AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Units]} ON COLUMNS, {[Product].[Bikes].Children} ON ROWS FROM [Sales]"))
                 Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A2:B4"))
                 ' Recalculated, the report runs the query it was given.
                 addIn.EditReport(New Control("mnuRecalculateRep"))
                 Assert.Equal(New Object(,) {{Nothing, "Units"}, {"Road", 3.0}, {"Mountain", 1.0}}, ReportJobsTests.Cells(excel, "A2:B4"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusedCustomMDXKeepsTheReportAndSaysWhy()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("A2").Select()
+                Dim messages As List(Of String) = AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Nonsense]} ON COLUMNS FROM [Sales]")
+                Assert.Equal("The query failed" & vbCrLf & "Unknown name '[Measures].[Nonsense]' in cube 'Sales'.", messages.Single())
+                Assert.Equal(New Object(,) {{Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, ReportJobsTests.Cells(excel, "A2:C4"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UndoAfterCollapseParentWithTheCellLeftOutsideBringsTheChildrenBack()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumDrillInto, "A3")
+                ' Collapsed at Mountain (A5), the report ends at row 4 and the active cell is in no report.
+                Click(excel, addIn.pumDrillCollapseParent, "A5")
+                Assert.Equal("", New IAReporterClass().GetReportAtCell(Nothing))
+                addIn.EditReport(New Control("mnuUndo"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, ReportJobsTests.Cells(excel, "A3:B6"))
             End Sub)
     End Sub
 
@@ -171,7 +195,7 @@ Public Class AnalysisJobsTests
                 Dim sheet As Excel.Worksheet = CType(excel.ActiveSheet, Excel.Worksheet)
                 sheet.Range("E1").Select()
                 ReportJobsTests.AnswerDialogs(Sub() addIn.NewReport(New Control("mnuNewRep")), Sub(d) d.Controls.OfType(Of TextBox)().ElementAt(1).Text = "Provider=MSOLAP.2;Data Source=" & cube & ";Initial Catalog=Shop")
-                AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Amount]} ON COLUMNS, {[Product].[Bikes].[Road], [Product].[Bikes]} ON ROWS FROM [Sales] WHERE ([Year].[2023])")
+                Assert.Empty(AnswerInputBox(Sub() addIn.EditReport(New Control("mnuCustomMDX")), "SELECT {[Measures].[Amount]} ON COLUMNS, {[Product].[Bikes].[Road], [Product].[Bikes]} ON ROWS FROM [Sales] WHERE ([Year].[2023])"))
                 Assert.Equal(New Object(,) {{"Road", 100.0}, {"Bikes", 100.0}}, ReportJobsTests.Cells(excel, "E3:F4"))
 
                 ' Typed while data entry is off, a value stays in the sheet alone.

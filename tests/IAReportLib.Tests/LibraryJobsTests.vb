@@ -92,12 +92,17 @@ Public Class LibraryJobsTests
         Next
     End Sub
 
-    ''' <summary>The workbook is closed, opened again from the library, and its report drawn again.</summary>
-    Private Shared Sub ReopenAndDraw(ByVal addIn As IAReportLib.Report, ByVal excel As Excel.Application, ByVal fromCentral As Boolean)
+    ''' <summary>The workbook is closed and opened again from the library.</summary>
+    Private Shared Sub Reopen(ByVal addIn As IAReportLib.Report, ByVal excel As Excel.Application, ByVal fromCentral As Boolean)
         excel.ActiveWorkbook.Close()
         IAReporterClass.MainReport = Nothing
         Assert.Empty(AnswerStore(Sub() addIn.NewReport(New Control("mnuOpenRep")), fromCentral, "Book1.xls"))
         Assert.Equal("Book1.xls", excel.ActiveWorkbook.Name)
+    End Sub
+
+    ''' <summary>The workbook is closed, opened again from the library, and its report drawn again.</summary>
+    Private Shared Sub ReopenAndDraw(ByVal addIn As IAReportLib.Report, ByVal excel As Excel.Application, ByVal fromCentral As Boolean)
+        Reopen(addIn, excel, fromCentral)
         CType(excel.ActiveSheet, Excel.Worksheet).Range("A1:C4").Value = Nothing
         addIn.EditReport(New Control("mnuRedrawRep"))
         Assert.Equal(New Object(,) {{Nothing, "Amount", "Units"}, {"Bikes", 450.5, 4.0}, {"Parts", 12.0, 4.0}}, ReportJobsTests.Cells(excel, "A2:C4"))
@@ -110,6 +115,17 @@ Public Class LibraryJobsTests
                 Assert.Empty(AnswerStore(Sub() addIn.NewReport(New Control("mnuSave")), False))
                 Assert.True(File.Exists(Path.Combine(Library, "Book1.xls")))
                 ReopenAndDraw(addIn, excel, False)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReopenedReportIsDrilledIntoWithoutARedraw()
+        WithReportAndServers(
+            Sub(addIn, excel)
+                Assert.Empty(AnswerStore(Sub() addIn.NewReport(New Control("mnuSave")), False))
+                Reopen(addIn, excel, False)
+                AnalysisJobsTests.Click(excel, addIn.pumDrillInto, "A3")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, ReportJobsTests.Cells(excel, "A3:B6"))
             End Sub)
     End Sub
 

@@ -44,6 +44,7 @@ namespace IAEngine.IAUserCommand
 		private IABaseCommand _theBaseCommand;
 		private string _theMDXString;
 		private string _thePreSubsetMDXString;
+		private string _theErrorMessage;
 		private bool _selectionOutOfSync = true;
 		private bool _noSubset;
 		private string _queryName = "";
@@ -84,6 +85,11 @@ namespace IAEngine.IAUserCommand
 		public IAResult Result { get { return _theResult; } }
 
 		public string MDXString { get { return _theMDXString; } }
+
+		/// <summary>
+		/// The server's message when it refused the last query run, or null.
+		/// </summary>
+		public string ErrorMessage { get { return _theErrorMessage; } }
 
 		/// <summary>
 		/// The last SELECT as written before any SUBSET paging was applied.
@@ -186,8 +192,7 @@ namespace IAEngine.IAUserCommand
 		{
 			_theMDXString = anMDXString;
 			_theResult = null;
-			string error;
-			if (!baseCommand.executeMDX(true, anMDXString, out error))
+			if (!baseCommand.executeMDX(true, anMDXString, out _theErrorMessage))
 				return false;
 			_theResult = new IAResult(this);
 			_theResult._postExecuteUpdate(axesFromResult);
