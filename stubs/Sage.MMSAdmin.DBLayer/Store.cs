@@ -39,12 +39,17 @@ namespace Sage.MMSAdmin.DBLayer
         private static ConfigDatabase _db;
         private static string _file;
         private static bool _dirty;
+        private static bool _unloading;
         private static long _stamp = DateTime.UtcNow.Ticks;
         private static readonly System.Threading.Timer Flusher = new System.Threading.Timer(_ => Flush(), null, 500, 500);
 
         static Store()
         {
-            AppDomain.CurrentDomain.DomainUnload += (s, e) => Flush();
+            AppDomain.CurrentDomain.DomainUnload += (s, e) =>
+            {
+                _unloading = true;
+                Flush();
+            };
             AppDomain.CurrentDomain.ProcessExit += (s, e) => Flush();
         }
 
@@ -85,15 +90,26 @@ namespace Sage.MMSAdmin.DBLayer
                         }
                         foreach (DataTable t in _db.Tables)
                         {
-                            t.RowChanged += (s, e) => _dirty = true;
-                            t.RowDeleted += (s, e) => _dirty = true;
-                            t.TableCleared += (s, e) => _dirty = true;
+                            t.RowChanged += (s, e) => Changed();
+                            t.RowDeleted += (s, e) => Changed();
+                            t.TableCleared += (s, e) => Changed();
                         }
                         _dirty = file != null && !System.IO.File.Exists(file);
                     }
                     return _db;
                 }
             }
+        }
+
+        /// <summary>
+        /// Marks the store changed. Once the domain unloads, the timer no longer runs, and the threads it aborts still
+        /// write in their catch and finally blocks: the store is written at once.
+        /// </summary>
+        static void Changed()
+        {
+            _dirty = true;
+            if (_unloading)
+                Flush();
         }
 
         /// <summary>Writes the store to its file when it changed.</summary>

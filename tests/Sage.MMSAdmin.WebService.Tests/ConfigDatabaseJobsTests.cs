@@ -21,17 +21,7 @@ namespace Sage.MMSAdmin.WebService.Tests
         [Fact]
         public void SavedConfigDatabaseIsReadBack()
         {
-            string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."));
-            string site = Path.Combine(Path.GetTempPath(), "ConfigDatabaseJobsTests");
-            SoapHost.CopySite(site);
-
-            var listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            string url = "http://127.0.0.1:" + port + "/cyralia/CyraliaAdminService.asmx";
-            WebHost(root, "start -p " + port + " /cyralia:" + site);
-            try
+            Served("ConfigDatabaseJobsTests", (url, site) =>
             {
                 Assert.Contains("<ConfigDBParametersGetResult>localhost</ConfigDBParametersGetResult><DB>CyraliaConfig</DB>", Soap(url, "ConfigDBParametersGet", ""));
                 Soap(url, "ConfigDBParametersSave", "<serverName>sqlbox</serverName><dbName>NewCfg</dbName>");
@@ -42,11 +32,65 @@ namespace Sage.MMSAdmin.WebService.Tests
                     answer = Soap(url, "ConfigDBParametersGet", "");
                 }
                 Assert.Contains("<ConfigDBParametersGetResult>sqlbox</ConfigDBParametersGetResult><DB>NewCfg</DB>", answer);
+            });
+        }
+
+        /// <summary>
+        /// An update of the configuration database names the new server in web.config while it works, so the web host
+        /// restarts the application; the old one is stopped as IIS stops it: its update thread is aborted, puts the first
+        /// configuration database back in its catch block and reports, and the Manager session goes on.
+        /// </summary>
+        [Fact]
+        public void ConfigDatabaseUpdateOfUnreachableServerReportsAndPutsWebConfigBack()
+        {
+            Served("ConfigDatabaseUpdateTests", (url, site) =>
+            {
+                string session = ServiceContractsTests.Between(Soap(url, "Login", "<loginName>Manager</loginName><passwordPlainText></passwordPlainText>"), "SessionID");
+                string server = "127.0.0.1," + FreePort();
+                string task = Guid.NewGuid().ToString();
+                Soap(url, "ConfigDBStartUpdate", "<TaskId>" + task + "</TaskId><ServerName>" + server + "</ServerName><DBName>CfgNew</DBName><DBType>S</DBType>");
+                string status = "";
+                for (int i = 0; i < 120 && !status.Contains("<TaskProgress>100</TaskProgress>"); i++)
+                {
+                    Thread.Sleep(250);
+                    status = Soap(url, "GetAsyncTaskStatus", "<server>" + server + "</server><guid>" + task + "</guid>");
+                }
+                Assert.Contains("<TaskStatus>2</TaskStatus><TaskProgress>100</TaskProgress>", status);
+                Assert.Contains("Thread was being aborted.", status);
+                string config = File.ReadAllText(Path.Combine(site, "web.config"));
+                Assert.Contains("<add key=\"ConfigurationSQLServerName\" value=\"localhost\" />", config);
+                Assert.Contains("<add key=\"ConfigurationDatabaseName\" value=\"CyraliaConfig\" />", config);
+                Assert.Contains("<CyraliaSitePathResult>", Soap(url, "CyraliaSitePath", "",
+                    "<LogonInfo xmlns=\"" + Ns + "\"><SessionID>" + session + "</SessionID><UserName>Manager</UserName></LogonInfo>"));
+            });
+        }
+
+        /// <summary>Serves a fresh copy of the site, named name in the temp folder, in the web host and calls calls(url, site).</summary>
+        static void Served(string name, Action<string, string> calls)
+        {
+            string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."));
+            string site = Path.Combine(Path.GetTempPath(), name);
+            SoapHost.CopySite(site);
+
+            int port = FreePort();
+            WebHost(root, "start -p " + port + " /cyralia:" + site);
+            try
+            {
+                calls("http://127.0.0.1:" + port + "/cyralia/CyraliaAdminService.asmx", site);
             }
             finally
             {
                 WebHost(root, "stop -p " + port);
             }
+        }
+
+        static int FreePort()
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            return port;
         }
 
         static void WebHost(string root, string arguments)
@@ -55,13 +99,13 @@ namespace Sage.MMSAdmin.WebService.Tests
                 Assert.True(host.WaitForExit(60000));
         }
 
-        static string Soap(string url, string method, string parameters)
+        static string Soap(string url, string method, string parameters, string header = "")
         {
             using (var client = new WebClient())
             {
                 client.Headers["Content-Type"] = "text/xml; charset=utf-8";
                 client.Headers["SOAPAction"] = "\"" + Ns + "/" + method + "\"";
-                return client.UploadString(url, "<?xml version=\"1.0\" encoding=\"utf-8\"?><soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\"><soap:Body><"
+                return client.UploadString(url, "<?xml version=\"1.0\" encoding=\"utf-8\"?><soap:Envelope xmlns:soap=\"http://schemas.xmlsoap.org/soap/envelope/\"><soap:Header>" + header + "</soap:Header><soap:Body><"
                     + method + " xmlns=\"" + Ns + "\">" + parameters + "</" + method + "></soap:Body></soap:Envelope>");
             }
         }

@@ -16,7 +16,7 @@ namespace Sage.MMSAdmin.WebService.Tests
     {
         const string Saa = "http://vendor.example/Site200/SAA";
 
-        static string Between(string text, string tag)
+        internal static string Between(string text, string tag)
         {
             int start = text.IndexOf("<" + tag + ">");
             Assert.True(start >= 0, text);
