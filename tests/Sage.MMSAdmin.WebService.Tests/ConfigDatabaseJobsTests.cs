@@ -5,6 +5,7 @@ using System.Net;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
+using System.Xml.Linq;
 using Xunit;
 
 namespace Sage.MMSAdmin.WebService.Tests
@@ -38,7 +39,8 @@ namespace Sage.MMSAdmin.WebService.Tests
         /// <summary>
         /// An update of the configuration database names the new server in web.config while it works, so the web host
         /// restarts the application; the old one is stopped as IIS stops it: its update thread is aborted, puts the first
-        /// configuration database back in its catch block and reports, and the Manager session goes on.
+        /// configuration database back in its catch block and reports, web.config keeps every setting while a client polls the
+        /// task, and the Manager session goes on.
         /// </summary>
         [Fact]
         public void ConfigDatabaseUpdateOfUnreachableServerReportsAndPutsWebConfigBack()
@@ -46,20 +48,22 @@ namespace Sage.MMSAdmin.WebService.Tests
             Served("ConfigDatabaseUpdateTests", (url, site) =>
             {
                 string session = ServiceContractsTests.Between(Soap(url, "Login", "<loginName>Manager</loginName><passwordPlainText></passwordPlainText>"), "SessionID");
+                XDocument before = XDocument.Load(Path.Combine(site, "web.config"));
                 string server = "127.0.0.1," + FreePort();
                 string task = Guid.NewGuid().ToString();
                 Soap(url, "ConfigDBStartUpdate", "<TaskId>" + task + "</TaskId><ServerName>" + server + "</ServerName><DBName>CfgNew</DBName><DBType>S</DBType>");
                 string status = "";
-                for (int i = 0; i < 120 && !status.Contains("<TaskProgress>100</TaskProgress>"); i++)
+                for (int i = 0; i < 300 && !status.Contains("<TaskProgress>100</TaskProgress>"); i++)
                 {
-                    Thread.Sleep(250);
+                    Thread.Sleep(100);
                     status = Soap(url, "GetAsyncTaskStatus", "<server>" + server + "</server><guid>" + task + "</guid>");
                 }
                 Assert.Contains("<TaskStatus>2</TaskStatus><TaskProgress>100</TaskProgress>", status);
                 Assert.Contains("Thread was being aborted.", status);
-                string config = File.ReadAllText(Path.Combine(site, "web.config"));
-                Assert.Contains("<add key=\"ConfigurationSQLServerName\" value=\"localhost\" />", config);
-                Assert.Contains("<add key=\"ConfigurationDatabaseName\" value=\"CyraliaConfig\" />", config);
+                XDocument after = XDocument.Load(Path.Combine(site, "web.config"));
+                foreach (string section in new[] { "appSettings", "system.web" })
+                    foreach (XElement setting in before.Root.Element(section).Elements())
+                        Assert.Contains(after.Root.Element(section).Elements(), e => XNode.DeepEquals(e, setting));
                 Assert.Contains("<CyraliaSitePathResult>", Soap(url, "CyraliaSitePath", "",
                     "<LogonInfo xmlns=\"" + Ns + "\"><SessionID>" + session + "</SessionID><UserName>Manager</UserName></LogonInfo>"));
             });
