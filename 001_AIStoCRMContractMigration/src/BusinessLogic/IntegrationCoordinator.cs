@@ -309,6 +309,8 @@ namespace AIStoCRMContractMigration.BusinessLogic
                         {
                             return result;
                         }
+
+                        currentIntegration = IntegrationVersion.SpecificAdapter35;
                     }
                     else
                     {
@@ -317,8 +319,8 @@ namespace AIStoCRMContractMigration.BusinessLogic
                 }
                 else
                 {
-                    // Only the ACompanyAssoc6000 branch records a version here; the fallback
-                    // branch leaves the version unset.
+                    // The ACompanyAssoc6000 branch records the 5.1 version; the fallback
+                    // branch records the 3.5 version.
                     currentIntegration = IntegrationVersion.GenericAdapter51;
                 }
             }
