@@ -184,7 +184,8 @@ namespace AIStoCRMContractMigration.UI
             if (!oResult.Succeeded)
             {
                 MessageBox.Show(this, oResult.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
-                // A failed connection leaves the Next button as it was.
+                // A failed connection turns Next off, even after an earlier successful test.
+                _wizard.SetNextButtonStatus(false);
                 return;
             }
 
