@@ -58,10 +58,11 @@ public class ParametersHolder : Sage.MMSAdmin.Extensibility.ParametersHolderBase
         {
             if (ParametersHolderBase.phInstance == null)
             {
-                ParametersHolderBase.phInstance = new ParametersHolder();
-                // Reload runs before the instance is returned, so the first caller always sees
+                ParametersHolderBase loaded = new ParametersHolder();
+                // Reload runs before the instance is published, so every caller always sees
                 // loaded values.
-                ParametersHolderBase.phInstance.Reload();
+                loaded.Reload();
+                ParametersHolderBase.phInstance = loaded;
             }
             return ParametersHolderBase.phInstance;
         }
