@@ -516,6 +516,7 @@ public partial class Service : System.Web.Services.WebService
         AlertConfig.PublisherConfig ac = new AlertConfig.PublisherConfig();
         try
         {
+            CheckLogonInfo();
             ParametersHolder.Current.Reload();
 
             string userName = ParametersHolder.Current["PublisherSMTPuser"];
