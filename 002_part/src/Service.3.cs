@@ -41,11 +41,17 @@ public partial class Service : System.Web.Services.WebService
     #region Config DB
 
     [WebMethodAttribute]
+    [SoapHeader("LogonInfoHeader", Direction = SoapHeaderDirection.In)]
     [SoapHeader("ResultInfoHeader", Direction = SoapHeaderDirection.Out)]
     public string ConfigDBTestConnection(string server, string database)
     {
         try
         {
+            if (this.IsConfigurationSecured())
+            {
+                this.CheckLogonInfo();
+            }
+
             // registered?
             SvnTools.IsRegistered(ServerConfigHelper.LogonPath);
 
@@ -111,11 +117,17 @@ public partial class Service : System.Web.Services.WebService
 
 
     [WebMethodAttribute]
+    [SoapHeader("LogonInfoHeader", Direction = SoapHeaderDirection.In)]
     [SoapHeader("ResultInfoHeader", Direction = SoapHeaderDirection.Out)]
     public String ConfigDBStartUpdate(Guid TaskId, string ServerName, string DBName, string DBType)
     {
         try
         {
+            if (this.IsConfigurationSecured())
+            {
+                this.CheckLogonInfo();
+            }
+
             // create parameters
             Object[] parameters = new Object[4];
             parameters[0] = TaskId;
@@ -173,11 +185,17 @@ public partial class Service : System.Web.Services.WebService
 
 
     [WebMethodAttribute]
+    [SoapHeader("LogonInfoHeader", Direction = SoapHeaderDirection.In)]
     [SoapHeader("ResultInfoHeader", Direction = SoapHeaderDirection.Out)]
     public bool CheckMMSAdminExists(string server)
     {
         try
         {
+            if (this.IsConfigurationSecured())
+            {
+                this.CheckLogonInfo();
+            }
+
             // get password
             string password = SvnTools.GetPassword("MMSAdmin");
 
@@ -197,11 +215,17 @@ public partial class Service : System.Web.Services.WebService
     }
 
     [WebMethodAttribute]
+    [SoapHeader("LogonInfoHeader", Direction = SoapHeaderDirection.In)]
     [SoapHeader("ResultInfoHeader", Direction = SoapHeaderDirection.Out)]
     public void CreateMMSAdminAccount(string server, string database, string usr, string pwd)
     {
         try
         {
+            if (this.IsConfigurationSecured())
+            {
+                this.CheckLogonInfo();
+            }
+
             // get password
             string password = SvnTools.GetPassword("MMSAdmin");
 
