@@ -190,6 +190,8 @@ namespace LorriNo
                 // With no stored reference, the first period is picked as the default.
                 if (string.IsNullOrEmpty(oBISettings.CurrentSalesTradingPeriodReference))
                 {
+                    oBISettings.CurrentSalesTradingPeriod = (AnalysisTradingPeriod)d.SalesTradingPeriods[0];
+                    oBISettings.CurrentSalesTradingPeriodReference = d.SalesTradingPeriods[0].ToString();
                     this.salesTradingComboBox.SelectedIndex = 0;
                 }
 
