@@ -208,16 +208,30 @@ namespace IACalculatedMemberCtrl {
                     tempRes = p_theHierarchy.Session.CalcMembers[p_theCalcMember.Name];
                 }
                 IAEngine.IAUserSession.IAMember tempMember = null;
+                bool dropped = false;
+                string oldName = null;
+                string oldMDX = null;
+                int oldSolve = 0;
                 if (tempRes != null) {
                     // The existing member's Member is read before it is dropped and passed to the
                     // create call; for a new member it stays null.
                     tempMember = p_theCalcMember.Member;
+                    oldName = p_theCalcMember.PersistenceID;
+                    oldMDX = p_theCalcMember.ExpressionString;
+                    oldSolve = p_theCalcMember.SolveOrder;
                     p_theHierarchy.Session.CalcMembers.DropCalcMember(p_theCalcMember, null);
+                    dropped = true;
                 }
                 // The name box supplies both the name argument and the last argument; the solve
                 // order goes from the up-down's decimal to an int.
                 tempRes = theCalcMembers.CreateCalcMemberFromString(p_theHierarchy, tempMember, edtName.Text, iamdx.theMDX, "", Convert.ToInt32(updnSolve.Value), IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL, true, edtName.Text, null);
                 if (tempRes == null) {
+                    if (dropped) {
+                        // Restore the original member so it is not lost.
+                        tempRes = theCalcMembers.CreateCalcMemberFromString(p_theHierarchy, tempMember, oldName, oldMDX, "", oldSolve, IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_GLOBAL, true, oldName, null);
+                        p_theCalcMember = (IAEngine.IAUserSession.IACalcMember)tempRes;
+                        tempRes = null;
+                    }
                     MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.information, "Unable to create Calculated Member"),
                                     TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"),
                                     MessageBoxButtons.OK, 
