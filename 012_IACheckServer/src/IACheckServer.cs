@@ -249,13 +249,12 @@ namespace IACheckServer
                     {
                         protocol = "TCP:";
                         currentLine = currentLine.Substring(6);
-                        serverNameOld = currentLine.Substring(0, currentLine.IndexOf(":"));
-                        currentLine = currentLine.Substring(serverNameOld.Length + 1);
-                        portAsString = currentLine.Substring(0, currentLine.IndexOf("/"));
-                        // A port that is not numeric throws here. The call at the write step is
-                        // outside the try, so that exception leaves checkServer.
-                        port = Convert.ToInt32(portAsString);
-                        currentLine = protocol + "//" + serverName + ":" + port.ToString() + "/" + serviceName;
+                        serverNameOld = currentLine.IndexOf("/") == -1 ? currentLine : currentLine.Substring(0, currentLine.IndexOf("/"));
+                        portAsString = serverNameOld.IndexOf(":") == -1 ? "" : serverNameOld.Substring(serverNameOld.IndexOf(":") + 1);
+                        // A numeric port is normalised; any other port text is kept as it was,
+                        // and a line without a port stays without one.
+                        if (int.TryParse(portAsString, out port)) { portAsString = port.ToString(); }
+                        currentLine = protocol + "//" + serverName + (portAsString == "" ? "" : ":" + portAsString) + "/" + serviceName;
                         replacedLine = true;
                     }
                     // A line just rebuilt above starts with "TCP:", so it never also matches here.
