@@ -499,13 +499,13 @@ namespace IADimensionSelector
         {
             if (bravoRoFilter.SelectedNodes.Count == 0) return;
 
+            dragItems = new ArrayList();
+            for (int i = 0; i < bravoRoFilter.SelectedNodes.Count; i++)
+            {
+                dragItems.Add(((TreeNode)bravoRoFilter.SelectedNodes[i]).Tag);
+            }
             if (p_canDragDrop)
             {
-                dragItems = new ArrayList();
-                for (int i = 0; i < bravoRoFilter.SelectedNodes.Count; i++)
-                {
-                    dragItems.Add(((TreeNode)bravoRoFilter.SelectedNodes[i]).Tag);
-                }
                 bravoRoFilter.DoDragDrop(dragItems, DragDropEffects.Copy | DragDropEffects.Move);
             }
             dragTarget = lstCols;
@@ -540,10 +540,10 @@ namespace IADimensionSelector
         /// <param name="e"></param>
         private void pumDragRowToPage_Click(object sender, EventArgs e)
         {
+            dragSource = lstRows;
+            getDragItems(lstRows);
             if (p_canDragDrop)
             {
-                dragSource = lstRows;
-                getDragItems(lstRows);
                 lstRows.DoDragDrop(dragItems, DragDropEffects.Copy | DragDropEffects.Move);
             }
             // Same ordering rule as the slice-tree drop: remove from the source list and slice
@@ -560,10 +560,10 @@ namespace IADimensionSelector
         /// <param name="e"></param>
         private void pumDragColToPage_Click(object sender, EventArgs e)
         {
+            dragSource = lstCols;
+            getDragItems(lstCols);
             if (p_canDragDrop)
             {
-                dragSource = lstCols;
-                getDragItems(lstCols);
                 lstCols.DoDragDrop(dragItems, DragDropEffects.Copy | DragDropEffects.Move);
             }
             removeDragItems();
@@ -1031,6 +1031,7 @@ namespace IADimensionSelector
         {
             for (int i = 0; i < dragItems.Count; i++)
             {
+                if (dragItems[i] == null) continue;
                 if (dragSource != null)
                 {
                     for (int k = 0; k < dragSource.Items.Count; k++)
@@ -1300,6 +1301,7 @@ namespace IADimensionSelector
             for (int i = 0; i < dragItems.Count; i++)
             {
                 IADimSelection aDimSel = (IADimSelection)dragItems[i];
+                if (aDimSel == null) continue;
                 string hierarchyName = aDimSel.Dimension.Name;
                 TreeNode[] tn = bravoRoFilter.Nodes.Find(hierarchyName, false);
                 if (tn.Length != 0)
@@ -1524,6 +1526,7 @@ namespace IADimensionSelector
                 foreach (TriStateTreeNode tn in list)
                 {
                     aDimSel = (IADimSelection)tn.Tag;
+                    if (aDimSel == null) continue;
                     // Only Checked counts; Indeterminate is treated as excluded.
                     if (tn.CheckState == CheckState.Checked == true)
                     {
