@@ -2264,8 +2264,8 @@ namespace IADimensionTree
 					{
 						aSet.Session.NamedSets.DropNamedSet(aSet,null);
 						aNode.Remove();
+						removeFromMemberSet(aSet);
 					}
-					removeFromMemberSet(aSet);
 				}
 				if (aNode.Tag.GetType() == typeof(IAEngine.IAUserSession.IACalcMember))
 				{
@@ -3345,7 +3345,10 @@ namespace IADimensionTree
 							{
 								aMem = aMem.ParentMember;
 								aNode = this.getMembersNode(aMem);
-								selected.Add(aNode.LastNode);
+								if (aNode != null)
+								{
+									selected.Add(aNode.LastNode);
+								}
 								foundSeek = true;
 								break;
 							}
@@ -4147,6 +4150,7 @@ namespace IADimensionTree
 			this.trvMembers.BeginUpdate();
 			this.trvMembers.Nodes.Clear();
 			this.trvMembers.EndUpdate();
+			this.calcMemNod = null;
 			this.trvMembers.clearSelections();
 			this.drawMembers(true);
 			if (this.trvMembers.Nodes.Count > 0)
