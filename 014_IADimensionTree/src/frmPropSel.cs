@@ -665,6 +665,7 @@ namespace IADimensionTree {
 					this.Cursor = Cursors.Default;
 					this.Close();
 					this.DialogResult = DialogResult.OK;
+					break;
 				}
 			}
 
