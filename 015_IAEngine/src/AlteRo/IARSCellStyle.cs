@@ -112,11 +112,11 @@ namespace AlteRo
 			get
 			{
 				// Named colours are written by name. Other colours are written as lowercase hex of
-				// the full ARGB value, alpha byte included, so opaque red gives "#ffff0000".
+				// the RGB value, alpha byte dropped, so opaque red gives "#ff0000".
 				if (_color.IsNamedColor)
 					return _color.Name;
 				else
-					return "#" + String.Format("{0:x}",_color.ToArgb()).PadLeft(6,'0');
+					return "#" + String.Format("{0:x}",_color.ToArgb() & 0xFFFFFF).PadLeft(6,'0');
 			}
 		}
 		public Color Color
@@ -175,7 +175,7 @@ namespace AlteRo
 				if (_backcolor.IsNamedColor)
 					return _backcolor.Name;
 				else
-					return "#" + String.Format("{0:x}", _backcolor.ToArgb()).PadLeft(6, '0');
+					return "#" + String.Format("{0:x}", _backcolor.ToArgb() & 0xFFFFFF).PadLeft(6, '0');
 			}
 		}
 
@@ -396,7 +396,7 @@ namespace AlteRo
 				if (_topBorderColor.IsNamedColor)
 					return _topBorderColor.Name;
 				else
-					return "#" + String.Format("{0:x}", _topBorderColor.ToArgb()).PadLeft(6, '0');
+					return "#" + String.Format("{0:x}", _topBorderColor.ToArgb() & 0xFFFFFF).PadLeft(6, '0');
 			}
 		}
 
@@ -460,7 +460,7 @@ namespace AlteRo
 				if (_bottomBorderColor.IsNamedColor)
 					return _bottomBorderColor.Name;
 				else
-					return "#" + String.Format("{0:x}", _bottomBorderColor.ToArgb()).PadLeft(6, '0');
+					return "#" + String.Format("{0:x}", _bottomBorderColor.ToArgb() & 0xFFFFFF).PadLeft(6, '0');
 			}
 		}
 
@@ -523,7 +523,7 @@ namespace AlteRo
 				if (_leftBorderColor.IsNamedColor)
 					return _leftBorderColor.Name;
 				else
-					return "#" + String.Format("{0:x}", _leftBorderColor.ToArgb()).PadLeft(6, '0');
+					return "#" + String.Format("{0:x}", _leftBorderColor.ToArgb() & 0xFFFFFF).PadLeft(6, '0');
 			}
 		}
 
@@ -586,7 +586,7 @@ namespace AlteRo
 				if (_rightBorderColor.IsNamedColor)
 					return _rightBorderColor.Name;
 				else
-					return "#" + String.Format("{0:x}", _rightBorderColor.ToArgb()).PadLeft(6, '0');
+					return "#" + String.Format("{0:x}", _rightBorderColor.ToArgb() & 0xFFFFFF).PadLeft(6, '0');
 			}
 		}
 
