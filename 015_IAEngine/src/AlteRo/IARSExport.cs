@@ -949,12 +949,12 @@ namespace AlteRo
 		}
 
 		/// <summary>
-		/// Convert.ToString follows the current culture, so the decimal separator in values such as
-		/// 0.25 depends on the machine.
+		/// Convert.ToString uses the invariant culture, so values such as 0.25 always use a period
+		/// as the decimal separator.
 		/// </summary>
 		private string AsInches(double _d)
 		{
-			return Convert.ToString(_d)+"in";
+			return Convert.ToString(_d, System.Globalization.CultureInfo.InvariantCulture)+"in";
 		}
 
 		/// <summary>
