@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Text;
 using System.Text.RegularExpressions;
+using System.Globalization;
 using Microsoft.Win32;
 
 using System.Data;
@@ -1135,14 +1136,14 @@ namespace AlteRo
 
         private string AsInches(double _d)
         {
-            // "F" gives two decimals in the current culture, so a culture that uses a comma
-            // decimal separator writes values like "1,50in".
-            return string.Format("{0:F}in", _d);
+            // "F" gives two decimals, formatted with the invariant culture so the decimal
+            // separator is always a dot, as in "1.50in".
+            return string.Format(CultureInfo.InvariantCulture, "{0:F}in", _d);
         }
 
         private string AsPoints(double _d)
         {
-            return string.Format("{0:F}pt", _d);
+            return string.Format(CultureInfo.InvariantCulture, "{0:F}pt", _d);
         }
 
         private double PointsToInches(double _d)
@@ -1158,7 +1159,7 @@ namespace AlteRo
             // Splits the query at the first WHERE (the lazy first group stops at the earliest
             // one), so a WHERE inside a subquery before the main one is where the parameter
             // filters get inserted.
-            string reString = @"(.*?)\s+WHERE\s+(.*)";
+            string reString = @"^(.*?)(?:\s+WHERE\s+(.*?))?(\s+(?:GROUP\s+BY|ORDER\s+BY)\s+.*)?\z";
             RegexOptions reOpts = RegexOptions.Singleline | RegexOptions.IgnoreCase;
             Regex re = new Regex(reString, reOpts);
 
@@ -1167,11 +1168,11 @@ namespace AlteRo
 
             try
             {
-                // When the query has no WHERE clause, Captures[0] throws and the catch below
-                // returns the query unchanged, so parameters are then declared but never filter
-                // anything.
+                // When the query has no WHERE clause, group 2 is empty and the parameter filters
+                // form the whole condition. Group 3 holds a trailing GROUP BY or ORDER BY clause,
+                // which is kept after the condition.
                 string f = m.Groups[1].Captures[0].Value;
-                string t = m.Groups[2].Captures[0].Value;
+                string t = m.Groups[2].Value;
 
                 StringBuilder sb = new StringBuilder(f);
                 sb.Append(" WHERE ");
@@ -1193,9 +1194,15 @@ namespace AlteRo
                     sb.Append(cs.TableColumn.ColumnName);
                     sb.Append(" AND ");
                 }
-                sb.Append("(");
-                sb.Append(t);
-                sb.Append(")");
+                if (m.Groups[2].Success)
+                {
+                    sb.Append("(");
+                    sb.Append(t);
+                    sb.Append(")");
+                }
+                else
+                    sb.Length -= " AND ".Length;
+                sb.Append(m.Groups[3].Value);
 
                 s = sb.ToString();
             }
@@ -1221,10 +1228,9 @@ namespace AlteRo
 
             Match m = re.Match(q);
 
-            // A Regex match always reports every group in the pattern, even when the match fails,
-            // so this test is true on a miss as well; the Captures[0] read below then throws for a
-            // query with no "table.column" reference to this column.
-            if (m.Groups.Count>1)
+            // The match fails for a query with no "table.column" reference to this column, and
+            // false is then returned.
+            if (m.Success)
             {
                 tName = m.Groups[1].Captures[0].Value;
                 return true;
@@ -1302,9 +1308,8 @@ namespace AlteRo
                         break;
                     case "INTEGRATED SECURITY":
                     case "TRUSTED_CONNECTION":
-                        // A value of "SSPI" is neither a Boolean nor yes/no, so it maps to false
-                        // here even though the pair itself is still passed through to the
-                        // connection.
+                        // A value of "SSPI" is treated as true, like yes; the pair itself is
+                        // passed through to the connection.
                         this._integrated_security = _ParseToBoolean(lr[1]);
                         toServerConn = toServerConn + _c + ";";
                         break;
@@ -1346,12 +1351,13 @@ namespace AlteRo
             catch
             {
                 // Convert.ToBoolean accepts only "true" or "false" in any case and with
-                // surrounding whitespace; "yes" is the only other value treated as true. A null
+                // surrounding whitespace; "yes" and "sspi" are the other values treated as true. A null
                 // input returns false without throwing, because Convert.ToBoolean of null returns
                 // false.
-                switch (s.ToUpper())
+                switch (s.Trim().ToUpper())
                 {
                     case "YES":             tf=true;break;
+                    case "SSPI":            tf=true;break;
                     case "NO":              tf=false;break;
                     default: tf=false; break;
                 }
