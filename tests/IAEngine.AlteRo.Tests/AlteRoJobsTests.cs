@@ -97,8 +97,8 @@ namespace IAEngine.AlteRo.Tests
             Assert.Equal(new[,] { { "South Central", "South Coast" }, { "S1", "S2" } }, rs.ParameterValuesFor(Regions, "City", out prompt, out type));
             Assert.Equal("S", rs.ParameterValueForCaption(Regions, "Region", "South"));
 
-            // The HTML render sends no values (the report's defaults); the workbook the set ones.
-            Assert.Contains("Sales for North Central", rs.RenderAsHTML(Regions, null));
+            // The HTML render and the workbook both send the set values.
+            Assert.Contains("Sales for South Central", rs.RenderAsHTML(Regions, null));
             string error;
             string xls = rs.RenderAsXL(out error);
             Assert.Null(error);

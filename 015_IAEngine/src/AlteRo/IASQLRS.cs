@@ -576,7 +576,8 @@ namespace AlteRo
                 }
             }
             _onReport = aPath;
-            // If fetching parameters failed, _Parameters is still null here and this line throws.
+            // If fetching parameters failed, _Parameters is still null here and no names are returned.
+            if (_Parameters == null) return new string[0];
             names = new string[_Parameters.Length];
            
 
@@ -596,6 +597,8 @@ namespace AlteRo
             captions = null;
             prompt = null;
             int _initial = 0;
+
+            this._onConnect();
 
             try
             {
@@ -907,7 +910,7 @@ namespace AlteRo
 
         public string[] DependentParamsFor(string aPath, string aParam)
         {
-            if (_Parameters == null)
+            if (_onReport != aPath || _Parameters == null)
             {
                 ParametersFor(aPath);
             }
@@ -1118,7 +1121,7 @@ namespace AlteRo
 
             byte[] _bytes = rsService.Render(aPath, "HTML4.0",
                           null, null,
-                           null,
+                           _paramsForRender(aPath),
                             null,
                              showHideToggle,
                           out _contentType, out _extension,
