@@ -547,7 +547,7 @@ namespace AlteRo
 				return from;
 			}
 
-			if (_howToMatch == null) return null;
+			if (_howToMatch == null || from == null) return null;
 
 			String result;
 
