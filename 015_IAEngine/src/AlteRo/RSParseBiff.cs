@@ -141,12 +141,15 @@ namespace AlteRo
 
                                 if (c == r_types.BOF)
                                 {
-                                    // first issue new SUPBOOK scount==3
-                                    Emit_AdjustSUPBOOK_Internal(3);
+                                    // first issue new SUPBOOK with the sheet count
+                                    Emit_AdjustSUPBOOK_Internal(BOUNDSHEET_Records.Count);
 
                                     // add to EXTERNSHEET scount+3
                                     Emit_AdjustEXTERNSHEET();
 
+                                    // the sheet starts after the inserted records
+                                    BOFs[_BOF - 1] = b_pos;
+                                    thisBOF_at = b_pos;
                                     CopyRecord();
 
                                     // now EOF WorkbookGlobals
@@ -162,6 +165,13 @@ namespace AlteRo
                                         if (c == r_types.BOF || c == r_types.EXTERNSHEET)
                                         {
                                             Emit_AdjustEXTERNSHEET();
+                                            if (c == r_types.BOF)
+                                            {
+                                                // the sheet starts after the inserted records
+                                                BOFs[_BOF - 1] = b_pos;
+                                                thisBOF_at = b_pos;
+                                                CopyRecord();
+                                            }
                                             break;
                                         }
                                         CopyRecord();
@@ -253,6 +263,7 @@ namespace AlteRo
 
             long oldPos = a_pos;
             int nslevel = 0;
+            int depth = 1; // the WorkbookGlobals BOF is read before the loop
 
             // we need a pass of the biff8 over workbookGlobals
             // without actually parsing it to find out if there is
@@ -270,7 +281,16 @@ namespace AlteRo
                     }
                     else if (c == r_types.BOF)
                     {
-                        nslevel += 1;
+                        // substreams embedded in a sheet are not sheets
+                        if (depth == 0)
+                        {
+                            nslevel += 1;
+                        }
+                        depth += 1;
+                    }
+                    else if (c == r_types.EOF)
+                    {
+                        depth -= 1;
                     }
                     else if (c == r_types.HLINK)                    {
                         if (HandleHyperlink(@record, out int row, out int col, out string repName, out string param))
@@ -585,12 +605,18 @@ namespace AlteRo
                 _sst.Clear();
                 _sst_ns = 0;
                 _sst_at = 0;
+                _sst_part = null;
+                _sst_left = 0;
+                _sst_skip = 0;
             }
 
             internal static int _sst_ns = 0; // not used, as count is number of records
                                              // (not Bytes) - this could be massive
                                              // and exceed memory, therefore extracted as read
             internal static int _sst_at = 0;
+            private static StringBuilder _sst_part = null; // string split over records
+            private static int _sst_left = 0; // characters still to read for _sst_part
+            private static int _sst_skip = 0; // rich text runs and extended data to pass over
 
             internal static string Find(ArrayList list, int row, int col, out int xf)
             {
@@ -665,7 +691,7 @@ namespace AlteRo
             {
                 int start = 0;
 
-                if (_sst_at == 0)
+                if (_sst_at == 0 && _sst_part == null && _sst_skip == 0)
                 {
                     // the first time
                     _sst_ns = asInt(b[4], b[5], b[6], b[7]);
@@ -675,8 +701,52 @@ namespace AlteRo
                 // extract SST 
                 while (start < b.Length)
                 {
-                    _sst.Add(asUnicodeString16(b, ref start));
-                    _sst_at++;
+                    bool wide;
+                    if (_sst_part != null)
+                    {
+                        // characters continued from the previous record restate their option flags
+                        wide = (b[start] & 0x01) == 1;
+                        start += 1;
+                    }
+                    else if (_sst_skip > 0)
+                    {
+                        int n = Math.Min(_sst_skip, b.Length - start);
+                        start += n;
+                        _sst_skip -= n;
+                        continue;
+                    }
+                    else
+                    {
+                        _sst_left = asInt(b[start], b[start + 1]);
+                        int flags = b[start + 2];
+                        start += 3;
+                        wide = (flags & 0x01) == 1;
+                        if ((flags & 0x08) != 0)
+                        {
+                            _sst_skip += asInt(b[start], b[start + 1]) * 4;
+                            start += 2;
+                        }
+                        if ((flags & 0x04) != 0)
+                        {
+                            _sst_skip += asInt(b[start], b[start + 1], b[start + 2], b[start + 3]);
+                            start += 4;
+                        }
+                        _sst_part = new StringBuilder();
+                    }
+
+                    while (_sst_left > 0 && start + (wide ? 1 : 0) < b.Length)
+                    {
+                        _sst_part.Append(wide ? (char)asInt(b[start], b[start + 1]) : (char)b[start]);
+                        start += wide ? 2 : 1;
+                        _sst_left -= 1;
+                    }
+
+                    if (_sst_left == 0)
+                    {
+                        _sst.Add(_sst_part.ToString());
+                        _sst_part = null;
+                        _sst_at++;
+                    }
                 }
             }
 
@@ -1347,6 +1417,7 @@ namespace AlteRo
             }
 
             updateRecords.Clear();
+            DBCELL_Records.Clear();
 
             firstROW_at = 0;
         }
