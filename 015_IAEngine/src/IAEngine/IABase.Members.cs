@@ -496,6 +496,7 @@ namespace IAEngine
 						// sub_from is passed by ref, so the caller sees where the next window
 						// starts.
 						sub_from += (sub_count - nloaded);
+						nloaded += n;
 					}
 					else
 						return false;
