@@ -884,7 +884,7 @@ namespace IAEngine
             {
                 _theSession.checkActiveSession();
                 ValmeVex.AdomdProxy.BIPositionCollection positions = _theCellset.Axes[0].Positions;
-                for (int i_1 = 0; i_1 < positions.Count; i_1++)
+                for (int i_1 = 0; i_1 < positions.Count && !(limit > 0 && retval >= limit); i_1++)
                 {
                     ValmeVex.AdomdProxy.BIMemberCollection members = positions[i_1].Members;
                     for (int j = 0; j < members.Count; j++)
@@ -1476,7 +1476,7 @@ namespace IAEngine
                     lastMembers[j] = cap;
                     if (caption_only == true)
                     {
-                        result[j, i] = cap;
+                        result[j, i] = memberCaption;
                     }
                     else
                     {
