@@ -10,8 +10,7 @@ namespace IAEngine
 	{
 		/// <summary>
 		/// Lists KPIs of the session's cube and hands each one to byMethod as a 20-slot array; a
-		/// name starting with "[" is passed as the unique-name restriction, any other name as the
-		/// plain KPI name, and null lists all KPIs.
+		/// name is passed as the KPI name restriction, and null lists all KPIs.
 		/// </summary>
 		internal static void Load( IABaseSession aSession ,string aKpiName, IABase.LoadDelegate byMethod)
 		{
@@ -26,7 +25,7 @@ namespace IAEngine
 				objConnection = aSession.baseConnection.getConnection( aSession.SessionID );
 
 				// Return all KPIs in the current cube that match the specified name
-				dsKpis = objConnection.GetSchemaDataSet(AdomdSchemaGuid.Kpis, new object[] { null, null, aSession.cubeName, (aKpiName == null ? null : (aKpiName.StartsWith("[") ? null : aKpiName)), (aKpiName == null ? null : (aKpiName.StartsWith("[") ? aKpiName : null)) });
+				dsKpis = objConnection.GetSchemaDataSet(AdomdSchemaGuid.Kpis, new object[] { null, null, aSession.cubeName, null, aKpiName });
 
 				DataTable dtKpis = dsKpis.Tables[0];
 		
