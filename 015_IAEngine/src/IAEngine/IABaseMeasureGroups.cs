@@ -25,7 +25,7 @@ namespace IAEngine
 				
 				objConnection = aSession.baseConnection.getConnection( aSession.SessionID );
 
-				dsMeasureGroups = objConnection.GetSchemaDataSet(AdomdSchemaGuid.MeasureGroups, new object[] { null, null, aMeasureGroupName });
+				dsMeasureGroups = objConnection.GetSchemaDataSet(AdomdSchemaGuid.MeasureGroups, new object[] { null, null, aSession.cubeName, aMeasureGroupName });
 
 				System.Data.DataTable dtMeasureGroups = dsMeasureGroups.Tables[0];
 		
