@@ -518,12 +518,14 @@ namespace IAEngine
 		}
 
 		/// <summary>
-		/// Returns the flattened direct children of the member, or null when it has none. tMem
-		/// returning null here throws.
+		/// Returns the flattened direct children of the member, or null when it has none or when
+		/// tMem finds no such member.
 		/// </summary>
 		internal static string[] BuildChildMemberBranch(IABaseSession aSession, string aDimName, string aName)
 		{
 			_treeMember m = tMem(aSession, aDimName, aName);
+			if (m == null)
+				return null;
 			m.LinkOnChildren(aSession, aDimName, null);
 			if (m.ChildList != null)
 			{
