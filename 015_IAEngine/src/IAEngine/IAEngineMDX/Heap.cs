@@ -257,10 +257,10 @@ namespace IAEngine.IAEngineMDX
 
         internal void Reset()
         {
-            // After this the heap cannot add or find entries until rebuilt, since both tables are
-            // gone.
-            itable	= null;
-            i2table	= null;
+            // After this both tables are empty and addresses start again at 1.
+            itable	= this;
+            itable.Clear();
+            i2table	= new Hashtable();
             iax=1;
         }
 
