@@ -504,7 +504,7 @@ namespace IAEngine.IAExcelRemote
 				if (_TcpServerUrl != null)
 				{
 					// GetObject only creates a proxy; the first real network call is WhoAreYou
-					// below, and an exception from that call is not caught here.
+					// below.
 					_tcpExcelService = 
 						(IIAExcelServer)
 						Activator.GetObject(
@@ -519,8 +519,21 @@ namespace IAEngine.IAExcelRemote
 			}
 			if (_tcpExcelService == null)
 				return null;
-			if(_tcpExcelService.WhoAreYou()==null)
+			try
+			{
+				if(_tcpExcelService.WhoAreYou()==null)
+				{
+					_tcpExcelService = null;
+					return null;
+				}
+			}
+			catch(Exception ex)
+			{
+				_lastError = "Proxy error " + ex.Message;
+				_hasFailed = true;
+				_tcpExcelService = null;
 				return null;
+			}
 			return _tcpExcelService;
 		}
 		/// <summary>
