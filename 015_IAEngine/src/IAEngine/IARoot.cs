@@ -244,8 +244,8 @@ namespace IAEngine
 		/// <returns>the object as is nop longer in its original parent.</returns>
 		internal object Adopt(object aTarget)
 		{
-			// The target receives this object as its new parent, and the target's previous parent
-			// is returned, which is the reverse of what the name suggests.
+			// This object adopts the target: the target receives this object as its new parent,
+			// and the target's previous parent is returned.
 			return((IARoot)aTarget).AdoptMe(this);
 		} //Adopt
 
@@ -471,7 +471,7 @@ namespace IAEngine
 		/// <para>This presentation can be implemented differently as a subsclass also inherits this instance method.</para>
 		/// This string can be used in a UI control as the corresponding tree view node heading.
 		/// </summary>
-		public virtual string ToString() {return Caption;} 
+		public override string ToString() {return Caption;} 
 
 
 
