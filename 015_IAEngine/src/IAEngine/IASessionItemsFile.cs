@@ -65,8 +65,8 @@ namespace IAEngine
 	public class  IAFileSystem
 	{
 		/// <summary>
-		/// Used when no directory is given. BaseDirectory's setter changes only this string, not
-		/// _base_info, so later listings keep the directory fixed at construction.
+		/// Used when no directory is given. BaseDirectory's setter changes this string and
+		/// _base_info, so later listings use the new directory.
 		/// </summary>
 		private string					_base_dir		= Path.GetPathRoot(Path.GetTempPath());
 		private DirectoryInfo			_base_info;
@@ -94,6 +94,7 @@ namespace IAEngine
 			set
 			{
 				_base_dir	= value;
+				_base_info	= new DirectoryInfo(_base_dir);
 			}
 		}
 		/// <summary>
@@ -118,12 +119,19 @@ namespace IAEngine
 
 			// Go one level down!
 			{
-				// An unreadable subdirectory throws out of GetFiles here; only the table insert is
+				// An unreadable subdirectory is skipped here; the table insert is also
 				// guarded.
 				DirectoryInfo[]	dirs = _base_info.GetDirectories();
 				foreach	(DirectoryInfo theDir in dirs)
 				{
-					fileInfo = theDir.GetFiles(aPattern);
+					try
+					{
+						fileInfo = theDir.GetFiles(aPattern);
+					}
+					catch
+					{
+						continue;
+					}
 					foreach (FileInfo info in fileInfo)
 					{
 						try
