@@ -114,8 +114,8 @@ namespace IAEngine
       
             {
                int fileBytesSize = 0;
-               // PeekChar returns -1 at end of stream, which ends the 4096-byte chunked copy.
-               while (inFStreamReader.PeekChar() > -1)
+               // Reaching the end of the source stream ends the 4096-byte chunked copy.
+               while (inFStream.Position < inFStream.Length)
                {
                    byte[] bytes = inFStreamReader.ReadBytes(4096);
                    outputStream.Write(bytes, 0, bytes.Length);
@@ -315,12 +315,15 @@ namespace IAEngine
 
           UTF8Encoding encoding = new UTF8Encoding();
           System.Text.StringBuilder s = new StringBuilder();
+          Decoder decoder = encoding.GetDecoder();
           // A full 4096-byte read means there may be more data; a short read ends the loop. A file
           // that is an exact multiple of 4096 takes one extra read returning 0.
           while (bytesRead == 4096)
           {
               bytesRead = BufferFromStore(aRef, bytes, bytesRead);
-              s.Append(encoding.GetString(bytes, 0, bytesRead));
+              char[] chars = new char[decoder.GetCharCount(bytes, 0, bytesRead)];
+              decoder.GetChars(bytes, 0, bytesRead, chars, 0);
+              s.Append(chars);
           }
 
           aString = s.ToString();
