@@ -46,8 +46,8 @@ namespace IAEngine.IAUserCommand
 			get { return _value2; }
 			set { _value2 = value; }
 		}
-		internal string Value_1_string { get { return _value1.ToString(); } }
-		internal string Value_2_string { get { return _value2.ToString(); } }
+		internal string Value_1_string { get { return _value1.ToString(System.Globalization.CultureInfo.InvariantCulture); } }
+		internal string Value_2_string { get { return _value2.ToString(System.Globalization.CultureInfo.InvariantCulture); } }
 		internal IAMemberSet MemberSet
 		{
 			get { return _theMemberSet; }
@@ -67,7 +67,7 @@ namespace IAEngine.IAUserCommand
 			_xmlw._node("Filter");
 			_xmlw._attr("Type","istype",((int)_theType).ToString());
 			_xmlw._attr("Eliminate","isbool",_toEliminate.ToString());
-			// Value_1_string and Value_2_string use the current culture, while these attributes go
+			// Value_1_string and Value_2_string use the invariant culture, while these attributes go
 			// through Convert.ToString, so the two text forms can differ.
 			_xmlw._attr("Value1","value",System.Convert.ToString(_value1));
 			_xmlw._attr("Value2","value",System.Convert.ToString(_value2));
