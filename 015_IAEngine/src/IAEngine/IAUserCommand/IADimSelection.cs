@@ -900,8 +900,10 @@ namespace IAEngine.IAUserCommand
                 if (!((IACommand)myCommand).AnyAxisSuppress())
                     return;
                 Hashtable hashed_base_members = new Hashtable();
-                // Assumes a member set exists; _prepareForExecute creates one first for in-query
-                // selections without enabled rules.
+                // _prepareForExecute creates a member set first for in-query selections without
+                // enabled rules; rule-driven selections may have none.
+                if (_theMemberSet == null)
+                    return;
                 ArrayList memberSetList = _theMemberSet.CalculatedMembers;
                 foreach (IAMember m in memberSetList)
                 {
@@ -962,8 +964,8 @@ namespace IAEngine.IAUserCommand
 
         private bool _needsAggregateName()
         {
-            // A null member set counts as all tuples, so it never needs an aggregate name.
-            if (AllTuples())
+            // A tuple member set never needs an aggregate name.
+            if (_theMemberSet != null && _theMemberSet.IsTuple())
                 return false;
 
             if (HasDimRulesEnabled())
@@ -1013,7 +1015,7 @@ namespace IAEngine.IAUserCommand
                 }
             }
 
-            string dimselname = hierName ?? UniqueName;
+            string dimselname = string.IsNullOrEmpty(hierName) ? UniqueName : hierName;
 
             // A user-set aggregate name replaces the literal aggregate_name part, e.g. [Hier].[My
             // Total] rather than [Hier].[aggregate_name].
