@@ -503,14 +503,17 @@ namespace IAEngine.IAUserSession
 
             if (_dependList != null)
             {
+                _checkingForLoop = true;
                 foreach (DictionaryEntry e in _dependList)
                 {
                     IARoot i_k = (IARoot)e.Value;
                     if (_isInLoop = (bool)__IA_.perform("_checkForDependLoop", i_k))
                     {
+                        _checkingForLoop = false;
                         return true;
                     }
                 }
+                _checkingForLoop = false;
             }
             return false;
         }
