@@ -293,9 +293,10 @@ namespace IAEngine.IAUserSession
 
         public IAMember GetFirstChild()
         {
-            // Cached after the first lookup; with a child count of -1 (not yet counted) or 0 this
-            // returns null without asking the session.
+            // Cached after the first lookup; a child count of -1 (not yet counted) is read first,
+            // and a count of 0 returns null.
             if (_theFirstChild != null) return _theFirstChild;
+            if (_theChildCount == -1) GetChildrenCount();
             if (_theChildCount > 0)
             {
                 _theFirstChild = new IAMember(this, IABaseMembers.GetFirstChild(this.baseSession, _theDimensionName, UniqueName));
@@ -810,7 +811,7 @@ namespace IAEngine.IAUserSession
                 // "[Time]" becomes "[Date].[Time]" for dimension "[Date]".
                 if (_splitdetails.Length == 1)
                 {
-                    _theHierarchyName = _theDimensionName + "." + _theHierarchyName;
+                    _theHierarchyName = myDimensionName + "." + _theHierarchyName;
                 }
 
                 return (_theHierarchyName);
