@@ -1311,6 +1311,7 @@ public class IAMemberSetOps
 		get { 
 			foreach (_opEntry p in _positions)
 			{
+				if ( p.Member == null) continue;
 				if ( p.Member.GetType() == typeof(IANamedSet)) continue;
 				if ( p.Member.GetType() == typeof(IALevel)) continue;
 
@@ -1330,6 +1331,7 @@ public class IAMemberSetOps
 			ArrayList	rr = new ArrayList();
 			foreach (_opEntry p in _positions)
 			{
+				if ( p.Member == null) continue;
 				if ( p.Member.GetType() == typeof(IANamedSet)) continue;
 				if ( p.Member.GetType() == typeof(IALevel)) continue;
 				if ( p.Member.GetType() == typeof(IAMemberSet)) continue;
