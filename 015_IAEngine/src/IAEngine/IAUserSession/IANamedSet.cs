@@ -318,6 +318,7 @@ namespace IAEngine.IAUserSession
 			IARoot p;
 			if (_dependList!=null)
 			{
+				_checkingForLoop = true;
 				foreach (System.Collections.DictionaryEntry pp in this._dependList)
 				{
 					p = (IARoot) pp.Value;
@@ -325,9 +326,11 @@ namespace IAEngine.IAUserSession
 					// once on later checks.
 					if (_isInLoop = (bool) __IA_.perform("_checkForDependLoop",p))
 					{
+						_checkingForLoop = false;
 						return true;
 					}
 				}
+				_checkingForLoop = false;
 			}
 			return false;
 		}
