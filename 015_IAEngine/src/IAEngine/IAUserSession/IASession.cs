@@ -199,7 +199,8 @@ namespace IAEngine.IAUserSession
         {
             IAHierarchy c = FindHierarchyByName((string)a[2]);
             string aHierName = c != null ? c.Name : null;
-            return FindMemberByPattern(c.Dimension.Name, aHierName, (string)a[3], (int)a[4] == 0);
+            string aDimName = c != null ? c.Dimension.Name : (string)a[2];
+            return FindMemberByPattern(aDimName, aHierName, (string)a[3], (int)a[4] == 0);
         }
 
         #region new find members by pattern w/ pos
