@@ -240,7 +240,7 @@ namespace IAEngine
                 r.NodeType == XmlNodeType.Element &&
                 r.Name == node_name) {
                 // Next, retrieve all attribute values
-                for (int i = 0; i < 4; i++) {
+                for (int i = 0; i < 4 && i < r.AttributeCount; i++) {
                     r.MoveToAttribute(i);
                     if (r.Name == a1_name) {
                         n1_val = r.Value;
@@ -281,7 +281,7 @@ namespace IAEngine
                 r.Name == node_name)
             {
                 // Next, retrieve all attribute values
-                for (int i = 0; i < 3; i++)
+                for (int i = 0; i < 3 && i < r.AttributeCount; i++)
                 {
                     r.MoveToAttribute(i);
                     if (r.Name == a1_name) {
@@ -314,7 +314,7 @@ namespace IAEngine
                 r.Name == node_name)
             {
                 // Next, retrieve all attribute values
-                for (int i = 0; i < 2; i++)
+                for (int i = 0; i < 2 && i < r.AttributeCount; i++)
                 {
                     r.MoveToAttribute(i);
                     if (r.Name == a1_name) {
