@@ -518,11 +518,11 @@ namespace IAEngineServer
     // delete the path afterwards.
     public static string NeedCopy(string fromCentral)
     {
-      // On the engine machine no copy is made, and null comes back. Null is also returned when a
-      // copy fails, so callers cannot tell the two cases apart from the return value alone.
+      // On the engine machine no copy is made, and the central path itself comes back. Null is
+      // returned when a copy fails.
       if (_co_loc)
       {
-        return null;
+        return fromCentral;
       }
 
       // The temp name is a fresh GUID under TempBase, for example c:\IAStore\Temp\<guid>.
@@ -664,10 +664,12 @@ namespace IAEngineServer
         CreateDirectory(u, pw, toCentral);
         foreach (string asFile in files)
         {
-          // The single-file copy uses the overload without credentials, so files are sent with
-          // null user and password while the folder is created and recursed with u and pw.
-          // Per-file results are ignored.
-          CopyToServer(asFile, Path.Combine(toCentral, Path.GetFileName(asFile)));
+          // Each file is sent with the same u and pw used for the folder and the recursion.
+          // A file that fails to copy ends the method with false.
+          if (!CopyToServer(u, pw, asFile, Path.Combine(toCentral, Path.GetFileName(asFile))))
+          {
+            return false;
+          }
         }
         string[] dirs;
         dirs = System.IO.Directory.GetDirectories(fromLocal);
@@ -698,8 +700,12 @@ namespace IAEngineServer
       {
         string[,] aList = Directory(u, pw, fromCentral, "*.*");
 
-        // Directory returns null when nothing matches, so GetLength throws, the catch returns
-        // false, and an empty remote folder is reported as a failure.
+        // Directory returns null when nothing matches or no server is reached, so the result then
+        // depends on whether the remote folder exists.
+        if (aList == null)
+        {
+          return DirectoryExists(u, pw, fromCentral);
+        }
         for (int i = 0;i<aList.GetLength(0);i++)
         {
           string aName = aList[i, 0];
