@@ -79,7 +79,14 @@ namespace IAEngineServer {
 											// A proxy may exist without a reachable server, so
 											// WhoAreYou is called to confirm it answers.
 											if (_tcpEngineService == null) return null ;
-											if (_tcpEngineService.WhoAreYou() == null) return null ;
+											try {
+												if (_tcpEngineService.WhoAreYou() == null) return null ;
+											}
+											catch (Exception e) {
+												_lastError = "Proxy error " + e.Message ;
+												_hasFailed = true ;
+												return null ;
+											}
 											return _tcpEngineService ;
 										}
 
@@ -145,12 +152,12 @@ namespace IAEngineServer {
 												}
 												}
 		static public	IIAEngineServer		ToEngineServer {get {if (_tcpEngineService == null)
-																	_connectToTcpEngineService() ;
+																	_tcpEngineService = _connectToTcpEngineService() ;
 																		return(_tcpEngineService) ;
 																}
 												}
 		static public	IIAEngineServer		ToEngineWebServices {get {if (_webEngineService == null)
-																	_connectToWebEngineService() ;
+																	_webEngineService = _connectToWebEngineService() ;
 																		return(_webEngineService) ;
 																}
 												}
