@@ -172,9 +172,6 @@ public class IAForms
         for (int i = 0; i < aControl.Controls.Count; i++)
         {
             Control theControl = aControl.Controls[i];
-            ok = isValidControlForHelp(theControl);
-            if (ok)
-                theControl.HelpRequested += new HelpEventHandler(helpRequested);
             addHandlers(theControl);
         }
     }
@@ -223,7 +220,7 @@ public class IAForms
                 {
                     if (!input.StartsWith("#"))
                     {
-                        if (input.StartsWith(forObject))
+                        if (input.StartsWith(forObject + "~"))
                         {
                             String[] terms = input.Split('~');
                             int upper = terms.GetUpperBound(0);
