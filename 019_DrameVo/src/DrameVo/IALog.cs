@@ -352,6 +352,8 @@ namespace DrameVo {
 				}
 				if(e.Dump != null && e.Dump.Length > 0) {
 					String dump = _PrideDex.__dump_decode(e.Dump);
+					dump = WebUtility.HtmlEncode(dump);
+					dump =dump.Replace("&lt;b&gt;","<b>").Replace("&lt;/b&gt;","</b>").Replace("&lt;t&gt;","<t>").Replace("&lt;p3&gt;","<p3>").Replace("&lt;/p3&gt;","</p3>");
 					dump =dump.Replace("\n","<br>");
 					dump = _IAGotoCodeRx.Replace(dump,"<a href=\"#Code$1\" target=_self>Goto Code$1</a>");
 					dump = _IAHereCodeRx.Replace(dump,"<a Name=\"Code$1\">Code$1</a>");
