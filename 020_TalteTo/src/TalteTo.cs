@@ -115,6 +115,7 @@ namespace TalteTo
             TreeNode cubeNode, dimensionNode, hierNode, levelNode, memberNode, placeHolder;
             int i, j, k, l;
 
+            maxDisplay = 100;
             try
             {
                 rk = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\BridaTix\\Excel Edition\\4.0");
@@ -560,7 +561,7 @@ namespace TalteTo
         {
             TreeNode aNode;
             aNode = (TreeNode)e.Item;
-            if (aNode != null)
+            if (aNode != null && !(aNode.Tag is IAMore))
             {
                 this.dragItem = aNode.Tag;
                 trvCube.DoDragDrop(dragItem, DragDropEffects.Copy | DragDropEffects.Move);
@@ -632,6 +633,7 @@ namespace TalteTo
                         edtMDX.Text = s1 + aFunc.display + s2;
                     }
                     edtMDX.SelectionStart = dropPos + aFunc.syntax.Length;
+                    this.dragItem = null;
                 }
                 else
                 {
