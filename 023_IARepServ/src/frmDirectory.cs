@@ -542,9 +542,13 @@ namespace IARepServ
 				// for the current mode.
 				lstFiles.Items[0].Selected = true;
 			}
-			else
+			else if (forLoad)
 			{
 				butOK.Enabled = false;
+			}
+			else
+			{
+				edtName_TextChanged(null, null);
 			}
 			this.Cursor = Cursors.Default;
 		}
