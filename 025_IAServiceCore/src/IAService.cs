@@ -229,8 +229,10 @@ namespace IAServiceCore
 		}
 		public static string FindDebugLog(string fname)
 		{
-			// If no root is configured, FindTemp returns null and Path.Combine throws.
+			// If no root is configured, FindTemp returns null and so does this method.
 			string iarootDir = FindTemp();
+			if (iarootDir == null)
+				return null;
 			// creates a Log directory under the temp directory if it is not there
 			string logDir = Path.Combine(iarootDir, _log);
 			if (!Directory.Exists(logDir))
