@@ -334,7 +334,7 @@ namespace BravoRo
             bool back = isNodeBeforeNode(node2, node1);
 
             //while the iterator hasn't reached the end yet	
-            while (curr != node2)
+            while (curr != null && curr != node2)
             {
                 //if node.selected==false if the node isn't already in this list -- dont want any duplicates
                 if (theList.IndexOf(curr) == -1)
@@ -364,7 +364,7 @@ namespace BravoRo
                     }
                 }
             }
-            if (theList.IndexOf(curr) == -1)
+            if (curr != null && theList.IndexOf(curr) == -1)
             {
                 theList.Add(curr);
             }
@@ -476,6 +476,7 @@ namespace BravoRo
                 }
                 else
                 {
+                    clearSelectedNodes();
                     if ((p_sel.Count > 0))
                     {
                         TreeNode tn = (TreeNode)p_sel[0];
