@@ -1910,7 +1910,7 @@ namespace IAStore
 			aNod = trvFolders.GetNodeAt(x,y);
 			// The drop target is the node under the pointer, not the selection stored before the
 			// drag.
-			destDir = (IADirectory)aNod.Tag;
+			destDir = aNod != null ? (IADirectory)aNod.Tag : null;
 			changed = false;
 			if(destDir != null && dragItems.Count > 0)
 			{
