@@ -489,9 +489,9 @@ namespace IATreeView
             {
                 p_sel = tmpOrder.selectedNodesList;
             }
-            // AfterSelect is raised after OK or Cancel, with the current SelectedNode. In
-            // multi-select mode this also sets the anchor to that node.
-            OnAfterSelect(new TreeViewEventArgs(this.SelectedNode, TreeViewAction.ByMouse));
+            // AfterSelect is raised after OK or Cancel, with the current anchor node. In
+            // multi-select mode this keeps the anchor on that node.
+            OnAfterSelect(new TreeViewEventArgs(p_lastSelected, TreeViewAction.ByMouse));
         }   
         
         public bool multiSelect
@@ -770,9 +770,9 @@ namespace IATreeView
 
         private void lstOrder_DragEnter(object sender, System.Windows.Forms.DragEventArgs e)
         {
-            // Any drag is accepted. The drop handler uses dragItems from the last ItemDrag, not
-            // the dropped data.
-            e.Effect = DragDropEffects.Copy;
+            // A drag is accepted once an item drag has started. The drop handler uses dragItems
+            // from the last ItemDrag, not the dropped data.
+            e.Effect = (dragItems != null) ? DragDropEffects.Copy : DragDropEffects.None;
         }
 
         private void lstOrder_DragDrop(object sender, System.Windows.Forms.DragEventArgs e)
