@@ -58,7 +58,7 @@ namespace RelatedEntities.Relationship
             Hyperlink DescriptionLink = new Hyperlink(aCaption, "#");
             DescriptionLink.AddAttribute("class", "REBoxHeadText");
             if ((aDescription != null) && (aDescription != ""))
-                DescriptionLink.AddAttribute("title", aDescription);
+                DescriptionLink.AddAttribute("title", System.Web.HttpUtility.HtmlAttributeEncode(aDescription));
 
             return "<TR class=REBoxHead " + "style='BACKGROUND:#" + aColor + ";'>" +
                 "<TD class=REBoxHeadLeft" + aColor + " width=15% height=30>" +
