@@ -42,6 +42,8 @@ namespace ValmeVex.AdomdProxy
             : base(null)
         {
 
+            _strCommandText = strCommandText;
+            _oBIConnection = oBIConnection;
             _oBICubeDef = oBICubeDef;
         }
 
