@@ -50,7 +50,7 @@ namespace ValmeVex.AdomdProxy
 			// Type is read only when the member came from a level, not from a cell set position.
 			if (BIMemberParent.MemberParentTypeEnum.BILevel == BIMemberParentObject.MemberParentType)
 			{
-				Type = ADOMDMember.Type;
+				Type = (Microsoft.AnalysisServices.AdomdClient.MemberTypeEnum)(int)ADOMDMember.Type;
 			}
 			LevelName = ADOMDMember.LevelName;
 			Caption = ADOMDMember.Caption;
