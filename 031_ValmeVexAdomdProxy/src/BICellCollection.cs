@@ -43,7 +43,7 @@ namespace ValmeVex.AdomdProxy
                 for (int i = 0; i < ((ADOMD.ICellset)((ADOMD.Cellset)_oADOMDCellCollectionObject)).Axes.Count; i++)
                 {
                     oADODMDAxis = ((ADOMD.ICellset)((ADOMD.Cellset)_oADOMDCellCollectionObject)).Axes[i];
-                    Count = (Count == 0) ? oADODMDAxis.Positions.Count : Count * oADODMDAxis.Positions.Count;
+                    Count = (i == 0) ? oADODMDAxis.Positions.Count : Count * oADODMDAxis.Positions.Count;
                     InteropServicesHelper.ReleaseComObject(oADODMDAxis);
                 }
                 // The Axes collection itself is released after each axis, so no COM reference
