@@ -68,7 +68,7 @@ namespace ValmeVex.AdomdProxy
             {
                 base.ADOMDBaseObject = new ADODBMemberPropertyProxy(oADOMDMemberProperty, oParentBIMember);
             }
-            else if ((AdomdTypeEnum.ADOMDClient9 == base.AdomdType || AdomdTypeEnum.Mondrian == base.AdomdType))
+            else if ((AdomdTypeEnum.AdomdClientV9 == base.AdomdType || AdomdTypeEnum.Mondrian == base.AdomdType))
             {
                 base.ADOMDBaseObject = new AdomdClientV9MemberPropertyProxy(oADOMDMemberProperty, oParentBIMember);
             }
