@@ -114,7 +114,7 @@ namespace ValmeVex.AdomdProxy
                 // afterwards.
                 InteropServicesHelper.ReleaseComObject(oADOMDPositionCollection);
             }
-            else if (AdomdTypeEnum.ADODBV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
+            else if (AdomdTypeEnum.AdomdClientV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
             {
                 // Client positions are managed objects and need no release.
                 foreach (Microsoft.AnalysisServices.AdomdClient.Position oPosition in (Microsoft.AnalysisServices.AdomdClient.PositionCollection)oADOMDPositionCollection)
