@@ -62,7 +62,7 @@ namespace ValmeVex.AdomdProxy
 
         public BIProxyManagerBase(Type oProxyType, params Object[] oConstructorParams)
         {
-            Activator.CreateInstance(oProxyType, oConstructorParams);
+            ADOMDBaseObject = (ADOMDBase)Activator.CreateInstance(oProxyType, oConstructorParams);
         }
 
         #endregion
