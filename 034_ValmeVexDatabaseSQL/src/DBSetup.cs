@@ -337,7 +337,7 @@ namespace ValmeVex.Database.SQL
 						}
 						// Stops at the first failure so later scripts never run against a schema
 						// missing an earlier step. Execution still falls through to the
-						// work-in-progress script and the version stamp below.
+						// work-in-progress script below, but the version stamp is skipped.
 						if (returnValue == false)
 						{
 							break;
@@ -353,7 +353,10 @@ namespace ValmeVex.Database.SQL
 
 					// Update the database version, before using UpdateDatabaseVersion,
 					// which is used for a normal build.
-                    returnValue = UpdateDatabaseVersion(databaseConnection, oCommandWip);
+					if (returnValue)
+					{
+						returnValue = UpdateDatabaseVersion(databaseConnection, oCommandWip);
+					}
 
 					WriteToTrace("Updated database version before running standard scripts");
 			
@@ -363,10 +366,10 @@ namespace ValmeVex.Database.SQL
 					if (oAnalysisServer != null && cubeDatabaseName != null)
 					{
 						// The cube's data source reads from the warehouse on the connection's
-						// current database. It uses Windows authentication against a host named
-						// after the Analysis Services server.
+						// current database. It uses Windows authentication against the server
+						// of that connection.
 						string connectionString = "Provider=SQLOLEDB.1;Integrated Security=SSPI;";
-						connectionString += "Data Source=" + oAnalysisServer.Name;
+						connectionString += "Data Source=" + oConnection.DataSource;
 						connectionString += ";Initial Catalog='" + oConnection.Database + "'";
 
 						CreateOrUpdateAnalysisServicesDB(oAnalysisServer, connectionString, cubeDatabaseName);
