@@ -48,15 +48,15 @@ namespace ValmeVex.Utility
         }
 
         /// <summary>
-        /// hasMacro does not affect the result here: for version 12 or above only ".xlsx" is
-        /// accepted, never ".xlsm".
+        /// For version 12 or above ".xlsm" is accepted when hasMacro is true, otherwise
+        /// ".xlsx".
         /// </summary>
         public static bool isValidExtenionForCurrentExcel(string filename, bool hasMacro)
         {
             if (currentexcelversion < NEW_EXCEL_VERSION)
                 return filename.EndsWith(excelfileextensions[0], true,System.Globalization.CultureInfo.CurrentCulture);
             else
-                return filename.EndsWith(excelfileextensions[1], true,
+                return filename.EndsWith(excelfileextensions[hasMacro ? 2 : 1], true,
                                                  System.Globalization.CultureInfo.CurrentCulture);            
         }
 
@@ -82,7 +82,8 @@ namespace ValmeVex.Utility
                                             {
                                                 // Each extension is searched separately, with no
                                                 // de-duplication of the combined results.
-                                                allfiles.AddRange(System.IO.Directory.GetFiles(path, "*" + extension));
+                                                allfiles.AddRange(Array.FindAll(System.IO.Directory.GetFiles(path, "*" + extension),
+                                                                                delegate(string file) { return file.EndsWith(extension, true, System.Globalization.CultureInfo.CurrentCulture); }));
                                             });
             return allfiles.ToArray();
         }
