@@ -52,7 +52,7 @@ namespace ValmeVex.Utility
                 else if (strTerminologyFilePath != null)
                 {
                     // Open the file and save it into the Hashtable
-                    StreamReader file = new StreamReader(strTerminologyFilePath, Encoding.UTF7);
+                    StreamReader file = new StreamReader(strTerminologyFilePath, Encoding.UTF8);
                     if (file != null)
                     {
                         Lookup = new Hashtable();
