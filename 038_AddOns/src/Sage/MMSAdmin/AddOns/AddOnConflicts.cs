@@ -248,14 +248,14 @@ namespace Sage.MMSAdmin.AddOns
                             Manifest mm = manifests[key];
                             if (mm.Guid == d.Guid)
                             {
-                                bool allowed = false;
+                                bool allowed = d.Versions == null;
                                 if (d.Versions != null)
                                 {
                                     foreach (string s in d.Versions)
                                     {
                                         try
                                         {
-                                            if (CompareRequiredVersion(mm.Version, s, true))
+                                            if (CompareRequiredVersion(s, mm.Version, true))
                                             {
                                                 allowed = true;
                                                 break;
@@ -314,8 +314,8 @@ namespace Sage.MMSAdmin.AddOns
                             dr.ReqConflictConflictedWith = key;
                             // The found column repeats the dependency's version list, since the
                             // removed add-on itself is the one depended upon.
-                            dr.ReqConflictVersionFound = string.Join("; ", d.Versions.ToArray());
-                            dr.ReqConflictVersions = string.Join("; ", d.Versions.ToArray());
+                            dr.ReqConflictVersionFound = d.Versions != null ? string.Join("; ", d.Versions.ToArray()) : string.Empty;
+                            dr.ReqConflictVersions = d.Versions != null ? string.Join("; ", d.Versions.ToArray()) : string.Empty;
                             rc.Requires.AddRequiresRow(dr);
                         }
                     }
