@@ -77,7 +77,7 @@ namespace Sage.MMSAdmin.AddOns
 
 				using (AddOnFile file = GetAddOnsSDBXFile(ar))
 				{
-					if(file.Manifest.Files != null)
+					if(file != null && file.Manifest.Files != null)
 					{
 						foreach(ManifestFile f in file.Manifest.Files)
 						{
@@ -285,6 +285,7 @@ namespace Sage.MMSAdmin.AddOns
 
 			using(AddOnFile file = GetAddOnsSDBXFile(ar))
 			{
+				if(file != null && file.Manifest.Files != null)
 				foreach(ManifestFile f in file.Manifest.Files)
 				{
 					if(f.Type == fileType)
