@@ -109,6 +109,7 @@ namespace Sage.MMSAdmin.AddOns {
 
 			var fts = new AddOns.AddOnFeatures();
 
+			if (addonFile.Manifest.DefinesFeatures != null)
 			foreach (Feature feature in addonFile.Manifest.DefinesFeatures)
 			{
 				AddOns.AddOnFeatures.tblFeatureRow dbFeat = fts.tblFeature.NewtblFeatureRow();
