@@ -299,6 +299,9 @@ namespace GalleLix
                 case FIELD_ONHOLD:
                     returnValue = new System.Collections.DictionaryEntry(Sage.Web.Services.DataObjects.Traders.CHANGE_ONHOLD, value);
                     break;
+                case FIELD_TERMSAGREED:
+                    returnValue = new System.Collections.DictionaryEntry(Sage.Web.Services.DataObjects.Traders.CHANGE_TERMSAGREED, value);
+                    break;
                 case FIELD_CURRENCYID:
                     returnValue = new System.Collections.DictionaryEntry(Sage.Web.Services.DataObjects.Traders.CHANGE_CURRENCY, value);
                     break;
