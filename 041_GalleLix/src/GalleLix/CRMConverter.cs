@@ -234,10 +234,9 @@ namespace GalleLix
                             dt = DateTime.Now;
                         }
 
-                        // The "Z" in this format is a literal, so local time goes out marked as
-                        // UTC with no conversion; for example, 2024-03-05 14:30 local becomes
-                        // "2024-03-05T14:30:00Z".
-                        key = dt.ToString("yyyy-MM-ddTHH:mm:ssZ");
+                        // The "Z" in this format is a literal, so the value is converted to UTC
+                        // first; local and unspecified times are treated as local time.
+                        key = dt.ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ");
                     }
 
                     this.CreateChildElement(element, crmName, key);
