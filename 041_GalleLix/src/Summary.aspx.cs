@@ -254,15 +254,12 @@ public partial class FensaTec_Orders_Summary : System.Web.UI.Page
     /// <param name="e"></param>
     protected void bt_continue_Click(object sender, ImageClickEventArgs e)
     {
-        string[] _sAddressArray = tx_shippingAddress.Text.Split(Environment.NewLine.ToCharArray());
+        string[] _sAddressArray = tx_shippingAddress.Text.Split(new string[] { "\r\n", "\n" }, StringSplitOptions.None);
         List<string> _sShippingAddress = new List<string>();
 
         foreach (var _sItem in _sAddressArray)
         {
-            if (_sItem.Length > 0) 
-            {
-                _sShippingAddress.Add(_sItem);
-            }
+            _sShippingAddress.Add(_sItem);
         }
    
         Session["shipping_address_1"] = _sShippingAddress.Count > 0 ? _sShippingAddress[0] : string.Empty;
