@@ -20,8 +20,7 @@ namespace Sage.Web.Services.BusinessLogic
         static readonly object lockingObject;
         /// <summary>
         /// Maps a caller's sessionID to the one CyraliaApplication that owns all of that caller's
-        /// session contexts. Add throws on a duplicate key, so each sessionID must be registered
-        /// only once.
+        /// session contexts; a further connect under a sessionID adds its context there.
         /// </summary>
         static Dictionary<string, CyraliaApplication> liveSessions;
         /// <summary>
@@ -171,9 +170,16 @@ namespace Sage.Web.Services.BusinessLogic
                 // never sees a half-registered sessionID.
                 lock ( lockingObject )
                 {
-                    sageApplication = new CyraliaApplication();
-                    sessionContext = sageApplication.Connect(username, password, companyName);
-                    liveSessions.Add(sessionID, sageApplication);
+                    if ( !liveSessions.TryGetValue(sessionID, out sageApplication) || sageApplication == null )
+                    {
+                        sageApplication = new CyraliaApplication();
+                        sessionContext = sageApplication.Connect(username, password, companyName);
+                        liveSessions[sessionID] = sageApplication;
+                    }
+                    else
+                    {
+                        sessionContext = sageApplication.Connect(username, password, companyName);
+                    }
                 }
 
                 Logger.GetLogger().Debug("Complete");
