@@ -79,8 +79,16 @@ namespace Sage.Web.Services.BusinessLogic
                     results.Add(result);
                 }
                 catch (Exception ex)
-                {	// Log the failure and stop processing further changes.
+                {	// Log the failure, answer it as this change's result and stop processing further changes.
                     Logger.Error("ProcessChange failed: " + ex.Message);
+                    result = new ERPTransactionResult();
+                    result.Action = transaction.ChangeType;
+                    result.ForeignID = transaction.ForeignID;
+                    result.ERPID = transaction.LocalID;
+                    result.Message = ex.Message;
+                    result.Name = transaction.Entity;
+                    result.Status = ERPTransactionStatusEnum.UnrecoverableError;
+                    results.Add(result);
                     break;
                 }
             }

@@ -71,13 +71,13 @@ namespace Sage.Web.Services.BusinessLogic.Tests
             ERPDataList changes = new EntityFactory().Create("Orders").GetChanges(new CyraliaApplication(), CyraliaDataWrapper.FIRSTTOKEN);
             Assert.Contains(changes.DataList, d => posted.DocumentNo.Equals(d.DataList[OrderQuote.CHANGE_DOCUMENTNO]));
 
-            // An order update is acknowledged without change; order and quote deletes are not done here and give no result.
+            // An order update is acknowledged without change; order and quote deletes are not done here and answer a failed result.
             DataChange update = new DataChange("Orders", ERPTransactionActionEnum.Updated);
             update.ChangeList.Add("LocalID", order.ERPID);
             Assert.Equal(ERPTransactionStatusEnum.Success, Execute("Orders", update).Status);
             DataChange delete = new DataChange("Quotes", ERPTransactionActionEnum.Deleted);
             delete.ChangeList.Add("LocalID", quote.ERPID);
-            Assert.Empty(ExecuteAll("Quotes", delete));
+            Assert.Equal(ERPTransactionStatusEnum.UnrecoverableError, Execute("Quotes", delete).Status);
         }
     }
 }
