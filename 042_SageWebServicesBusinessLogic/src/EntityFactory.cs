@@ -46,9 +46,9 @@ namespace Sage.Web.Services.BusinessLogic
             bool isExternalDataEntity;
             List<string> availableEntities;
 
-            // ToLower uses the current culture. Under some cultures, such as Turkish, an "I" in
-            // the name would not match these lowercase keys.
-            switch (name.ToLower())
+            // ToLowerInvariant ignores the current culture, so an "I" in the name matches these
+            // lowercase keys under any culture.
+            switch (name.ToLowerInvariant())
             {
                 case "pricinglist":
                     result = new PriceBands();
