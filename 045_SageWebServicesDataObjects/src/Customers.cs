@@ -427,9 +427,8 @@ namespace Sage.Web.Services.DataObjects
                 throw new ArgumentNullException("detailsToCheck");
             }
 
-            // GetCustomerObject throws CustomerNotFoundException rather than returning null, so an
-            // unknown reference surfaces as an exception and not as false.
-            if (GetCustomerObject(detailsToCheck) == null)
+            // The reference is fetched directly, so an unknown reference yields null and false.
+            if (CustomerFactory.Factory.Fetch(detailsToCheck) == null)
             {
                 return false;
             }
