@@ -41,7 +41,7 @@ namespace Sage.Web.Services.DataObjects
         {
             get
             {
-                // A failed lookup caches 0, so it is not retried and the failure is logged once.
+                // A failed lookup caches the MAXRECORDS default, so it is not retried and the failure is logged once.
                 if (_maxRecords == int.MinValue)
                 {
                     try
@@ -50,7 +50,7 @@ namespace Sage.Web.Services.DataObjects
                     }
                     catch (Exception ex)
                     {
-                        _maxRecords = 0;
+                        _maxRecords = MAXRECORDS;
                         Logger.Warn(ex.Message, ex);
                     }
                 }
@@ -241,10 +241,17 @@ namespace Sage.Web.Services.DataObjects
                             {
                                 if (field.ConverterForSetMethod == null)
                                 {
-                                    // Unlike the get path, ConverterType is not resolved here. It
-                                    // must already be set, for example by an earlier
-                                    // ProcessAdditionalFields call.
-                                    field.ConverterForSetMethod = Utilities.ObtainMethodInformation(field.ConverterType, field.ConverterForSet);
+                                    // As in the get path, ConverterType is resolved here when it
+                                    // has not been set yet.
+                                    if (field.ConverterType == null)
+                                    {
+                                        field.ConverterType = Utilities.ObtainTypeInformation(field.ConverterAssembly, field.ConverterTypeName);
+                                    }
+
+                                    if (field.ConverterType != null)
+                                    {
+                                        field.ConverterForSetMethod = Utilities.ObtainMethodInformation(field.ConverterType, field.ConverterForSet);
+                                    }
                                     methodInfo = field.ConverterForSetMethod;
                                 }
                                 else
@@ -542,18 +549,20 @@ namespace Sage.Web.Services.DataObjects
                             _customisations = document.DocumentElement;
                         }
 
-                        // Runs on every call, so a second call while _customisations is still null
-                        // appends fresh field elements. Field elements are added to the local
-                        // document, which is null when the resource was cached by an earlier call.
-                        foreach (FieldExtension field in entityExtension.Fields)
+                        // Field elements are added to the local document only when it was read or
+                        // built in this call; a cached result already holds them.
+                        if (document != null)
                         {
-                            XmlElement fieldElement = document.CreateElement("Field");
-                            AppendAttribute(fieldElement, "Name", field.FieldName);
-                            AppendAttribute(fieldElement, "Type", field.Type);
-                            AppendAttribute(fieldElement, "Size", field.Size.ToString());
-                            AppendAttribute(fieldElement, "Nullable", field.IsNullable.ToString());
-                            AppendAttribute(fieldElement, "Caption", field.Caption);
-                            document.DocumentElement.AppendChild(fieldElement);
+                            foreach (FieldExtension field in entityExtension.Fields)
+                            {
+                                XmlElement fieldElement = document.CreateElement("Field");
+                                AppendAttribute(fieldElement, "Name", field.FieldName);
+                                AppendAttribute(fieldElement, "Type", field.Type);
+                                AppendAttribute(fieldElement, "Size", field.Size.ToString());
+                                AppendAttribute(fieldElement, "Nullable", field.IsNullable.ToString());
+                                AppendAttribute(fieldElement, "Caption", field.Caption);
+                                document.DocumentElement.AppendChild(fieldElement);
+                            }
                         }
                     }
                 }
