@@ -164,11 +164,11 @@ namespace Sage.Web.Services.DataObjects
 
                         if (constructors != null && constructors.Length > 0)
                         {
-                            // Takes the first public constructor and invokes it with no arguments,
-                            // so the wrapper type must declare a parameterless constructor first.
-                            // Otherwise Invoke throws, or the cast fails when the type is not a
+                            // Takes the public parameterless constructor and invokes it with no arguments,
+                            // so the wrapper type must declare one.
+                            // Otherwise no wrapper is created, or the cast fails when the type is not a
                             // CyraliaDataWrapper.
-                            _entityExtension.ConstructorInfo = constructors[0];
+                            _entityExtension.ConstructorInfo = _entityExtension.EntityType.GetConstructor(Type.EmptyTypes);
                         }
                     }
 
