@@ -210,9 +210,8 @@ namespace Sage.Web.Services.DataObjects
                 TraderContact person = entity as TraderContact;
                 ERPData erpData = new ERPData(token, ERPChangeTypeEnum.ChangeCreateUpdate);
                 erpData.DataList.Add(CHANGE_CONTACTNAME, person.ContactName);
-                // This reads Salutation.Code without a null check, so a contact without a
-                // salutation ends in the catch block below.
-                erpData.DataList.Add(CHANGE_SALUTATION, person.Salutation.Code);
+                // A contact without a salutation gives an empty salutation code.
+                erpData.DataList.Add(CHANGE_SALUTATION, person.Salutation == null ? string.Empty : person.Salutation.Code);
                 erpData.DataList.Add(CHANGE_FIRSTNAME, person.FirstName);
                 erpData.DataList.Add(CHANGE_MIDDLENAME, person.MiddleName);
                 erpData.DataList.Add(CHANGE_LASTNAME, person.LastName);
