@@ -335,10 +335,11 @@ namespace Sage.Web.Services.DataObjects
                 List<ERPData> newLineItemList = new List<ERPData>();
 
 
-                // Standard lines are repriced through CheckPrice; notes, headings and comments are
-                // passed through unchanged.
+                // Standard lines are repriced through CheckPrice; notes, headings, comments and
+                // any other line are passed through unchanged.
                 foreach (ERPData lineItem in lineItemList)
                 {
+                    newData = lineItem;
                     Sage.Accounting.OrderProcessing.LineTypeEnum lineType = (Sage.Accounting.OrderProcessing.LineTypeEnum)lineItem.GetObject(FIELD_LINETYPE);
 
                     switch (lineType)
