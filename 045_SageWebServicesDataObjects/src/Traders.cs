@@ -157,7 +157,7 @@ namespace Sage.Web.Services.DataObjects
             // This filter must stay the same as the one in ConvertProspectQuotes, so that the
             // quotes that are checked are the same ones that are then moved.
             orders.Query.Filters.Add(new Filter("CRMAccount", FilterOperator.Equals, crmID));
-            orders.Query.Filters.Add(new Filter("CustomerType", FilterOperator.Equals, Sage.Accounting.SOP.CustomerAccountTypeEnum.Customer));
+            orders.Query.Filters.Add(new Filter("CustomerType", FilterOperator.Equals, Sage.Accounting.SOP.CustomerAccountTypeEnum.Prospect));
             orders.Query.Filters.Add(new Filter("DocumentStatus", FilterOperator.Equals, Sage.Accounting.OrderProcessing.DocumentStatusEnum.Active));
             orders.Find();
             //Check to see if anything was found
@@ -189,7 +189,7 @@ namespace Sage.Web.Services.DataObjects
             //Get the Quotes
             Sage.Accounting.SOP.SOPOrderReturns orders = new Sage.Accounting.SOP.SOPOrderReturns();
             orders.Query.Filters.Add(new Filter("CRMAccount", FilterOperator.Equals, crmID));
-            orders.Query.Filters.Add(new Filter("CustomerType", FilterOperator.Equals, Sage.Accounting.SOP.CustomerAccountTypeEnum.Customer));
+            orders.Query.Filters.Add(new Filter("CustomerType", FilterOperator.Equals, Sage.Accounting.SOP.CustomerAccountTypeEnum.Prospect));
             orders.Query.Filters.Add(new Filter("DocumentStatus", FilterOperator.Equals, Sage.Accounting.OrderProcessing.DocumentStatusEnum.Active));
             orders.Find();
             //Check to see if anything was found
@@ -1309,7 +1309,9 @@ namespace Sage.Web.Services.DataObjects
                             trader.MainAddress.AddressLine2 = string.Empty;
                             trader.MainAddress.AddressLine3 = string.Empty;
                             trader.MainAddress.AddressLine4 = string.Empty;
-                            trader.MainAddress.CountryCode.Code = string.Empty;
+                            trader.MainAddress.City = string.Empty;
+                            trader.MainAddress.County = string.Empty;
+                            trader.MainAddress.AddressCountryCode = trader.CountryCode;
                             trader.MainAddress.PostCode = string.Empty;
                         }
 

@@ -126,7 +126,7 @@ namespace Sage.Accounting.OrderProcessing
 
 namespace Sage.Accounting.SOP
 {
-    public enum CustomerAccountTypeEnum { Customer, CashAccount }
+    public enum CustomerAccountTypeEnum { Customer, CashAccount, Prospect }
     public enum SOPConfirmationIntentEnum { ConfirmLater, ConfirmNow }
     public enum SOPOrderConversionStateEnum { None, Partial, Full }
     public enum UpdateFlags { None, NoValidation }
