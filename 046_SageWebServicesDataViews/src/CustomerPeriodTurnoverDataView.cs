@@ -74,6 +74,7 @@ namespace Sage.Web.Services.DataViews
             // 2025 give StartDate >= 1/4/2024 and < 1/4/2025.
             years.Query.Filters.Add(new Filter("YearRelativeToCurrentYear", Sage.Common.Data.FilterOperator.GreaterThanOrEqual, 0));
             years.Query.Sorts.Add(new Sort("YearRelativeToCurrentYear", true));
+            years.Find();
             DateTime? startdate = null;
             DateTime? enddate = null;
             foreach (SYSFinancialYearView year in years)
