@@ -69,13 +69,11 @@ namespace Sage.Web.Services.DataViews
 
         public CustomerSalesOrdersLinesDataView()
         {
-            // The first join is a right join, so rows come from the item link side even where no
-            // order line matches; the other joins are left joins and keep order lines whose
-            // lookups are missing.
+            // All joins are left joins and keep order lines whose lookups are missing.
             List<Join> joins = new List<Join>()
                                    {
                                        new Join("SOPOrderReturnLine", "SOPStandardItemLink", "SOPOrderReturnLineID",
-                                                "SOPOrderReturnLineID") { Type=JoinType.Right },
+                                                "SOPOrderReturnLineID") { Type=JoinType.Left },
                                        new Join("SOPOrderReturnLine", "SYSTaxRate", "TaxCodeID",
                                                 "SYSTaxRateID") { Type=JoinType.Left },
 									   new Join("SOPOrderReturnLine", "OrderReturnLineType", "LineTypeID",
