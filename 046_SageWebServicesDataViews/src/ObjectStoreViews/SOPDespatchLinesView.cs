@@ -17,11 +17,7 @@ namespace Sage.Web.Services.DataViews.ObjectStoreViews
         public const string FIELD_STOCKITEMCODE = "StockItemCode";
         public const string FIELD_STOCKITEMDESCRIPTION = "StockItemDescription";
         public const string FIELD_DESPATCHRECEIPTDATE = "DespatchReceiptDate";
-        /// <summary>
-        /// This constant is spelled differently from the DespatchReceiptQuantity property, so
-        /// matching a field by this constant will not find it.
-        /// </summary>
-        public const string FIELD_DESPATCHRECEIPTQUANTITY = "DespatchReceptQuantity";
+        public const string FIELD_DESPATCHRECEIPTQUANTITY = "DespatchReceiptQuantity";
         public const string FIELD_WAREHOUSE = "Warehouse";
 
         protected ObjectStore.Field _oSOPDespatchReceiptLineID;
