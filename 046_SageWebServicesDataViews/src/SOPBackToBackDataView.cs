@@ -28,10 +28,9 @@ namespace Sage.Web.Services.DataViews
             Join joinSOPOrderReturn = new Join("SOPOrderReturnLine", "SOPOrderReturn", "SOPOrderReturnID", "SOPOrderReturnID");
             joinSOPOrderReturn.Type = global::Sage.Common.Data.JoinType.LeftOuterJoin;
             listJoins.Add(joinSOPOrderReturn);
-            // Joins on the header ID against the line ID column, with a different join type from
-            // the others.
-            Join joinRequestedDeliveryDate = new Join("POPOrderReturnLine", "RequestedDeliveryDate", "POPOrderReturnID", "POPOrderReturnLineID");
-            joinRequestedDeliveryDate.Type = global::Sage.Common.Data.JoinType.LeftInnerJoin;
+            // Joins on the line ID, left outer like the others.
+            Join joinRequestedDeliveryDate = new Join("POPOrderReturnLine", "RequestedDeliveryDate", "POPOrderReturnLineID", "POPOrderReturnLineID");
+            joinRequestedDeliveryDate.Type = global::Sage.Common.Data.JoinType.LeftOuterJoin;
             listJoins.Add(joinRequestedDeliveryDate);
             #endregion
 
