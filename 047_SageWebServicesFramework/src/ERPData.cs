@@ -27,9 +27,9 @@ namespace Sage.Web.Services.Framework
     {
         public override string ToString()
         {
-            // After a failed parse, or on a default instance, the field is null and this throws
-            // NullReferenceException.
-            return _timeStampCalendar.ToString();
+            // After a failed parse, or on a default instance, the field is null and this returns
+            // an empty string.
+            return _timeStampCalendar ?? String.Empty;
         }
 
         #region Construction
