@@ -74,11 +74,14 @@ namespace Sage.Web.Services.Framework
             }
             //find required object
             EntityExtension extension = null;
-            // Loads lazily on first use; the null check runs outside the lock, so two threads can
-            // both start a load.
-            if (_extensions == null)
+            // Loads lazily on first use; the null check and the load run under the lock, so other
+            // threads wait until the list is complete.
+            lock (lockObject)
             {
-                LoadEntityExtensions();
+                if (_extensions == null)
+                {
+                    LoadEntityExtensions();
+                }
             }
 
             foreach (EntityExtension ee in _extensions)
@@ -100,9 +103,12 @@ namespace Sage.Web.Services.Framework
         public List<EntityExtension> GetAllExtensions()
         {
             // Returns the live list, so changes made by a caller affect every later lookup.
-            if (_extensions == null)
+            lock (lockObject)
             {
-                LoadEntityExtensions();
+                if (_extensions == null)
+                {
+                    LoadEntityExtensions();
+                }
             }
             return _extensions;
         }
