@@ -37,6 +37,7 @@ namespace Sage.Web.Services.Framework
             catch ( Exception )
             {
                 Console.WriteLine("HELLO");
+                throw;
             }
         }
 
