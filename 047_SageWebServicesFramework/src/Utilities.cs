@@ -75,10 +75,11 @@ namespace Sage.Web.Services.Framework
             {
                 return defaultValue;
             }
-            else if (Convert.ToDateTime(returnValue.ToString()) == DateTime.MinValue)
+            DateTime resultDate;
+            if (!DateTime.TryParse(returnValue.ToString(), out resultDate) || resultDate == DateTime.MinValue)
                 return defaultValue;
 
-            return Convert.ToDateTime(returnValue.ToString());
+            return resultDate;
 
         }
 
