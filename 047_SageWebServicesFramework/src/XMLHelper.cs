@@ -125,9 +125,8 @@ namespace Sage.Web.Services.Framework
 
                         target.AppendChild(newNode);
                     }
-                    // Recursion continues even below a node that was already copied, so matching
-                    // descendants can be appended a second time.
-                    if (node.HasChildNodes)
+                    // Recursion stops at a node that was already copied whole with its descendants.
+                    else if (node.HasChildNodes)
                         MergeSchemaCustomisations(targetDocument, node);
                 }
             }
