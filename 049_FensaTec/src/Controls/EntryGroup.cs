@@ -493,8 +493,8 @@ namespace FensaTec.Controls
         }
         public void Add(Entry item)
         {
-            // The COM position passed is Count + 1, while Insert passes the zero-based index.
-            _entryGroup.AddEntry(item.getComObject(), _entries.Count + 1, false);
+            // The COM position passed is Count, the zero-based end, as Insert passes the zero-based index.
+            _entryGroup.AddEntry(item.getComObject(), _entries.Count, false);
             _entries.Add(item);
         }
         public void Insert(int index, Entry item)
