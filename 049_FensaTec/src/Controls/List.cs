@@ -339,9 +339,9 @@ namespace FensaTec.Controls
 		/// <param name="item">The GridCol to add to the end of the labels. </param>
 		public void Add(GridCol item)
 		{
-			// The grid is given Count + 1 as the position, while the wrapper appends at Count; for
-			// a list of 3 columns the grid gets 4 and the wrapper index is 3.
-			_list.AddGridCol(item.getComObject(), _columns.Count+1, false);
+			// The grid is given Count as the position, matching where the wrapper appends; for
+			// a list of 3 columns both the grid and the wrapper use index 3.
+			_list.AddGridCol(item.getComObject(), _columns.Count, false);
 			_columns.Add(item);
 		}
 
