@@ -29,7 +29,7 @@ namespace FensaTec.UI
             {
                 // Repeated string concatenation; cost grows with the square of the item count for
                 // large panels.
-                html += "<tr><td>" + item.ToHtml() + "</td></tr>";
+                html += "<tr><td>" + (item == null ? "" : item.ToHtml()) + "</td></tr>";
             }
 
             return html;
