@@ -92,9 +92,9 @@ namespace FensaTec.Utils
 		/// <include file="XMLInclude.xml" path='//Setkeys/methods/setter[@name="keys"]/*' />
 		public bool SetKey( int keyId, int keyValue )
 		{
-			// Checked against the raw COM count, not Count, so the last index reported by Count is
-			// refused.
-			if( keyId >= 0 && keyId < CRMWrapper.ICrmKeys.Count )
+			// Checked against Count, not the raw COM count, so the last index reported by Count is
+			// accepted.
+			if( keyId >= 0 && keyId < this.Count )
 			{
 				CRMWrapper.ICrmKeys.SetKey( keyId, keyValue );
 				return true;
