@@ -108,7 +108,7 @@ namespace FensaTec.Utils
         public void Add(string key, string value)
         {
             // New keys are sent with false and added to the cache; existing keys are sent with
-            // true and the cache keeps its old value.
+            // true and their cached value is replaced.
             if (!ContainsKey(key))
             {
                 _translationFamily.AddTranslation(key, value, false);
@@ -117,6 +117,7 @@ namespace FensaTec.Utils
             else
             {
                 _translationFamily.AddTranslation(key, value, true);
+                _items[key] = value;
             }
         }
         public bool ContainsKey(string key)
