@@ -145,9 +145,10 @@ namespace FensaTec.WebObject
 			} 
 			catch (System.Exception ex)
 			{
-				// Unlike the edit page, the exception is logged and swallowed here; the caller
-				// sees only a false return after the rollback.
+				// Unlike the edit page, the exception is logged and shown as a page error here;
+				// the caller sees a false return after the rollback.
 				CRMWrapper.LogDotNetErrorMessage("DataPageDelete", "SaveChanges", ex.Message);	
+				AddError(ex.Message);
 
 			}
 			finally 
