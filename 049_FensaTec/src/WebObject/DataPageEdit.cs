@@ -385,11 +385,12 @@ namespace FensaTec.WebObject
                 // A workflow Selector is shown, with the default ID selected as the Record's own
                 // e.g. open add a new person screen, then the default workflow's primary record will be the person's 
                 // id.
+                ContentBox workflowBox = this.WorkflowScreen;
                 if (_isNew  || EntryGroups[0] == null || EntryGroups[0].getRecord == null )
                     this.FillWorkflowScreen(null);
                 else
                     FillWorkflowScreen(EntryGroups[0].getRecord);
-                v.Add(this.WorkflowScreen);
+                v.Add(workflowBox);
 
             }
             return v;
