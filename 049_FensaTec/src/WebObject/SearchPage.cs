@@ -62,7 +62,7 @@ namespace FensaTec.WebObject
             }
             catch (Exception e)
             {
-                CRMWrapper.LogDotNetErrorMessage("SearchPage", "Destructor", e.Message);
+                try { CRMWrapper.LogDotNetErrorMessage("SearchPage", "Destructor", e.Message); } catch (Exception) { }
             }
         }
         #endregion
