@@ -418,8 +418,7 @@ namespace FensaTec.Wrapper
                 Type[] types = new Type[0];
                 try
                 {
-                    // On a partial type load failure the types are not kept, so the array stays
-                    // empty and no "method not found" error is reported.
+                    // On a partial type load failure only the types that did load are kept.
                     types = assembly.GetTypes();
                 }
                 catch (ReflectionTypeLoadException reEx)
@@ -429,6 +428,7 @@ namespace FensaTec.Wrapper
                         // Handle exceptions
                         trace.AddTrace("Exception loading types from custom dll: " + exc.Message);
                     }
+                    types = Array.FindAll(reEx.Types, delegate(Type t) { return t != null; });
                 }
 
                 bool funcFound = false;
