@@ -74,11 +74,10 @@ namespace Sage.CrmOtlPlugin
 
             // A mail with no ReceivedByName is treated as one this user sent.
             Sent = (aEmailToFile.ReceivedByName == null || aEmailToFile.ReceivedByName.Equals(""));
-            // Both branches take the plain Body, so HTML mail is filed as its plain-text body even
-            // though comm_ishtml reports it as HTML.
+            // HTML mail is filed with its HTML body, matching what comm_ishtml reports.
             if (aEmailToFile.BodyFormat == OlBodyFormat.olFormatHTML)
             {
-                Body = aEmailToFile.Body;
+                Body = aEmailToFile.HTMLBody;
             }
             else
             {
