@@ -514,10 +514,9 @@ namespace Sage.CrmOtlPlugin
                                 }
                         }
 
-                        // The cell belongs to an image column but receives an Icon built from the
-                        // bitmap's HICON, so the marker is drawn as an icon, not as the bitmap
-                        // itself.
-                        lTrafficLightCell.Value = System.Drawing.Icon.FromHandle(((Bitmap)lTrafficImage).GetHicon());
+                        // The image column takes the marker bitmap itself, so no icon handle is
+                        // made for each cell.
+                        lTrafficLightCell.Value = lTrafficImage;
 
                         lFieldNameCell.Value = lConflictDetail.FieldName;
                     }
