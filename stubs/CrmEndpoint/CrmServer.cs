@@ -335,7 +335,7 @@ namespace CrmEndpoint
             foreach (string[] lKind in new[] { new[] { "Contact", "Contacts" }, new[] { "Task", "Tasks" }, new[] { "Appointment", "Appointments" } })
             {
                 lResult.Append("<sage" + lKind[1] + ">");
-                if ((string)lHeader.Element("sageUpload" + lKind[1]) == "true")
+                if ((string)lHeader.Element("sageDownload" + lKind[1]) == "true")
                 {
                     DateTime lSince = DateTime.ParseExact((string)lHeader.Element("sageLast" + lKind[0] + "SyncDate"), cDateFormat, CultureInfo.InvariantCulture);
                     foreach (CrmRecord lRecord in Records.Where(r => r.Kind == lKind[0] && r.Updated >= lSince))

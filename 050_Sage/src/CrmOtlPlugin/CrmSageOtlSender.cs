@@ -847,10 +847,11 @@ namespace Sage.CrmOtlPlugin
 			StringBuilder lMessage = new StringBuilder();
 			// A download query: the three upload flags are false and the details are empty. Only
 			// the three download flags follow the object types chosen for this run.
-			lMessage.Append(GetXMLMessage(GetXMLMessageHeader(false, false, false, //do we update the server?
+			lMessage.Append(GetXMLMessage(GetXMLMessageHeader(
 				((fIntegrator.SyncObjectTypes & SOSF_SyncObjectTypes.soContacts) == SOSF_SyncObjectTypes.soContacts),
 				((fIntegrator.SyncObjectTypes & SOSF_SyncObjectTypes.soTasks) == SOSF_SyncObjectTypes.soTasks),
 				((fIntegrator.SyncObjectTypes & SOSF_SyncObjectTypes.soAppointments) == SOSF_SyncObjectTypes.soAppointments),
+				false, false, false, //do we update the server?
 				"", "", ""), ""));
 			if (CrmGlobalSettings.DebugLevel >= 2)
 			{
