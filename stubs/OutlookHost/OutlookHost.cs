@@ -81,7 +81,8 @@ namespace OutlookHost
 
         public CommandBar Toolbar { get { return Explorer.CommandBars["CRM"]; } }
 
-        public CommandBarPopup Menu { get { return Explorer.CommandBars["Menu Bar"].Controls.Cast<CommandBarControl>().OfType<CommandBarPopup>().FirstOrDefault(p => p.Caption == "CRM"); } }
+        /// <summary>The add-in's CRM popup, which it puts in Outlook's File menu.</summary>
+        public CommandBarPopup Menu { get { return ((CommandBarPopup)Explorer.CommandBars["Menu Bar"].Controls[1]).Controls.Cast<CommandBarControl>().OfType<CommandBarPopup>().FirstOrDefault(p => p.Caption == "CRM"); } }
 
         /// <summary>The toolbar button, else the menu item, with this caption.</summary>
         public CommandBarButton Button(string aCaption)

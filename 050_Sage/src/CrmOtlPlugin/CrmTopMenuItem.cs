@@ -56,8 +56,13 @@ namespace Sage.CrmOtlPlugin
                     throw new SageAdvException("Cannot locate top menu bar item", "MJ1038", SageExceptionImportanceLevel.ilMajorError, false);
                 }
                 CommandBarControls menus = ((CommandBarPopup)controls[aPosition].Control).Controls;
-                foreach (CommandBarPopup item in menus)
+                foreach (CommandBarControl ctl in menus)
                 {
+                    CommandBarPopup item = ctl as CommandBarPopup;
+                    if (item == null)
+                    {
+                        continue;
+                    }
                     string str = item.Caption;
                     if (str == aCaption)
                     {
@@ -69,7 +74,7 @@ namespace Sage.CrmOtlPlugin
                 {
                     // Added at position 1 as a temporary control, so Office discards it when the
                     // application closes.
-                    rootMenuItem = (CommandBarPopup)(object)controls.Add(Microsoft.Office.Core.MsoControlType.msoControlPopup, 1, null, 1, false);
+                    rootMenuItem = (CommandBarPopup)(object)menus.Add(Microsoft.Office.Core.MsoControlType.msoControlPopup, 1, null, 1, true);
                 }
                 rootMenuItem.Caption = aCaption;
                 id = aID;
