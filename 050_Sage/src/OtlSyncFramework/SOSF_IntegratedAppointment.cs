@@ -573,7 +573,7 @@ namespace Sage.OtlSyncFramework
                         aAppointmentItem = null;
                     }
                     this.Modified = this.Modified || (aAppointmentItem == null);
-                    if (this.Modified)
+                    if (aAppointmentItem == null)
                         aAppointmentItem = (AppointmentItem)SOSF_OutlookIntegrator.Instance().CalendarFolder.Items.Add(OlItemType.olAppointmentItem);
                     SaveCommonProperties(aAppointmentItem);
                     SaveAttendeesInOutlook(aAppointmentItem);
