@@ -279,7 +279,7 @@ namespace Sage.OtlSyncFramework
       {
         mapper = SOSF_OutlookIntegrator.IDMapper.FindUsingOutlookEntryID(OutlookEntryID);
       }
-      if (mapper == null)
+      if (mapper == null && SageServerID != 0)
       {
         mapper =
           SOSF_OutlookIntegrator.IDMapper.FindUsingServerID(SageServerID,
