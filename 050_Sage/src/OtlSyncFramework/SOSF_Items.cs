@@ -270,10 +270,9 @@ namespace Sage.OtlSyncFramework
 				else
 				{
 					// A missing item forces Modified, so a new task is added to TasksFolder
-					// instead of writing to null. Whenever Modified is true, a new item is added
-					// and the passed item is not used.
+					// instead of writing to null. An existing item is updated in place.
 					Modified = Modified || (aTaskItem == null);
-					if (Modified)
+					if (aTaskItem == null)
 						aTaskItem = (TaskItem)SOSF_OutlookIntegrator.Instance().TasksFolder.Items.Add(OlItemType.olTaskItem);
 					SaveCommonProperties(aTaskItem);
 					// Save is called here only when UpdateTaskUserProperties returns false.
