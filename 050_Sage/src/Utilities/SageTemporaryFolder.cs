@@ -15,6 +15,7 @@ namespace Sage.Utilities
   {
     private bool fDeleteFolderOnDestruction;
     private string fPath;
+    private static readonly Random sRandom = new Random();
 
     /// <summary>
     /// This function generates random text of the given length
@@ -25,14 +26,15 @@ namespace Sage.Utilities
     public static string GenerateRandomText(int aLength)
     {
       StringBuilder builder = new StringBuilder(aLength);
-      // A new Random seeded from the clock on each call can give the same text to calls made close
-      // together.
-      Random random = new Random();
-      for (int i = 0; i < aLength; i++)
+      // One shared Random is used for all calls, so calls made close together get different text.
+      lock (sRandom)
       {
-        // The upper bound is exclusive, so 65..90 gives 'A' through 'Z'.
-        int next = random.Next(65, 91);
-        builder.Append((char)next);
+        for (int i = 0; i < aLength; i++)
+        {
+          // The upper bound is exclusive, so 65..90 gives 'A' through 'Z'.
+          int next = sRandom.Next(65, 91);
+          builder.Append((char)next);
+        }
       }
       return builder.ToString();
     }
@@ -86,8 +88,17 @@ namespace Sage.Utilities
       if(fDeleteFolderOnDestruction)
       {
         // Deletion runs on the finalizer thread at an undetermined time; recursive delete removes
-        // everything put in the folder, and any error here is thrown on the finalizer thread.
-        Directory.Delete(fPath, true);
+        // everything put in the folder, and errors here are ignored.
+        try
+        {
+          Directory.Delete(fPath, true);
+        }
+        catch (IOException)
+        {
+        }
+        catch (UnauthorizedAccessException)
+        {
+        }
       }
     }
   }
