@@ -139,7 +139,7 @@ namespace Sage.Utilities
                         }
                         else
                         {
-                            lResult = lMemberAddress.Name.Trim();
+                            lResult = lMemberAddress.Address.Trim();
                         }
                     }
                 }
