@@ -72,9 +72,8 @@ namespace OutlookAddIn
 
             if (aEmailToFile.BodyFormat == OlBodyFormat.olFormatHTML)
             {
-                // Both body formats read the plain-text Body, so HTML mails are filed as text
-                // while comm_ishtml still reports HTML.
-                Body = aEmailToFile.Body;
+                // HTML mails keep their HTML body, in line with comm_ishtml.
+                Body = aEmailToFile.HTMLBody;
             }
             else
             {
