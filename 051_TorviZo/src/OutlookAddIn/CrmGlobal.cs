@@ -55,10 +55,11 @@ namespace OutlookAddIn
 			// bar's Count; the Count check above only rejects values past the end.
 			otFileMenu = ((CommandBarPopup)otTopMenu[aPosition].Control).Controls;
 			
-			// Every control under this menu item is cast to CommandBarPopup, so a plain button
-			// among them would throw here.
-			foreach (CommandBarPopup mi in otFileMenu)
+			// Only popups under this menu item are compared; plain buttons among them are skipped.
+			foreach (CommandBarControl ctl in otFileMenu)
 			{
+				CommandBarPopup mi = ctl as CommandBarPopup;
+				if (mi == null) continue;
 				caption = mi.Caption;
 				
 				if (caption == aCaption)
@@ -67,11 +68,11 @@ namespace OutlookAddIn
 					break;
 				}
 			}
-			// When no popup with this caption exists, one is created at position 1 of the menu bar
-			// itself, not inside the menu found at aPosition.
+			// When no popup with this caption exists, one is created at position 1 inside the menu
+			// found at aPosition.
 			if (rootMenuItem == null)
 			{
-				rootMenuItem = (CommandBarPopup)otTopMenu.Add(
+				rootMenuItem = (CommandBarPopup)otFileMenu.Add(
 					MsoControlType.msoControlPopup,
 					1, null, 1, false);
 			}
