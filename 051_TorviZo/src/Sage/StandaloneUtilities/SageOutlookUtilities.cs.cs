@@ -61,19 +61,18 @@ namespace Sage.StandaloneUtilities
             {
                 aLogger.Log("MJ867", "Got distribution list...");
                 l_exch = aRecipient.AddressEntry;
-                // Each member overwrites returnValue, so only the last member's address is
-                // returned, not a comma-separated list.
+                // Each member's address is appended to returnValue, giving a comma-separated list.
                 foreach (AddressEntry l_entry in l_exch.Members)
                 {
                     if (l_entry != null)
                     if (l_entry.Type.Equals("EX"))
                     {
                         aLogger.Log("MJ868", "Exchange user - looking for email");
-                        returnValue = GetSMTPAddress(l_entry);
+                        returnValue = (returnValue.Length > 0 ? returnValue + "," : "") + GetSMTPAddress(l_entry);
                         aLogger.Log("MJ869", "Exchange address: '"+aRecipient.Address+"' resolved to: '"+returnValue+"'");
                     }else
                     {
-                        returnValue = l_entry.Name.Trim();
+                        returnValue = (returnValue.Length > 0 ? returnValue + "," : "") + l_entry.Address.Trim();
                     }
                 }
             }
