@@ -134,10 +134,10 @@ namespace TorviZo
                 Microsoft.Office.Interop.Outlook.Exception l_curr_ex_item = aAppointmentItem.GetRecurrencePattern().Exceptions[i];
                 foreach (SageIntegratedRecurringAppointmentException l_sob_ex_item in Exceptions)
                 {
-                    // A match needs a gap strictly between 0 and 1 minute, so identical times (a
-                    // difference of zero) do not match.
+                    // A match needs a gap of at least 0 and under 1 minute, so identical times (a
+                    // difference of zero) match.
                     if ((l_curr_ex_item.OriginalDate.Subtract(l_sob_ex_item.OriginalDateTime) < tENTH_SEC) && 
-                        (l_curr_ex_item.OriginalDate.Subtract(l_sob_ex_item.OriginalDateTime) > tZERO_TIME))
+                        (l_curr_ex_item.OriginalDate.Subtract(l_sob_ex_item.OriginalDateTime) >= tZERO_TIME))
                     {
                         l_found = true;
                         l_sob_ex_item.SaveInOutlook(l_curr_ex_item.AppointmentItem);
@@ -156,7 +156,7 @@ namespace TorviZo
                 foreach (Microsoft.Office.Interop.Outlook.Exception l_ex_item in aAppointmentItem.GetRecurrencePattern().Exceptions)
                 {
                     if ((l_ex_item.OriginalDate.Subtract(sob_ex_item.OriginalDateTime) < tENTH_SEC) && 
-                        (l_ex_item.OriginalDate.Subtract(sob_ex_item.OriginalDateTime) > tZERO_TIME))
+                        (l_ex_item.OriginalDate.Subtract(sob_ex_item.OriginalDateTime) >= tZERO_TIME))
                     {
                         l_found = true;
                         break;
