@@ -156,8 +156,8 @@ namespace TorviZo
                         if (Instance != -1) aPattern.Instance = Instance;
                         break;
                     default:
-                        // Yearly and other types end up here. The catch below only shows the
-                        // message, so the caller goes on with the type already assigned.
+                        // Yearly and other types end up here. The catch below shows the
+                        // message and passes the exception on to the caller.
                         throw new Sage.ExceptionHandling.SageAdvException("Recurring pattern not supported", "MML90", Sage.ExceptionHandling.SageExceptionImportanceLevel.ilMajorError, false);
                 }
 
@@ -180,9 +180,10 @@ namespace TorviZo
             }
             catch (System.Exception ex)
             {
-                // Failures are shown to the user and then swallowed, so the caller cannot tell
+                // Failures are shown to the user and then passed on, so the caller can tell
                 // that the save did not happen.
                 System.Windows.Forms.MessageBox.Show(ex.Message);
+                throw;
             }
             ValroTo.Logger.Log("MML57", "Saving recurrence pattern - End");
         }
