@@ -614,7 +614,13 @@ namespace BelreTec
 					int position = edtMDX.GetCharIndexFromPosition(cursorPos);
 					IADropTarget dropTarget = aDroper.getDropTargetAt(position);
 
-					aMember = (BIMember)dragItem;				
+					aMember = dragItem as BIMember;
+					if (aMember == null)
+					{
+						dragItem = null;
+						aDroper.unhighlightTokens(edtMDX);
+						return;
+					}
 
 					// Over a highlighted token, the token is replaced by the member's Name.
 					// Otherwise the UniqueName is inserted at the caret recorded on mouse down.
