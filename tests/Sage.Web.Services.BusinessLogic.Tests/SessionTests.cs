@@ -25,5 +25,19 @@ namespace Sage.Web.Services.BusinessLogic.Tests
             Exception error = Assert.Throws<Exception>(() => CyraliaIntegrator.Instance.Connect("manager", "", "Other", Guid.NewGuid().ToString()));
             Assert.Contains("was not found", error.Message);
         }
+
+        [Fact]
+        public void ASecondConnectWhileTheSessionsContextIsBusyGetsAContextOfItsOwn()
+        {
+            string sessionID = Guid.NewGuid().ToString();
+            CyraliaSessionContext busy = CyraliaIntegrator.Instance.Connect("manager", "", "demo", sessionID);
+            CyraliaSessionContext second = CyraliaIntegrator.Instance.Connect("manager", "", "demo", sessionID);
+            Assert.NotSame(busy, second);
+            Assert.Equal("demo", second.CompanyName);
+
+            CyraliaIntegrator.Instance.ResetSessionContext(busy, sessionID);
+            CyraliaIntegrator.Instance.ResetSessionContext(second, sessionID);
+            CyraliaIntegrator.Instance.Disconnect(sessionID);
+        }
     }
 }
