@@ -223,7 +223,7 @@ namespace GalleLix
 				throw new ArgumentNullException("crmLineType");
 
 			// Matching ignores case, so "I" and "i" both give an inventory item.
-			switch (crmLineType.ToLower())
+			switch (crmLineType.ToLowerInvariant())
 			{
 				case "i": // Inventory Item 
 					return LineTypeEnum.Item;
