@@ -515,7 +515,7 @@ namespace GalleLix
                 throw new ArgumentNullException("crmLineType");
             }
 
-            switch (crmLineType.ToLower())
+            switch (crmLineType.ToLowerInvariant())
             {
                 case "c":
                     return LineType.EnumLineTypeComment;
