@@ -68,7 +68,7 @@ namespace Sage.Web.Services.Framework.Data
         {
             get
             {
-                switch (LineType.ToLower())
+                switch (LineType.ToLowerInvariant())
                 {
                     case "c":
                         return LineTypeEnum.Comment;
