@@ -413,7 +413,7 @@ namespace GalleLix
 
                         // At this point we can inspect whether we have a custom element, a core element
                         // or a DefaultValue element.
-                        System.Collections.DictionaryEntry? dictionaryEntry = this.GetTransactionRequestEntry(item.Name.ToLower(), item.InnerText);
+                        System.Collections.DictionaryEntry? dictionaryEntry = this.GetTransactionRequestEntry(item.Name.ToLowerInvariant(), item.InnerText);
                         if (dictionaryEntry != null)
                         {
                             change.ChangeList.Add(dictionaryEntry.Value.Key.ToString(), dictionaryEntry.Value.Value);
