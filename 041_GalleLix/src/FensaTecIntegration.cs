@@ -125,7 +125,7 @@ public class FensaTecIntegration
         XmlDocument oCustomisations = new XmlDocument();
         XmlDocument oOutput = new XmlDocument();
 
-        string tempString = null;
+        string customisationXml = null;
 
         try
         {
@@ -151,7 +151,7 @@ public class FensaTecIntegration
                 }
                 try
                 {
-                    tempString = FileHelper.ReadFromResource("Sage.Web.Services.Resources", "Sage.Web.Services.Resources.CRM.XML.CRMCustomisations." + fileName);
+                    customisationXml = FileHelper.ReadFromResource("Sage.Web.Services.Resources", "Sage.Web.Services.Resources.CRM.XML.CRMCustomisations." + fileName);
                 }
                 catch (Exception e)
                 {
@@ -162,7 +162,7 @@ public class FensaTecIntegration
 
                 // oOutput is reused for every listed file; LoadXml replaces its whole contents, so
                 // nothing from an earlier file carries over into the next merge.
-                oOutput.LoadXml(tempString);
+                oOutput.LoadXml(customisationXml);
                 // Every listed resource is merged under the same root element, so the order of
                 // names in the list file is the order in which their nodes are appended.
                 XMLHelper.MergeDocuments(oCustomisations, oOutput.DocumentElement, "/getcustomisationsresponse");
