@@ -100,8 +100,7 @@ public class FensaTecIntegration
             entityCustomisations.DropEntityExtensions();
             XmlNode node = entityCustomisations.GetEntityConfigurations();
             ConfigurationConverter converter = new ConfigurationConverter();
-            XmlNode convertedNode = converter.ConvertToConfigSchema(node);
-            return convertedNode;
+            return converter.ConvertToConfigSchema(node);
         }
         catch (XmlException e)
         {
@@ -771,10 +770,7 @@ public class FensaTecIntegration
         priceService.GetInformation(request, response);
 
         PriceServiceConverter priceServiceConverter = new PriceServiceConverter();
-        Sage.Web.Services.PriceServiceResponse priceServiceResponse = priceServiceConverter.ConvertPriceServiceInfo(response);
-
-
-        return priceServiceResponse;
+        return priceServiceConverter.ConvertPriceServiceInfo(response);
     }
 
     #endregion Price Service Methods
@@ -904,9 +900,7 @@ public class FensaTecIntegration
 
         OrderLineValuesConverter orderLineConverter = new OrderLineValuesConverter();
 
-        OrderLineValuesResponse orderLineResponse = orderLineConverter.ConvertOrderLineInfo(erpOrderLineValues);
-
-        return orderLineResponse;
+        return orderLineConverter.ConvertOrderLineInfo(erpOrderLineValues);
     } 
 
     #endregion Order Methods

@@ -91,8 +91,7 @@ namespace GalleLix
 				// Enum.Parse ignores case here, so "created" and "CREATED" give the same action,
 				// but a state text that is no member name throws ArgumentException and stops the
 				// whole request.
-				ERPTransactionActionEnum action = (ERPTransactionActionEnum)Enum.Parse(typeof(ERPTransactionActionEnum), key, true);
-				return action;
+				return (ERPTransactionActionEnum)Enum.Parse(typeof(ERPTransactionActionEnum), key, true);
 			}
 		}
 
