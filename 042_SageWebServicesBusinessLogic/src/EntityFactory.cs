@@ -211,9 +211,7 @@ namespace Sage.Web.Services.BusinessLogic
                     }
                 }
 
-                XmlNode result = xmlDocument.DocumentElement;
-
-                return result;
+                return xmlDocument.DocumentElement;
             }
             catch (Exception ex)
             {
