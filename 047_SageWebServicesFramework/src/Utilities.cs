@@ -117,10 +117,7 @@ namespace Sage.Web.Services.Framework
         /// <returns></returns>
         public static string GetExtensionsPath()
         {
-            string pInstallPath = string.Empty;
-            pInstallPath = @"c:\sage\";
-            string ExtensionsPath = Path.Combine(pInstallPath, global::Sage.Web.Services.Framework.Properties.Settings.Default.SynchronisationExtensions);
-            return ExtensionsPath;
+            return Path.Combine(@"c:\sage\", global::Sage.Web.Services.Framework.Properties.Settings.Default.SynchronisationExtensions);
         }
 
         /// <summary>
