@@ -201,9 +201,8 @@ namespace Sage.OtlSyncFramework
                     // A missing item forces Modified, so a new calendar item is always added in
                     // that case.
                     Modified = Modified || (aAppointmentItem==null);
-                    // When Modified is set a new item is always added to the calendar folder, even
-                    // if an existing one was passed in and kept.
-                    if (Modified) aAppointmentItem = (AppointmentItem)SOSF_OutlookIntegrator.Instance().CalendarFolder.Items.Add(OlItemType.olAppointmentItem);
+                    // An existing item is updated in place; only a missing one is added.
+                    if (aAppointmentItem == null) aAppointmentItem = (AppointmentItem)SOSF_OutlookIntegrator.Instance().CalendarFolder.Items.Add(OlItemType.olAppointmentItem);
                     SaveCommonProperties(aAppointmentItem);
                     SaveAttendeesInOutlook(aAppointmentItem);
                     if (Pattern.HasChanged(aAppointmentItem.GetRecurrencePattern())) aAppointmentItem.ClearRecurrencePattern();
