@@ -98,6 +98,15 @@ namespace Sage.CrmOtlPlugin.Tests
             Assert.Equal("Offer body", lFiled["comm_email"]);
             Assert.Contains(Crm.Attachments.Values, a => System.Text.Encoding.UTF8.GetString(a) == "offer text");
             Assert.Contains("Filed 1 e-mail(s): Filed offer", OutlookCRMPluginClass.Pages.Last());
+
+            MailItem lHtmlMail = Outlook.Add<MailItem>(OlDefaultFolders.olFolderInbox, m =>
+            {
+                m.Subject = "Filed HTML offer"; m.BodyFormat = OlBodyFormat.olFormatHTML; m.Body = "Offer"; m.HTMLBody = "<p><b>Offer</b></p>";
+                m.SenderEmailAddress = "buyer@example.com"; m.ReceivedByName = "user";
+            });
+            Outlook.Explorer.Select(lHtmlMail);
+            Assert.True(Outlook.Press("FileEmail"));
+            Assert.Equal("<p><b>Offer</b></p>", Crm.Emails.Single(e => e["comm_note"] == "Filed HTML offer")["comm_email"]);
         }
 
         [Fact]
