@@ -34,7 +34,7 @@ namespace FensaTec.UI
 			
 			foreach (UIObject obj in this)
 			{
-				buff = buff + "<td>" + obj.ToHtml() + "</td>";
+				buff = buff + "<td>" + (obj == null ? "" : obj.ToHtml()) + "</td>";
 			}
 			
 			buff = "<tr>" + buff + "</tr>";
