@@ -171,7 +171,7 @@ namespace FensaTec.Wrapper
 			{
                 // If formatting or logging the first message fails, only the exception text is
                 // logged, straight to the page at level 1.
-                success = _iCrmWebPage.LogMessage("dotnet", e.Message, 1);
+                try { success = _iCrmWebPage.LogMessage("dotnet", e.Message, 1); } catch (Exception) { success = false; }
 			}
 
 			return success;
