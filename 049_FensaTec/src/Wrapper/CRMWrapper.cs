@@ -72,27 +72,26 @@ namespace FensaTec.Wrapper
 		internal static ICrmMetadata ICrmMetadata
 		{
 			get { return _iCrmMetadata; }
-			// The cast is redundant but harmless; the setter lets other code in this assembly swap
-			// the interface directly.
-			set { _iCrmMetadata = (ICrmMetadata) value; }
+			// The setter lets other code in this assembly swap the interface directly.
+			set { _iCrmMetadata = value; }
 		}
 
 		internal static ICrmUserSession ICrmUserSession
 		{
 			get { return _iCrmUserSession; }
-			set { _iCrmUserSession = (ICrmUserSession) value; }
+			set { _iCrmUserSession = value; }
 		}
 
 		internal static ICrmKeys ICrmKeys
 		{
 			get { return _iCrmKeys; }
-			set { _iCrmKeys = (ICrmKeys) value; }
+			set { _iCrmKeys = value; }
 		}
 
 		internal static ICrmDispatch ICrmDispatch
 		{
 			get { return _iCrmDispatch; }
-			set { _iCrmDispatch = (ICrmDispatch) value; }
+			set { _iCrmDispatch = value; }
 		}
 
 		#endregion
