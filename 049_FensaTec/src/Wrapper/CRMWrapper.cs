@@ -182,7 +182,7 @@ namespace FensaTec.Wrapper
 		}
 		#endregion
         /////////////////
-        #region Membek
+        #region String Methods
 
         public static string GetValidString(string instr)
         {
