@@ -32,7 +32,6 @@ namespace FensaTec.Wrapper
                 try
                 {
                     trace.AddTrace("ExecWebPage," + APluginFile + "," + AFunctionToCall);
-                    string funcNameToCall = AFunctionToCall;
 
                     // check that file exists
                     FileInfo fi = new FileInfo(APluginFile);
@@ -66,7 +65,7 @@ namespace FensaTec.Wrapper
 
                         try 
                         {
-					        remotedomain.ExecWebPageNew(fullFileName, funcNameToCall);
+					        remotedomain.ExecWebPageNew(fullFileName, AFunctionToCall);
                         } 
                         catch(FensaTecException SecEx) 
                         {
