@@ -57,15 +57,15 @@ namespace FensaTec.Wrapper
                         
                         // The wrapper is created in the child domain and used through a proxy, so
                         // the page object is handed across with SetWebPage before anything runs.
-                        CRMWrapper remotedomain = 	(CRMWrapper)childDomain.CreateInstanceAndUnwrap(System.Reflection.Assembly.GetExecutingAssembly().FullName, "FensaTec.Wrapper.CRMWrapper");
+                        CRMWrapper remoteWorker = 	(CRMWrapper)childDomain.CreateInstanceAndUnwrap(System.Reflection.Assembly.GetExecutingAssembly().FullName, "FensaTec.Wrapper.CRMWrapper");
 
-                        remotedomain.SetWebPage(WebObject);
+                        remoteWorker.SetWebPage(WebObject);
 
                         DebugMessage("got remote worker ");
 
                         try 
                         {
-					        remotedomain.ExecWebPageNew(fullFileName, AFunctionToCall);
+					        remoteWorker.ExecWebPageNew(fullFileName, AFunctionToCall);
                         } 
                         catch(FensaTecException SecEx) 
                         {
@@ -74,7 +74,7 @@ namespace FensaTec.Wrapper
                         }
                         finally 
                         {
-                            remotedomain.UnloadWebPage();
+                            remoteWorker.UnloadWebPage();
                             trace.AddTrace("NET - UNLOAD app domain:");
                             AppDomain.Unload(childDomain);
                         }
