@@ -162,8 +162,9 @@ namespace IAEngine.IAUserCommand
         {
             get
             {
-                // This throws if SetValue has not stored a value yet.
-                return _theUpdateValue.ToString();
+                // This throws if SetValue has not stored a value yet. The value goes into the
+                // UPDATE CUBE statement, so a number is written with the invariant culture's point.
+                return ((IConvertible)_theUpdateValue).ToString(System.Globalization.CultureInfo.InvariantCulture);
             }
         }
 
