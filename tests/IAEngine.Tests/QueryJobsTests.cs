@@ -19,6 +19,34 @@ namespace IAEngine.Tests
         }
 
         [Fact]
+        public void J3_PatternSearchByPagesDeliversOnePage()
+        {
+            IASession s = Session();
+            int from = 0, total;
+            IAMemberSet page = s.FindMembersByPattern("[Product]", null, ref from, 1, out total, "*o*", true);
+            Assert.Equal(3, total);
+            Assert.Equal(1, page.Count);
+        }
+
+        [Fact]
+        public void J4_FilterWithAFractionalValueRunsUnderACommaCulture()
+        {
+            IASession s = Session();
+            IACommand c = BikesByAmount(s);
+            IAMemberSet amount = s.CreateMemberSet();
+            amount.Add(s.LookupMember("[Measures].[Amount]"));
+            c.Axes[IAAxisConstants.AXIS_ROWS].SetFilter1Info(IAFilterTypeConstants.FILTERTYPE_ABOVE_INCL, false, 200.75, 0, amount);
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                Assert.True(c.Execute());
+                Assert.Equal(new[,] { { "Road" } }, c.Result.ResultGrid.GetRowHeaders(false));
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
+        [Fact]
         public void J4_QueryWithSlicerSortAndPagesDrillsThroughToItsRows()
         {
             IASession s = Session();
