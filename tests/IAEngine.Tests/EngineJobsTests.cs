@@ -256,6 +256,32 @@ namespace IAEngine.Tests
         }
 
         [Fact]
+        public void J14_StorageKeepsAFileAndALongTextWhole()
+        {
+            IAStorage store = new IAStorage();
+            // A text file that starts with a character outside the basic plane.
+            string src = Path.Combine(Root, "smile.txt"), back = Path.Combine(Root, "smile.back");
+            byte[] data = System.Text.Encoding.UTF8.GetBytes("\U0001F600 sales notes");
+            File.WriteAllBytes(src, data);
+            store.WriteFileToStore(src, "smile.txt", IAStorage.IA_File_Types.FTYPE_GENERAL);
+            store.ReadFileFromStore(back, "smile.txt", IAStorage.IA_File_Types.FTYPE_GENERAL);
+            Assert.Equal(data, File.ReadAllBytes(back));
+            store.DeleteFile("smile.txt", IAStorage.IA_File_Types.FTYPE_GENERAL);
+
+            // The two bytes of the umlaut lie on both sides of the first 4096-byte read.
+            string text = new string('a', 4095) + "\u00e4b";
+            object w = store.WriteToStore("long.txt", IAStorage.IA_File_Types.FTYPE_GENERAL);
+            store.StringToStore(text, w);
+            store.CloseStore(w);
+            object r = store.ReadFromStore("long.txt", IAStorage.IA_File_Types.FTYPE_GENERAL);
+            string read;
+            store.StringFromStore(out read, r);
+            store.CloseStore(r);
+            store.DeleteFile("long.txt", IAStorage.IA_File_Types.FTYPE_GENERAL);
+            Assert.Equal(text, read);
+        }
+
+        [Fact]
         public void J15_ReportAndDebugWriteToTheLocalLogAndFailuresRethrowOnRequest()
         {
             string mark = Guid.NewGuid().ToString("N");
