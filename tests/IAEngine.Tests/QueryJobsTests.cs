@@ -7,7 +7,7 @@ using Xunit;
 
 namespace IAEngine.Tests
 {
-    // Queries, write-back, calculated members and named sets (issue 7), and the pattern lookup of J3.
+    // Queries, write-back, calculated members and named sets, and the pattern lookup of J3.
     public partial class EngineJobsTests
     {
         [Fact]
