@@ -107,7 +107,7 @@ namespace IAEngine
 						null,
 												aMemberName == null ? null : ( aMemberName.StartsWith("[") ? null : aMemberName) ,
 												aMemberName == null ? null : ( aMemberName.StartsWith("[") ? aMemberName : null) , null, null,
-												8
+												(int)IABaseMembers.IA_TREEOPS.IA_TO_SELF
 												});
 				DataTable tbl = dSet.Tables[0];
 				if (tbl.Rows.Count > 0)
@@ -342,7 +342,7 @@ namespace IAEngine
 			/// </summary>
 			internal static _treeMember LinkOnTop(IABaseSession aSession, string aDimName, _treeMember onChild)
 			{
-				int mask = 8;
+				int mask = (int)IABaseMembers.IA_TREEOPS.IA_TO_SELF;
 				BIConnection c = null;
 				try
 				{
@@ -405,7 +405,7 @@ namespace IAEngine
 			/// </summary>
 			internal void LinkOnChildren(IABaseSession aSession, string aDimName, _treeMember onChild)
 			{
-				int mask = 1;
+				int mask = (int)IABaseMembers.IA_TREEOPS.IA_TO_CHILDREN;
 				BIConnection c = null;
 				try
 				{
@@ -457,7 +457,7 @@ namespace IAEngine
 		/// </summary>
 		private static _treeMember tMem(IABaseSession aSession, string aDimName, string aName)
 		{
-			int mask = 8;
+			int mask = (int)IABaseMembers.IA_TREEOPS.IA_TO_SELF;
 			BIConnection c = null;
 			try
 			{
