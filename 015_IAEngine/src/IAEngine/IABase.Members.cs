@@ -642,7 +642,7 @@ namespace IAEngine
 			{
 				conn = aSession.baseConnection.getConnection(aSession.SessionID);
 				// IA_TO_ALL is 24, which is SELF (8) plus DESCENDANTS (16).
-				ds = conn.GetSchemaDataSet(AdomdSchemaGuid.Members, null, null, aSession.cubeName, null, null, null, null, null, null, null, 4, (int)IA_TREEOPS.IA_TO_ALL);
+				ds = conn.GetSchemaDataSet(AdomdSchemaGuid.Members, null, null, aSession.cubeName, null, null, null, null, null, null, null, (int)MemberTypeEnum.Formula, (int)IA_TREEOPS.IA_TO_ALL);
 				dt = ds.Tables[0];
 				foreach (DataRow row in dt.Rows)
 				{
