@@ -421,7 +421,7 @@ namespace Sage.MMSAdmin.AddOns
 
 					using(AddOnFile file = GetAddOnsSDBXFile(i))
 					{
-						if(file.Manifest.Files != null)
+						if(file != null && file.Manifest.Files != null)
 						{
 							foreach(ManifestFile f in file.Manifest.Files)
 							{
