@@ -117,6 +117,24 @@ namespace Sage.MMSAdmin.WebService.Tests
         }
 
         [Fact]
+        public void DependencyOnAnInstalledAddOnIsMetByAWildcardVersion()
+        {
+            Service admin = AdminSession.Open();
+            string guid = Guid.NewGuid().ToString();
+            Guid task = Guid.NewGuid();
+            admin.AddOnInstall(task.ToString(), Package(guid, "1.2.0", guid + ".htm"), null);
+            Assert.Equal(AsyncTaskStatus.Succeeded, AdminSession.WaitForTask(admin, null, task).TaskStatus);
+
+            var manifest = new Manifest
+            {
+                Guid = Guid.NewGuid().ToString(), Name = "Dependent add-on", Version = "1.0.0", CreationDate = "2024-01-31",
+                RequiresApplications = new List<Dependency> { new Dependency { Type = DependencyType.AddOn, Guid = guid, Versions = new List<string> { "1.*" } } },
+            };
+            using (var file = new AddOnFile(AddOnTools.CreatePackage(manifest, null)))
+                Assert.Empty(RequirementConflicts.NewMerged(admin.AddOnInstallationConflicts(file.GetFile("Manifest.xml"))).Requires);
+        }
+
+        [Fact]
         public void AlertAndPublisherSettingsAreStoredAndReadBack()
         {
             Service admin = AdminSession.Open();
