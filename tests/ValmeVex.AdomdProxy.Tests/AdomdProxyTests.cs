@@ -97,5 +97,17 @@ namespace ValmeVex.AdomdProxy.Tests
             Assert.Equal(12.0, cells.Cells[0, 1].Value);
             Assert.Null(cells.Cells[1, 1].Value);
         }
+
+        [Fact]
+        public void CellSetWithAnEmptyFirstAxisHasNoCells()
+        {
+            BICellSet cells = new BICommand(
+                "SELECT NON EMPTY {[Year].[2024]} ON COLUMNS, {[Product].[Parts]} ON ROWS FROM [Sales] WHERE ([Measures].[Amount])",
+                connection, connection.Cubes["Sales"]).ExecuteCellSet();
+
+            Assert.Equal(0, cells.Axes[0].Positions.Count);
+            Assert.Equal(1, cells.Axes[1].Positions.Count);
+            Assert.Equal(0, cells.Cells.Count);
+        }
     }
 }
