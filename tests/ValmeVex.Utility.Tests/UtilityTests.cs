@@ -34,6 +34,24 @@ namespace ValmeVex.Utility.Tests
         }
 
         [Fact]
+        public void MessageFileTextsKeepTheirPlusSignsAndAccents()
+        {
+            string file = Path.GetTempFileName();
+            File.WriteAllText(file, "5|Press Ctrl+S to save|Press Ctrl+S to store\n2|Size|Größe\n");
+            try
+            {
+                TerminologyManager.LoadMessageFile(file);
+                Assert.Equal("Press Ctrl+S to store", TerminologyManager._MSG_(TerminologyManager.TextType.Message, "Press Ctrl+S to save"));
+                Assert.Equal("Größe", TerminologyManager._MSG_(TerminologyManager.TextType.LABEL, "Size"));
+            }
+            finally
+            {
+                TerminologyManager.LoadMessageFile(null);
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
         public void LibrariesBesideTheHelperAreLoadedByName()
         {
             Assert.Equal("Contoso Ltd", AssemblyManager.GetFieldValue("IABranding", "IABranding", "company"));
