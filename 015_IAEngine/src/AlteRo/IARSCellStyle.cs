@@ -417,7 +417,7 @@ namespace AlteRo
 			get
 			{
 				// The "F" format gives two decimals, so a width of 1 is written as "1.00pt".
-				return String.Format("{0:F}pt",_topBorderW);
+				return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F}pt",_topBorderW);
 			}
 		}
 
@@ -480,7 +480,7 @@ namespace AlteRo
 		{
 			get
 			{
-				return String.Format("{0:F}pt",_bottomBorderW);
+				return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F}pt",_bottomBorderW);
 			}
 		}
 
@@ -543,7 +543,7 @@ namespace AlteRo
 		{
 			get
 			{
-				return String.Format("{0:F}pt",_leftBorderW);
+				return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F}pt",_leftBorderW);
 			}
 		}
 
@@ -606,7 +606,7 @@ namespace AlteRo
 		{
 			get
 			{
-				return String.Format("{0:F}pt",_rightBorderW);
+				return String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F}pt",_rightBorderW);
 			}
 		}
 
