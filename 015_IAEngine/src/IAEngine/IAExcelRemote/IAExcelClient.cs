@@ -537,8 +537,8 @@ namespace IAEngine.IAExcelRemote
 			return _tcpExcelService;
 		}
 		/// <summary>
-		/// No try block here, so config or connection errors reach the caller; the proxy is cached
-		/// even if WhoAreYou returns null.
+		/// No try block here, so config or connection errors reach the caller; a proxy whose
+		/// WhoAreYou returns null is not kept.
 		/// </summary>
 		internal static IIAExcelServer _connectToWebExcelService()
 		{
@@ -546,7 +546,10 @@ namespace IAEngine.IAExcelRemote
             _webExcelService = new IAWebDeployService();
             _webExcelService.Url = _HttpServerUrl;
 			if(_webExcelService.WhoAreYou()==null)
+			{
+				_webExcelService = null;
 				return null;
+			}
 			return _webExcelService;
 		}
 		/// <summary>
