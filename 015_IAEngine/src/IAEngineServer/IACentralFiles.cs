@@ -675,7 +675,10 @@ namespace IAEngineServer
         dirs = System.IO.Directory.GetDirectories(fromLocal);
         foreach (string aDir in dirs)
         {
-          CopyDirectoryToServer(u, pw, aDir, Path.Combine(toCentral, Path.GetFileName(aDir)));
+          if (!CopyDirectoryToServer(u, pw, aDir, Path.Combine(toCentral, Path.GetFileName(aDir))))
+          {
+            return false;
+          }
         }
         return true;
       }
