@@ -57,16 +57,21 @@ namespace IAEngine.AlteRo.Tests
             return rs;
         }
 
-        static string WorkbookText(string xlsFile)
+        static byte[] WorkbookBytes(string xlsFile)
         {
             using (RootStorage root = RootStorage.OpenRead(xlsFile))
             using (CfbStream s = root.OpenStream("Workbook"))
             {
                 MemoryStream m = new MemoryStream();
                 s.CopyTo(m);
-                byte[] b = m.ToArray();
-                return Encoding.Unicode.GetString(b) + Encoding.Unicode.GetString(b, 1, b.Length - 1) + Encoding.GetEncoding(28591).GetString(b);
+                return m.ToArray();
             }
+        }
+
+        static string WorkbookText(string xlsFile)
+        {
+            byte[] b = WorkbookBytes(xlsFile);
+            return Encoding.Unicode.GetString(b) + Encoding.Unicode.GetString(b, 1, b.Length - 1) + Encoding.GetEncoding(28591).GetString(b);
         }
 
         static IASession Session()
@@ -166,6 +171,26 @@ namespace IAEngine.AlteRo.Tests
             RSLinking.LoadXML(file, false);
             RSLinking loaded = RSLinking.FindLinkToRS("Shop", "Sales", "[Product]", Regions, "Region");
             Assert.Equal("N", loaded.ResolveToParameter(s.LookupMember("[Product].[Bikes].[Mountain]")));
+        }
+
+        [Fact]
+        public void J10_AWorkbookWrittenAnewStillFindsItsSheet()
+        {
+            IASQLRS rs = Published();
+            rs.Report = Regions;
+            rs.YourRef = "Q1";
+            Options("RS-SP2");
+            ArrayList hlinks;
+            string error;
+            byte[] b = WorkbookBytes(rs.RenderAsXL(out hlinks, out error));
+
+            // The BOUNDSHEET record gives the stream position of its worksheet's BOF record, which
+            // follows the records added to the workbook globals.
+            int at = 0;
+            while (BitConverter.ToUInt16(b, at) != 0x85) at += 4 + BitConverter.ToUInt16(b, at + 2);
+            int sheet = BitConverter.ToInt32(b, at + 4);
+            Assert.Equal(0x809, BitConverter.ToUInt16(b, sheet));
+            Assert.Equal(0x10, BitConverter.ToUInt16(b, sheet + 6));
         }
 
         [Fact]
