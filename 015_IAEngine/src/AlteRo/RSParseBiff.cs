@@ -198,7 +198,8 @@ namespace AlteRo
             {
 
                 NextRecord();
-                if (c == r_types.EOF)
+                // the end of a sheet, not of a substream embedded in it
+                if (c == r_types.EOF && _depth == 0)
                 {
                     ClearSkipRecords();
                     EmitPendingUpdates();
@@ -569,6 +570,7 @@ namespace AlteRo
         long[] BOFs = new long[10];
         int _BOF = 0;
         int _EOF = 0;
+        int _depth = 0; // substreams open at the record read
         bool atBOF = false;
         bool atEOF = false;
         long firstROW_at = 0;
@@ -858,7 +860,8 @@ namespace AlteRo
                 last_c = c;
                 c = (r_types)RSParseBiff.asInt(b_h[0], b_h[1]);
 
-                if (c == r_types.BOF)
+                // substreams embedded in a sheet, such as charts, are not sheets
+                if (c == r_types.BOF && _depth++ == 0)
                 {
                     if (_BOF >= BOFs.Length)
                     {
@@ -874,6 +877,7 @@ namespace AlteRo
                 else if (c == r_types.EOF)
                 {
                     _EOF += 1;
+                    _depth -= 1;
                 }
 
                 return true;
