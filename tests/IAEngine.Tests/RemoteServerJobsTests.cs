@@ -95,6 +95,14 @@ namespace IAEngine.Tests
             Assert.False(File.Exists(local));
         }
 
+        [Fact]
+        public void J12_AnEmptyFolderCopiesFromTheServer()
+        {
+            string empty = Lib + "\\Empty";
+            Assert.True(IACentralFiles.CreateDirectory(empty));
+            Assert.True(IACentralFiles.CopyDirectoryFromServer(empty, Path.Combine(Root, "empty-back")));
+        }
+
         const string ReportSet =
             "<ReportSet Catalog=\"Shop\" Cube=\"Sales\">" +
             "<Query Name=\"Bikes\" Title=\"Bikes by amount\">SELECT {[Measures].[Amount]} ON COLUMNS, {[Product].[Bikes].CHILDREN} ON ROWS FROM [Sales]</Query>" +
