@@ -1135,7 +1135,7 @@ namespace AlteRo
             byte[] exn = new byte[s.Length + 16];
 
             setTwoBytes((int)r_types.EXTERNNAME, exn, 0);
-            setTwoBytes((int)exn.Length - 4, exn, 2);
+            setTwoBytes(exn.Length - 4, exn, 2);
 
             setTwoBytes(0x0000, exn, 4);
             setTwoBytes(0x0000, exn, 6);
@@ -1187,7 +1187,7 @@ namespace AlteRo
             setTwoBytes((int)r_types.SUPBOOK, sup, 0);
             setTwoBytes(4, sup, 2);
 
-            setTwoBytes((int)scount, sup, 4);
+            setTwoBytes(scount, sup, 4);
             setTwoBytes(0x0401, sup, 6);
 
             this._out(sup);
@@ -1377,7 +1377,7 @@ namespace AlteRo
             byte[] fs = new byte[s.Length + 2 + 1 + 4];
 
             setTwoBytes((int)r_types.STRING, fs, 0);
-            setTwoBytes((int)fs.Length - 4, fs, 2);
+            setTwoBytes(fs.Length - 4, fs, 2);
 
             setTwoBytes(s.Length, fs, 4);
 
@@ -1508,7 +1508,7 @@ namespace AlteRo
                 bool hasMoniker = ((b[28] & 20) == 0) ? false : true;
 
                 // data link
-                var filename = (string)null;
+                string filename = null;
                 try
                 {
                     int rbcol = 32;
