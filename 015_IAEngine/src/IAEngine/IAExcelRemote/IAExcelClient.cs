@@ -5,7 +5,7 @@ namespace IAEngine.IAExcelRemote
 	using System.Security.Principal;
 	using System.IO;
 	using global::IAEngine.IAEngineRx;
-	using IAServiceCORE = IAServiceCore.IAService;
+	using IAService = IAServiceCore.IAService;
 
 	/// <summary>
 	/// Process-wide static client. TCP remoting is tried first and the web service is the fallback,
@@ -466,7 +466,7 @@ namespace IAEngine.IAExcelRemote
 				_willConfigure = false;
 				try
 				{
-					StreamReader f = new StreamReader(IAServiceCORE.FindConfig());
+					StreamReader f = new StreamReader(IAService.FindConfig());
 					string rd;
 					IAWebServicesRx	 wss = new IAWebServicesRx();
 					IATcpRx		 tcp = new IATcpRx();
@@ -570,11 +570,11 @@ namespace IAEngine.IAExcelRemote
 					u = System.Security.Principal.WindowsIdentity.GetCurrent().Name;
 				}
 				Object ctx = null;
-                byte[] stc = IAServiceCORE.ClientContextToken(out ctx);
+                byte[] stc = IAService.ClientContextToken(out ctx);
                 byte[] atc = _srv.AcceptAuthenticateRequest(stc, u, pw, yref);
 				if(atc == null)
 					return false;
-				while((stc=IAServiceCORE.AcceptServerResponse(ctx,atc)) != null)
+				while((stc=IAService.AcceptServerResponse(ctx,atc)) != null)
 				{
 					atc = _srv.AcceptClientResponse(stc,yref);
 				}
