@@ -221,6 +221,8 @@ namespace LorriNo
 
                 if (string.IsNullOrEmpty(oBISettings.CurrentPurchaseTradingPeriodReference))
                 {
+                    oBISettings.CurrentPurchaseTradingPeriod = (AnalysisTradingPeriod)d.PurchaseTradingPeriods[0];
+                    oBISettings.CurrentPurchaseTradingPeriodReference = d.PurchaseTradingPeriods[0].ToString();
                     this.purchaseTradingComboBox.SelectedIndex = 0;
                 }
 
