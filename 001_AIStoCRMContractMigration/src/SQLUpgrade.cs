@@ -102,6 +102,7 @@ namespace AIStoCRMContractMigration
             if (!oResult.Succeeded)
             {
                 MessageBox.Show(this, oResult.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                runSQLButton.Enabled = false;
                 return;
             }
 
@@ -112,6 +113,7 @@ namespace AIStoCRMContractMigration
             if (!oResult.Succeeded)
             {
                 MessageBox.Show(this, oResult.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                runSQLButton.Enabled = false;
                 return;
             }
             MessageBox.Show(this, "Sage 200 CRM database parameters and integration verfied successfully.", "Database Connection OK", MessageBoxButtons.OK, MessageBoxIcon.Information);
