@@ -33,6 +33,8 @@ namespace Sage.MMSAdmin.WebService.Tests
                     answer = Soap(url, "ConfigDBParametersGet", "");
                 }
                 Assert.Contains("<ConfigDBParametersGetResult>sqlbox</ConfigDBParametersGetResult><DB>NewCfg</DB>", answer);
+                // Saving secures the configuration: a client that has not logged on is refused before any server is reached.
+                Assert.Contains("<ResultID>DBConfigInvalidLogonSessionId</ResultID>", Soap(url, "CheckMMSAdminExists", "<server>127.0.0.1,1</server>"));
             });
         }
 

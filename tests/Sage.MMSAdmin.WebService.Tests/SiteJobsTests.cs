@@ -152,6 +152,8 @@ namespace Sage.MMSAdmin.WebService.Tests
             Assert.Equal("127.0.0.1", config.SMTPHost);
             Assert.Equal("2525", config.SMTPPort);
             Assert.Equal("False", config.SMTPClientUseSSL);
+            // A client that has not logged on is not given the stored mail password.
+            Assert.Null(new Service().GetPublisherConfiguration().SMTPPassword);
         }
 
         [Fact]
