@@ -22,9 +22,11 @@ namespace RelatedEntities.Tests
         {
             crm.AddRelationship(link, 1, 1, "Since 2020");
             crm.AddRelationship(link, 1, 2, "");
+            crm.Server.Execute("UPDATE RelatedEntityLinks SET renl_description = @p0", "Staff on the \"Acme\" payroll");
 
             string boxes = crm.Run("RunREList", Acme);
             Assert.Contains(">Employer</a>", boxes);
+            Assert.Contains("title=\"Staff on the &quot;Acme&quot; payroll\"", boxes);
             Assert.Contains("Since 2020\" class=\"REBoxRowText\" >Smith</a>", boxes);
             Assert.Contains(">Jones</a>", boxes);
 
