@@ -135,7 +135,7 @@ namespace BelreTec
 			trvCube.Nodes.Clear();
 
 			miColNode = trvCube.Nodes.Add (aCube.Caption);
-			miColNode.Tag = (object) aCube;
+			miColNode.Tag = aCube;
 			miColNode.ImageIndex = 13;
 			miColNode.SelectedImageIndex = 13;						
 
@@ -148,7 +148,7 @@ namespace BelreTec
 				if (allowed)
 				{
 					dimensionNode = miColNode.Nodes.Add (aDimension.Caption);
-					dimensionNode.Tag = (object) aDimension;
+					dimensionNode.Tag = aDimension;
 					dimensionNode.ImageIndex = 12;
 					dimensionNode.SelectedImageIndex = 12;
 			
@@ -157,7 +157,7 @@ namespace BelreTec
 						aHierarchy = aDimension.Hierarchies[j];
 
 						hierarchyNode = dimensionNode.Nodes.Add (aHierarchy.Caption);
-						hierarchyNode.Tag = (object) aHierarchy;
+						hierarchyNode.Tag = aHierarchy;
 						hierarchyNode.ImageIndex = 14;
 						hierarchyNode.SelectedImageIndex = 14;
 			
@@ -166,7 +166,7 @@ namespace BelreTec
 							aLevel = aHierarchy.Levels[k];
 
 							levelNode = hierarchyNode.Nodes.Add (aLevel.Caption);
-							levelNode.Tag = (object) aLevel;
+							levelNode.Tag = aLevel;
 
 							// The image list has per-depth icons for 0 to 11. Deeper levels share
 							// icon 11.
@@ -191,14 +191,14 @@ namespace BelreTec
 								{
 									BIMember aMember = members[l];
 									memberNode = levelNode.Nodes.Add (aMember.Caption);
-									memberNode.Tag = (object) aMember;
+									memberNode.Tag = aMember;
 
 									if (aMember.ChildCount > 0)
 									{
 										placeHolder = memberNode.Nodes.Add("__placeholder");
 										// The placeholder is tagged with itself. AfterExpand tells
 										// it apart from member nodes by that TreeNode tag type.
-										placeHolder.Tag = (object) placeHolder;
+										placeHolder.Tag = placeHolder;
 									}
 								}
 
@@ -209,7 +209,7 @@ namespace BelreTec
 									IAMore aMore = new IAMore(maxDisplay);
 
 									memberNode = levelNode.Nodes.Add(more);
-									memberNode.Tag = (object) aMore;
+									memberNode.Tag = aMore;
 									memberNode.ImageIndex = 15;
 									memberNode.SelectedImageIndex = 15;
 								}
@@ -262,7 +262,7 @@ namespace BelreTec
 					aNode = parentNode.Nodes.Add(anMDXFunction.Caption);
 					aNode.ImageIndex = 2;
 					aNode.SelectedImageIndex = 2;
-					aNode.Tag = (object)aFunction;
+					aNode.Tag = aFunction;
 				}
 			}
 
@@ -469,7 +469,7 @@ namespace BelreTec
 							{
 								anotherMember = children[i];
 								memberNode = aNode.Nodes.Add(anotherMember.Caption);
-								memberNode.Tag = (object) anotherMember;
+								memberNode.Tag = anotherMember;
 								if (anotherMember.LevelDepth < 12)
 								{
 									memberNode.SelectedImageIndex = anotherMember.LevelDepth;
@@ -484,7 +484,7 @@ namespace BelreTec
 								if (anotherMember.ChildCount > 0)
 								{
 									placeHolder = memberNode.Nodes.Add("__placeholder");
-									placeHolder.Tag = (object) placeHolder;
+									placeHolder.Tag = placeHolder;
 								}
 							}
 
@@ -496,7 +496,7 @@ namespace BelreTec
 								IAMore aMore = new IAMore(maxDisplay);
 
 								moreNode = aNode.Nodes.Add(more);
-								moreNode.Tag = (object) aMore;
+								moreNode.Tag = aMore;
 								moreNode.ImageIndex = 15;
 								moreNode.SelectedImageIndex = 15;
 							}
@@ -811,7 +811,7 @@ namespace BelreTec
 						aMember = members[i];
 
 						moreNode = aTreeNode.Parent.Nodes.Add(aMember.Caption);
-						moreNode.Tag = (object)aMember;
+						moreNode.Tag = aMember;
 						if (aMember.LevelDepth < 12)
 						{
 							imageIndex = aMember.LevelDepth;
@@ -827,7 +827,7 @@ namespace BelreTec
 						if (aMember.ChildCount != 0 )
 						{
 							moreNode = moreNode.Nodes.Add("__placeHolder__");
-							moreNode.Tag = (object) moreNode;
+							moreNode.Tag = moreNode;
 						}
 					}
 
@@ -839,7 +839,7 @@ namespace BelreTec
 						moreNode = aTreeNode.Parent.Nodes.Add(more);
 						moreNode.ImageIndex = 17;
 						moreNode.SelectedImageIndex = 17;
-						moreNode.Tag = (object) new IAMore(aMore.thisPosition + maxDisplay);
+						moreNode.Tag = new IAMore(aMore.thisPosition + maxDisplay);
 					}
 
 					// The clicked pager is removed last, after the new members and any new pager
