@@ -518,13 +518,13 @@ namespace IADimensionSelector
         private void pumDragToRow_Click(object sender, EventArgs e)
         {
             if (bravoRoFilter.SelectedNodes.Count == 0) return;
+            dragItems = new ArrayList();
+            for (int i = 0; i < bravoRoFilter.SelectedNodes.Count; i++)
+            {
+                dragItems.Add(((TreeNode)bravoRoFilter.SelectedNodes[i]).Tag);
+            }
             if (p_canDragDrop)
             {
-                dragItems = new ArrayList();
-                for (int i = 0; i < bravoRoFilter.SelectedNodes.Count; i++)
-                {
-                    dragItems.Add(((TreeNode)bravoRoFilter.SelectedNodes[i]).Tag);
-                }
                 bravoRoFilter.DoDragDrop(dragItems, DragDropEffects.Copy | DragDropEffects.Move);
             }
             dragTarget = lstRows;
