@@ -3364,7 +3364,10 @@ namespace IADimensionTree
 							{
 								aMem = aMem.ParentMember;
 								aNode = this.getMembersNode(aMem);
-								selected.Add(aNode.LastNode);
+								if (aNode != null)
+								{
+									selected.Add(aNode.LastNode);
+								}
 							}
 						}
 					}
