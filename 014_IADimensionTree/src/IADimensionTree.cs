@@ -831,6 +831,7 @@ namespace IADimensionTree
 			p_expandList  = new ArrayList();
 			p_memberNodeList = new ArrayList();
 			trvMembers.Nodes.Clear();
+			calcMemNod = null;
 			lstSelections.Items.Clear();
 
 			// On the measures dimension placed on rows, multi-select is turned off before the tree
