@@ -656,6 +656,7 @@ namespace TalteTo
                     if ( aTarget != null )
                     {
                         aTarget.replaceText(edtMDX, aItem.Name);
+                        this.dragItem = null;
                     }
                     else
                     {
