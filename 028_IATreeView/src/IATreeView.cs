@@ -545,6 +545,7 @@ namespace IATreeView
                 }
                 else
                 {
+                    clearSelectedNodes();
                     if(p_sel.Count > 0)
                     {
                         TreeNode node = (TreeNode)p_sel[0];
