@@ -87,6 +87,17 @@ namespace IACheckServer.Tests
         }
 
         [Fact]
+        public void ALineWithoutAPortIsRewrittenAndTheOtherLinesKept()
+        {
+            File.WriteAllText(Cfg, "http://127.0.0.1:8080/IALoggingService/EltaTixService.asmx\nTCP://127.0.0.2/IAApplicationLibraryServices\n");
+            using (Answer("127.0.0.1", "No", p => { }))
+                IACheckServer.checkServer("IAApplicationLibraryServices");
+            string[] lines = File.ReadAllLines(Cfg);
+            Assert.Equal("http://127.0.0.1:8080/IALoggingService/EltaTixService.asmx", lines[0]);
+            Assert.Equal("TCP://127.0.0.1/IAApplicationLibraryServices", lines[1]);
+        }
+
+        [Fact]
         public void CheckServerGivesUpWhenThePromptIsCancelled()
         {
             using (Answer("", "Yes", p => { }))
