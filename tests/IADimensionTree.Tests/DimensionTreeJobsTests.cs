@@ -130,6 +130,28 @@ namespace IADimensionTree.Tests
         }
 
         [Fact]
+        public void ACalculationKeepsItsFormulaWhenAnEditIsRefused()
+        {
+            ControlHost.OnDialog<frmCalcMem>(d =>
+            {
+                d.Controls.Find("edtName", true)[0].Text = "Cycles";
+                ControlHost.Click(d, "OK");
+            });
+            Menu("New Calculation", Node("All Product", "Bikes", "Road"), Node("All Product", "Bikes", "Mountain"));
+            ControlHost.OnDialog<frmCalcMem>(d =>
+            {
+                ControlHost.Find<TalteTo.TalteTo>(d).theMDX = "SUM({[Product].[Bikes].[Road],";
+                ControlHost.Click(d, "OK");
+                ControlHost.Click(d, "Cancel");
+            });
+            Menu("Edit", Node("Calculations").Nodes[0]);
+            Assert.Contains(ControlHost.Messages, m => m.Contains("Unable to create Calculated Member"));
+            IACalcMember kept = h.Session.CalcMembers["Cycles"];
+            Assert.NotNull(kept);
+            Assert.Equal("SUM({[Product].[Bikes].[Road],[Product].[Bikes].[Mountain]})", kept.ExpressionString);
+        }
+
+        [Fact]
         public void NamedSetIsMadeFromTheSelectionAndEditedThroughTheNamedSetDialog()
         {
             ControlHost.OnDialog<frmInput>(d =>
