@@ -62,5 +62,44 @@ namespace IARepServ.Tests
                 if (last == null) key.DeleteValue("LastWRSLocation", false); else key.SetValue("LastWRSLocation", last);
             }
         }
+
+        [Fact]
+        public void SaveIntoAnEmptyFolderReturnsItsPathWithTheName()
+        {
+            ReportServerHost.Start();
+            Directory.CreateDirectory(Path.Combine(ReportServerHost.Catalog, "Sales", "2024"));
+            RegistryKey key = Registry.CurrentUser.CreateSubKey(Key);
+            object last = key.GetValue("LastWRSLocation");
+            key.SetValue("LastWRSLocation", ReportServerHost.Url);
+            try
+            {
+                IARepServ repServ = new IARepServ();
+                // What a user does: Go, type a name, pick the empty folder, Save.
+                Timer t = new Timer { Interval = 200 };
+                t.Tick += delegate
+                {
+                    Form f = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x is frmDirectory);
+                    if (f == null || !f.Visible) return;
+                    t.Stop();
+                    ((Button)Find(f, "butGO")).PerformClick();
+                    Find(f, "edtName").Text = "Q1";
+                    TreeView tree = (TreeView)Find(f, "trvFolders");
+                    TreeNode sales = tree.Nodes[0].Nodes.Cast<TreeNode>().Single(n => n.Text == "Sales");
+                    tree.SelectedNode = sales.Nodes.Cast<TreeNode>().Single(n => n.Text == "2024");
+                    f.BeginInvoke((Action)(() => ((Button)Find(f, "butOK")).PerformClick()));
+                    f.BeginInvoke((Action)(() => { if (f.Visible) f.Close(); }));
+                };
+                t.Start();
+                repServ.showDirectory(false);
+                t.Dispose();
+
+                Assert.Equal("/Sales/2024/Q1", repServ.theFilename);
+            }
+            finally
+            {
+                key = Registry.CurrentUser.CreateSubKey(Key);
+                if (last == null) key.DeleteValue("LastWRSLocation", false); else key.SetValue("LastWRSLocation", last);
+            }
+        }
     }
 }
