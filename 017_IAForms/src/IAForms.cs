@@ -41,14 +41,14 @@ public class IAForms
     public bool loadFormSizeAndPos(Form frm, bool sizeable)
     {
         int result;
-        bool real = false;
+        bool found = false;
 
         // The centring bounds come from the screen that contains point (0,0).
         Rectangle screen = Screen.GetBounds(new Point(0, 0));
 
         frm.StartPosition = FormStartPosition.Manual;
 
-        Assembly _thisAssembly;
+        Assembly brandingAssembly;
         Stream strm;
 
         string ns;
@@ -68,13 +68,13 @@ public class IAForms
             if (result != -1)
             {
                 frm.Width = result;
-                real = true;
+                found = true;
             }
             result = (int)regKey.GetValue(frm.Name + "_Height", -1);
             if (result != -1)
             {
                 frm.Height = result;
-                real = true;
+                found = true;
             }
         }
         // The size is set before this point because centring uses the current Height and Width.
@@ -83,7 +83,7 @@ public class IAForms
         if (result != -1)
         {
             frm.Top = result;
-            real = true;
+            found = true;
         }
         else
         {
@@ -93,17 +93,17 @@ public class IAForms
         if (result != -1)
         {
             frm.Left = result;
-            real = true;
+            found = true;
         }
         else
         {
             frm.Left = (int)((screen.Width - frm.Width) / 2);
         }
-        _thisAssembly = BrandingManager.GetBrandingAssembly();
+        brandingAssembly = BrandingManager.GetBrandingAssembly();
         ns = "IABranding.Images";
         // The icon is optional. A missing or empty resource, or an icon that fails to load, leaves
         // the default icon in place.
-        strm = _thisAssembly.GetManifestResourceStream(ns + ".FormIcon.ico");
+        strm = brandingAssembly.GetManifestResourceStream(ns + ".FormIcon.ico");
         if (strm != null)
         {
             if (strm.Length > 0)
@@ -123,16 +123,16 @@ public class IAForms
         // This must run after the form's controls exist, because only controls present now get a
         // help handler.
         addContextHelp(frm);
-        return real;
+        return found;
     }
 
     public Stream formIcon()
     {
 
-        Assembly _thisAssembly = BrandingManager.GetBrandingAssembly();
+        Assembly brandingAssembly = BrandingManager.GetBrandingAssembly();
         Stream strm;
         string ns = "IABranding.Images";
-        strm = _thisAssembly.GetManifestResourceStream(ns + ".FormIcon.ico");
+        strm = brandingAssembly.GetManifestResourceStream(ns + ".FormIcon.ico");
         return strm;
     }
 
@@ -204,13 +204,13 @@ public class IAForms
         RegistryKey regKey;
 
         regKey = Registry.LocalMachine.OpenSubKey(@"Software\BridaTix\Excel Edition\4.0");
-        String startformname = (String)regKey.GetValue("InstalledProduct", "");
-        if (!startformname.EndsWith(@"\")) startformname += @"\";
-        startformname += "cHelp.txt";
+        String helpFile = (String)regKey.GetValue("InstalledProduct", "");
+        if (!helpFile.EndsWith(@"\")) helpFile += @"\";
+        helpFile += "cHelp.txt";
 
-        if (File.Exists(startformname))
+        if (File.Exists(helpFile))
         {
-            StreamReader sr = File.OpenText(startformname);
+            StreamReader sr = File.OpenText(helpFile);
 
             String input = sr.ReadLine();
             if (input != null) input = input.Trim();
