@@ -87,7 +87,7 @@ public class IAForms
         }
         else
         {
-            frm.Top = (int)((screen.Height - frm.Height) / 2);
+            frm.Top = (screen.Height - frm.Height) / 2;
         }
         result = (int)regKey.GetValue(frm.Name + "_Left", -1);
         if (result != -1)
@@ -97,7 +97,7 @@ public class IAForms
         }
         else
         {
-            frm.Left = (int)((screen.Width - frm.Width) / 2);
+            frm.Left = (screen.Width - frm.Width) / 2;
         }
         brandingAssembly = BrandingManager.GetBrandingAssembly();
         ns = "IABranding.Images";
