@@ -2039,7 +2039,7 @@ namespace IADimensionTree
 				{
 					try
 					{
-						aCalcMem = (IAEngine.IAUserSession.IACalcMember)p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,null,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,true,newMemberName,null);
+						aCalcMem = p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,null,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,true,newMemberName,null);
 					}
 					catch
 					{
@@ -2050,7 +2050,7 @@ namespace IADimensionTree
 				{
 					try
 					{
-						aCalcMem = (IAEngine.IAUserSession.IACalcMember)p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,theParentMember,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,true,newMemberName,null);	
+						aCalcMem = p_theDimSel.Session.CalcMembers.CreateCalcMemberFromString(p_theDimSel.Hierarchy,theParentMember,newMemberName,mdxStr,"",0,IAEngine.IAEngineEnum.IA_DDLScopeConstants.IA_DDL_SCOPE_USER,true,newMemberName,null);	
 					}
 					catch
 					{

@@ -607,7 +607,7 @@ namespace IARepServ
 		//========================================================================
 		private void tlbMain_ButtonClick(object sender, System.Windows.Forms.ToolBarButtonClickEventArgs e)
 		{
-			TreeNode node = (TreeNode)trvFolders.SelectedNode;
+			TreeNode node = trvFolders.SelectedNode;
 			if (node == null)
 			{
 				return;
