@@ -80,6 +80,7 @@ namespace Sage.Web.Services.DataViews
             years.Query.Filters.Add(new Filter("YearRelativeToCurrentYear", Sage.Common.Data.FilterOperator.GreaterThanOrEqualTo, 0));
             // Sort
             years.Query.Sorts.Add(new Sort("YearRelativeToCurrentYear", true));
+            years.Find();
             DateTime? lowerDate = null;
             DateTime? upperDate = null;
             // If the current year is missing, no lower bound is applied, and if no following year
