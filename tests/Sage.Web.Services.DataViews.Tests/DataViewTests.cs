@@ -137,6 +137,51 @@ namespace Sage.Web.Services.DataViews.Tests
         }
 
         [Fact]
+        public void CustomerPeriodTurnoverViewGivesOnlyThePeriodsOfTheCurrentFinancialYear()
+        {
+            Run("CREATE TABLE SYSFinancialYear (SYSFinancialYearID INTEGER, FinancialYearStartDate DATETIME, YearRelativeToCurrentYear INTEGER, NumberOfPeriodsInYear INTEGER);" +
+                "CREATE TABLE SLCustomerAccount (SLCustomerAccountID INTEGER, CustomerAccountNumber TEXT);" +
+                "CREATE TABLE SLAnalysisPeriod (SLAnalysisPeriodID INTEGER, PeriodReference TEXT, StartDate DATETIME, EndDate DATETIME);" +
+                "CREATE TABLE SLCustomerPeriodValue (SLCustomerAccountID INTEGER, SLAnalysisPeriodID INTEGER, TotalInvoiceValueToDate NUMERIC, TotalCreditNoteValueToDate NUMERIC," +
+                " TotalCashValueToDate NUMERIC, TotalProfitValueToDate NUMERIC, TotalInvoiceValueToDateInBase NUMERIC, TotalCredNoteValueToDateInBase NUMERIC," +
+                " TotalCashValueToDateInBase NUMERIC, TotalProfitValueToDateInBase NUMERIC, ExchangeRateGainOrLoss NUMERIC, TotalFinanceChargesApplied NUMERIC);" +
+                "INSERT INTO SYSFinancialYear VALUES (1, '2024-04-01 00:00:00', -1, 12), (2, '2025-04-01 00:00:00', 0, 12), (3, '2026-04-01 00:00:00', 1, 12);" +
+                "INSERT INTO SLCustomerAccount VALUES (1, 'ABB001');" +
+                "INSERT INTO SLAnalysisPeriod VALUES (1, '2024/1', '2024-04-01 00:00:00', '2024-04-30 00:00:00'), (2, '2025/1', '2025-04-01 00:00:00', '2025-04-30 00:00:00')," +
+                " (3, '2025/2', '2025-05-01 00:00:00', '2025-05-31 00:00:00'), (4, '2026/1', '2026-04-01 00:00:00', '2026-04-30 00:00:00');" +
+                "INSERT INTO SLCustomerPeriodValue VALUES (1, 1, 10, 0, 0, 0, 10, 0, 0, 0, 0, 0), (1, 2, 20, 0, 0, 0, 20, 0, 0, 0, 0, 0)," +
+                " (1, 3, 30, 0, 0, 0, 30, 0, 0, 0, 0, 0), (1, 4, 40, 0, 0, 0, 40, 0, 0, 0, 0, 0);");
+
+            ERPDataList result = Fetch("CustomerPeriodTurnoverDataView", new List<OrderBy>(), Filter("intforeignid", FilterOperator.Equal, "1"));
+
+            Assert.Equal(new[] { "2025/1", "2025/2" }, result.DataList.Select(r => (string)r.DataList["PeriodReference"]).ToArray());
+            Assert.Equal(20.0, Convert.ToDouble(result.DataList[0].DataList["InvoiceValueToDate"]));
+        }
+
+        [Fact]
+        public void BackToBackViewGivesEachPurchaseLineItsOwnRequestedDelivery()
+        {
+            Run("CREATE TABLE POPOrderReturnLine (POPOrderReturnLineID INTEGER, POPOrderReturnID INTEGER, ItemCode TEXT, LineQuantity NUMERIC);" +
+                "CREATE TABLE POPOrderReturn (POPOrderReturnID INTEGER, DocumentNo TEXT, SupplierID INTEGER);" +
+                "CREATE TABLE PLSupplierAccount (PLSupplierAccountID INTEGER, SupplierAccountName TEXT);" +
+                "CREATE TABLE SOPOrderReturnLine (SOPOrderReturnLineID INTEGER, SOPOrderReturnID INTEGER, POPOrderReturnLineID INTEGER);" +
+                "CREATE TABLE SOPOrderReturn (SOPOrderReturnID INTEGER, DocumentNo TEXT, DocumentDate DATETIME);" +
+                "CREATE TABLE RequestedDeliveryDate (POPOrderReturnLineID INTEGER, Quantity NUMERIC, DeliveryDate DATETIME);" +
+                "INSERT INTO POPOrderReturn VALUES (1, 'PO1', 4); INSERT INTO PLSupplierAccount VALUES (4, 'Dale Supplies');" +
+                "INSERT INTO POPOrderReturnLine VALUES (1, 1, 'BOLT', 5), (2, 1, 'NUT', 7);" +
+                "INSERT INTO SOPOrderReturn VALUES (9, 'SO9', '2026-01-05 00:00:00'); INSERT INTO SOPOrderReturnLine VALUES (91, 9, 1), (92, 9, 2);" +
+                "INSERT INTO RequestedDeliveryDate VALUES (1, 5, '2026-02-01 00:00:00'), (2, 7, '2026-03-01 00:00:00');");
+
+            ERPDataList result = Fetch("SOPBackToBackDataView", new List<OrderBy>(), Filter("SOPOrderReturnID", FilterOperator.Equal, "9"));
+
+            ERPData[] rows = result.DataList.OrderBy(r => (string)r.DataList["StockItemCode"]).ToArray();
+            Assert.Equal(new[] { "BOLT", "NUT" }, rows.Select(r => (string)r.DataList["StockItemCode"]).ToArray());
+            Assert.Equal(new[] { 5.0, 7.0 }, rows.Select(r => Convert.ToDouble(r.DataList["RequestedDelQty"])).ToArray());
+            Assert.Equal(new DateTime(2026, 3, 1), Convert.ToDateTime(rows[1].DataList["RequestedDelDate"]));
+            Assert.Equal("Dale Supplies", rows[1].DataList["SupplierAccountName"]);
+        }
+
+        [Fact]
         public void RegistryServesEveryViewWithItsSchema()
         {
             List<string> names = DataViewFactory.Factory.GetAllViewNames();
