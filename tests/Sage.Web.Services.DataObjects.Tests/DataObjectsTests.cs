@@ -1,7 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using Mono.Data.Sqlite;
+using Sage.Accounting.OrderProcessing;
+using Sage.Accounting.PriceBook;
 using Sage.Accounting.TaxModule;
+using Sage.Accounting.TradeLedger;
 using Sage.ObjectStore;
 using Sage.Web.Services.Framework;
 using Xunit;
@@ -54,6 +59,72 @@ namespace Sage.Web.Services.DataObjects.Tests
             OrderLineValuesUtilities.CalculateValues(amount);
             Assert.Equal(20m, amount.DataList[OrderLineValuesUtilities.VALUE_UNITDISCOUNTPERCENT]);
             Assert.Equal(40m, amount.DataList[OrderLineValuesUtilities.VALUE_LINETOTAL]);
+        }
+
+        [Fact]
+        public void ChangesArePagedTenAtATimeWhenNoPageSizeIsConfigured()
+        {
+            for (int i = 1; i <= 12; i++)
+            {
+                new Sage.Accounting.Stock.Warehouse { Name = "Warehouse " + i.ToString("00") }.Update();
+            }
+
+            ERPDataList first = new Warehouse().GetChanges(new CyraliaApplication(), CyraliaDataWrapper.FIRSTTOKEN);
+            Assert.Equal(10, first.DataList.Count);
+            Assert.False(first.AtEnd);
+
+            ERPDataList next = new Warehouse().GetChanges(new CyraliaApplication(), first.DataList.Last().Token);
+            Assert.Equal(new[] { "Warehouse 11", "Warehouse 12" }, next.DataList.Select(d => d.DataList[Warehouse.CHANGE_NAME]).ToArray());
+            Assert.True(next.AtEnd);
+        }
+
+        [Fact]
+        public void ContactWithoutASalutationIsSentWithAnEmptyOne()
+        {
+            TraderContact contact = new TraderContact { FirstName = "Ann", LastName = "Abbey" };
+            contact.Update();
+
+            ERPData data = new CustomerContactDataWrapper().ProcessEntity(contact, "1");
+
+            Assert.Equal(string.Empty, data.DataList[Person.CHANGE_SALUTATION]);
+            Assert.Equal("Ann Abbey", data.DataList[Person.CHANGE_CONTACTNAME]);
+        }
+
+        private static ERPData PricingLine(LineTypeEnum lineType, decimal total)
+        {
+            ERPData line = new ERPData();
+            line.DataList.Add(OrderHeaderUtilities.VALUE_LINETYPE, lineType);
+            line.DataList.Add(OrderHeaderUtilities.VALUE_LINETOTALVALUE, total);
+            line.DataList.Add(OrderHeaderUtilities.VALUE_LINETAXVALUE, 0m);
+            line.DataList.Add(OrderHeaderUtilities.VALUE_LINETAXCODE, 1);
+            return line;
+        }
+
+        [Fact]
+        public void PricingDetailsKeepEachLineOnceAndTotalTheFreeTextLine()
+        {
+            new TaxCode { Code = 0, Name = "Zero rated", TaxRate = 0 }.Update();
+            new TaxCode { Code = 1, Name = "Standard", TaxRate = 20 }.Update();
+            ERPData header = new ERPData();
+            foreach (string name in new[] { OrderHeaderUtilities.VALUE_SETTLEMENTDISCPERCENT, OrderHeaderUtilities.VALUE_TOTALBASETAXVALUE,
+                OrderHeaderUtilities.VALUE_TOTALCHARGESVALUE, OrderHeaderUtilities.VALUE_TOTALDISCOUNTEDNETVALUE, OrderHeaderUtilities.VALUE_TOTALDISCOUNTVALUE,
+                OrderHeaderUtilities.VALUE_TOTALGOODSVALUE, OrderHeaderUtilities.VALUE_TOTALGROSSVALUE, OrderHeaderUtilities.VALUE_TOTALGROSSVALUEINCLSETTDISC,
+                OrderHeaderUtilities.VALUE_TOTALNETVALUE, OrderHeaderUtilities.VALUE_DOCUMENTDISCOUNTPERCENTVALUE })
+            {
+                header.DataList.Add(name, 0m);
+            }
+            header.DataList.Add(OrderHeaderUtilities.VALUE_SETTLEMENTDISCDAYS, 0);
+            header.DataList.Add(OrderHeaderUtilities.VALUE_AREPRICESTAXINCLUSIVE, false);
+            header.DataList.Add(OrderHeaderUtilities.VALUE_TAXONLYDOCUMENT, false);
+            header.DataList.Add(OrderHeaderUtilities.VALUE_DISCOUNTORSURCHARGETYPE, DiscountOrSurchargeTypeEnum.Discount);
+            header.DataList.Add(PriceServiceUtilities.FIELD_LINEITEMS, new List<ERPData> { PricingLine(LineTypeEnum.Comment, 0), PricingLine(LineTypeEnum.FreeText, 30) });
+
+            new PriceServiceUtilities().GetPricingDetails(header);
+
+            Assert.Equal(new object[] { LineTypeEnum.Comment, LineTypeEnum.FreeText },
+                ((List<ERPData>)header.DataList[PriceServiceUtilities.FIELD_LINEITEMS]).Select(l => l.DataList[OrderHeaderUtilities.VALUE_LINETYPE]).ToArray());
+            Assert.Equal(30m, header.GetDecimal(OrderHeaderUtilities.VALUE_TOTALNETVALUE));
+            Assert.Equal(36m, header.GetDecimal(OrderHeaderUtilities.VALUE_TOTALGROSSVALUE));
         }
 
         [Fact]
