@@ -52,14 +52,14 @@ namespace Sage.Web.Services.DataViews
                                           "DocumentNo",
                                           "PostCode",
                                           "CustomerAccountName"
-                                          }; //23-08-2016: Add two fields mapped with S200csool_StockItemType - Ticket#2016080210000096
+                                          };
         
 
         /// <summary>
         /// These names are added to the exclusion dictionary so they are not given the external
         /// prefix.
         /// </summary>
-        private static string[] _excludePrefix = new[] //TFS#2016090810000097 - Changes For Version 10.0.4 Development
+        private static string[] _excludePrefix = new[]
         {
              "ItemID", 
              "CustomerID",
@@ -79,7 +79,7 @@ namespace Sage.Web.Services.DataViews
 									   new Join("SOPOrderReturnLine", "OrderReturnLineType", "LineTypeID",
                                                 "OrderReturnLineTypeID") { Type=JoinType.Left },
                                        new Join("SOPOrderReturnLine", "StockItemType", "StockItemTypeID",
-                                                "StockItemTypeID") { Type=JoinType.Left },		//23-08-2016: For Ticket#2016080210000096
+                                                "StockItemTypeID") { Type=JoinType.Left },
                                         new Join("SOPOrderReturnLine", "SOPOrderReturn", "SOPOrderReturnID",
                                                 "SOPOrderReturnID") { Type=JoinType.Left }
                                    };

@@ -91,7 +91,7 @@ namespace Sage.Web.Services.DataViews
 
         public override string ExternalPrefix
         {
-            get { return "S200slato_"; } // Added underscore for Ticket#2016011410000100
+            get { return "S200slato_"; }
         }
 
         /// <summary>

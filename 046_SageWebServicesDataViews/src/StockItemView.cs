@@ -72,7 +72,7 @@ namespace Sage.Web.Services.DataViews
 
         public override string ExternalPrefix
         {
-            get { return "S200stock_"; } // 23-01-2016: Added underscore for Ticket#2016011410000095
+            get { return "S200stock_"; }
         }
 
         public override string CustomisationFileName

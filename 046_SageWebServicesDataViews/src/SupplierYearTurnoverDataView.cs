@@ -87,7 +87,7 @@ namespace Sage.Web.Services.DataViews
 
         public override string ExternalPrefix
         {
-            get { return "S200plato_"; } // Added underscore for Ticket#2016011410000101
+            get { return "S200plato_"; }
         }
 
         /// <summary>
