@@ -79,8 +79,10 @@ Public NotInheritable Class stack
             ' highlighted.
             If Not (aStackItem.VM.Parent Is Nothing) Then
                 aToken = aStackItem.VM.TokenAt(aStackItem.tokenPos)
-                ' The form caption ends up showing the token of the last item that has a parent.
-                f.Text = aToken.Value
+                ' The form caption ends up showing the token of the last item that has a parent and a token.
+                If Not (aToken Is Nothing) Then
+                    f.Text = aToken.Value
+                End If
 
                 aGroup = New GroupBox
                 aGroup.Left = 10
@@ -133,7 +135,10 @@ Public NotInheritable Class stack
                 ' The text is measured at the box width with a 10000 height, so only the width
                 ' limits the lines. The group is 40 pixels taller than the text box.
                 sizD = New SizeF(anRTB.Width, 10000)
-                Dim r As SizeF = anRTB.CreateGraphics.MeasureString(anRTB.Text, anRTB.Font, sizD, strFmtOptions, Chars_Fitted, Lines_Filled)
+                Dim r As SizeF
+                Using g As Graphics = anRTB.CreateGraphics
+                    r = g.MeasureString(anRTB.Text, anRTB.Font, sizD, strFmtOptions, Chars_Fitted, Lines_Filled)
+                End Using
                 anRTB.Height = r.Height + 10
                 aGroup.Height = anRTB.Height + 40
                 anRTB.Visible = True
