@@ -65,7 +65,6 @@ Module modRegistry
                 Next
                 If exists = True Then
                     returnValue = theKey.GetValue(keyValue, defaultValue)
-                    theKey.Close()
                     fReadValue = 0
                 Else
                     returnValue = defaultValue
@@ -78,6 +77,8 @@ Module modRegistry
         Catch
             ' On this path returnValue is not assigned, so the caller keeps its previous value.
             Return 1
+        Finally
+            fCloseKey(theKey)
         End Try
 
     End Function
@@ -96,20 +97,20 @@ Module modRegistry
                 theKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(key, True)
                 If theKey Is Nothing Then
                     ' The key doesn't exist; create it!
-                    Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key)
+                    fCloseKey(Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key))
                     theKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(key, True)
                 End If
             Case "HKLM"
                 theKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key, True)
                 If theKey Is Nothing Then
                     ' The key doesn't exist; create it!
-                    Microsoft.Win32.Registry.LocalMachine.CreateSubKey(key)
+                    fCloseKey(Microsoft.Win32.Registry.LocalMachine.CreateSubKey(key))
                     theKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key, True)
                 End If
             Case "HKCR"
                 theKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(key, True)
                 If theKey Is Nothing Then
-                    Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(key)
+                    fCloseKey(Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(key))
                     theKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(key, True)
                 End If
         End Select
@@ -117,13 +118,14 @@ Module modRegistry
         Try
             If Not theKey Is Nothing Then
                 theKey.SetValue(keyValue, newValue)
-                theKey.Close()
                 fWriteValue = 0
             Else
                 Return 1
             End If
         Catch
             Return 1
+        Finally
+            fCloseKey(theKey)
         End Try
 
     End Function
@@ -149,11 +151,18 @@ Module modRegistry
         Try
             If Not theKey Is Nothing Then
                 theKey.DeleteValue(keyValue)
-                theKey.Close()
             End If
         Catch
+        Finally
+            fCloseKey(theKey)
         End Try
 
+    End Sub
+
+    Private Sub fCloseKey(ByVal theKey As RegistryKey)
+        If Not theKey Is Nothing Then
+            theKey.Close()
+        End If
     End Sub
 
 End Module
