@@ -224,10 +224,10 @@ Partial Public NotInheritable Class Report
                     ' stale values behind.
                     thisRep.clearRange()
                     thisRep.drawReport()
-                    screenOn()
                 End If
             Catch
             Finally
+                If shtUpdate Then screenOn()
                 ' The paging buttons are refreshed whenever an advance was made, even if the
                 ' redraw then threw.
                 If shtUpdate Then UpdateRibbonPageMoved(thisRep)
@@ -371,20 +371,24 @@ Partial Public NotInheritable Class Report
         assem = System.Reflection.Assembly.GetExecutingAssembly
         assemblyName = assem.FullName.Substring(0, assem.FullName.IndexOf(","))
         resourceStream = assem.GetManifestResourceStream(assemblyName & "." & resourceName)
-        ' The type comes from the last three characters, lower-cased, so "ICO" and "ico" both load
-        ' as icons. Any other extension yields Nothing.
-        extension = LCase(VB.Right(resourceName, 3))
-        Select Case extension
-            Case "ico"
-                Dim myIcon As New System.Drawing.Icon(resourceStream)
-                GetResourcePicture = ImageAxHost.IconToPictureDisp(myIcon)
-            Case "bmp"
-                Dim myBitmap As New System.Drawing.Bitmap(resourceStream)
-                Dim myImage As System.Drawing.Image = myBitmap
-                GetResourcePicture = ImageAxHost.ImageToPictureDisp(myImage)
-            Case Else
-                GetResourcePicture = Nothing
-        End Select
+        Using resourceStream
+            ' The type comes from the last three characters, lower-cased, so "ICO" and "ico" both load
+            ' as icons. Any other extension yields Nothing.
+            extension = LCase(VB.Right(resourceName, 3))
+            Select Case extension
+                Case "ico"
+                    Using myIcon As New System.Drawing.Icon(resourceStream)
+                        GetResourcePicture = ImageAxHost.IconToPictureDisp(myIcon)
+                    End Using
+                Case "bmp"
+                    ' The bitmap is not disposed: the picture may keep it (ImageAxHost's managed picture).
+                    Dim myBitmap As New System.Drawing.Bitmap(resourceStream)
+                    Dim myImage As System.Drawing.Image = myBitmap
+                    GetResourcePicture = ImageAxHost.ImageToPictureDisp(myImage)
+                Case Else
+                    GetResourcePicture = Nothing
+            End Select
+        End Using
     End Function
 
     Public Function getWizardVisible(ByVal control As Microsoft.Office.Core.IRibbonControl) As Boolean
