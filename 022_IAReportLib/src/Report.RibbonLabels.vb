@@ -342,7 +342,7 @@ Partial Public NotInheritable Class Report
             Case "mnuSave"
                 Return TerminologyManager._MSG_(TerminologyManager.TextType.ToolTipText, "Save BI Report")
 
-            Case "mnuSave"
+            Case "mnuQueryOptions"
                 Return TerminologyManager._MSG_(TerminologyManager.TextType.ToolTipText, "Report Query Options")
         End Select
         Return ""
@@ -376,7 +376,7 @@ Partial Public NotInheritable Class Report
             Case "mnuSaveReportConnection"
                 Return TerminologyManager._MSG_(TerminologyManager.TextType.ToolTipText, "Save the current report connection.")
 
-            Case "mnuSave"
+            Case "mnuQueryOptions"
                 Return TerminologyManager._MSG_(TerminologyManager.TextType.ToolTipText, "Apply settings to a report which dictate its appearance and functionality.")
         End Select
         Return ""
