@@ -95,7 +95,7 @@ Partial Public NotInheritable Class Report
 
         Select Case control.Id
             Case "ValmeVex.Others.Group"
-                Return TerminologyManager._MSG_(TerminologyManager.TextType.APPLICATIONLOG, "Others")
+                Return TerminologyManager._MSG_(TerminologyManager.TextType.APPLICATION, "Others")
             Case "mnuhelp"
                 Return TerminologyManager._MSG_(TerminologyManager.TextType.APPLICATION, "Display the online help file.")
             Case "mnuAbout"
