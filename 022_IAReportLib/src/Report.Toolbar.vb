@@ -223,15 +223,18 @@ Partial Public NotInheritable Class Report
             Dim s As String = assy.FullName.Substring(0, assy.FullName.IndexOf(","))
 
             Dim enumStream As System.IO.Stream = assy.GetManifestResourceStream(s & "." & bitmap)
+            ' The images are not disposed: a picture may keep its image (ImageAxHost's managed picture).
             Dim img As System.Drawing.Image
             img = System.Drawing.Image.FromStream(enumStream)
             CType(tbb, CommandBarButton).Picture = ImageAxHost.ImageToPictureDisp(img)
+            enumStream.Close()
 
             ' The mask image is loaded the same way and assigned to Mask, which marks the
             ' transparent pixels of the button face.
             enumStream = assy.GetManifestResourceStream(s & "." & mask)
             img = System.Drawing.Image.FromStream(enumStream)
             CType(tbb, CommandBarButton).Mask = ImageAxHost.ImageToPictureDisp(img)
+            enumStream.Close()
         Else
             ' The built-in FaceId is used instead of the bitmaps. -1 means leave the face unset,
             ' but every caller in addToolbar passes a real index.
@@ -533,7 +536,9 @@ Partial Public NotInheritable Class Report
 
             End If
 
-        Catch
+        Catch ex As Exception
+            screenOn()
+            MessageBox.Show(ex.Message, TerminologyManager._MSG_(TerminologyManager.TextType.TT4_ERROR, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
 
