@@ -196,9 +196,9 @@ Partial Public NotInheritable Class Report
     End Sub
 
     Private Sub pumDrillToDetail_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillToDetail.Click
-        Dim frmDrillToDetail As New IAReportClasses.frmDrillThru
-        ' The sync check runs before any cell test. The form object above has already been created
-        ' even when the handler leaves here.
+        Dim frmDrillToDetail As IAReportClasses.frmDrillThru
+        ' The sync check runs before any cell test. The form object is only created once every
+        ' test has passed.
         If iareporter.CheckInSync("") = False Then Exit Sub
         Dim aFormula As String = Nothing
         Dim DrillValid As Boolean = False
@@ -253,9 +253,11 @@ Partial Public NotInheritable Class Report
                                 Next
                                 ' Passes the formula as it stands in the cell, not the trimmed
                                 ' upper-case copy used for the test.
+                                frmDrillToDetail = New IAReportClasses.frmDrillThru
                                 frmDrillToDetail.aFormula = theActiveCell.Formula
                                 frmDrillToDetail.theReport = theReport
                                 frmDrillToDetail.ShowDialog()
+                                frmDrillToDetail.Dispose()
                             Else
                                 MsgBox(_MSG_(TerminologyManager.TextType.errors, "You must select a numeric value from one of the reports to drill to detail"), MsgBoxStyle.OkOnly, _MSG_(TerminologyManager.TextType.captions, "Error"))
                             End If
@@ -285,7 +287,7 @@ Partial Public NotInheritable Class Report
                 ' Moves the active cell down one row and then back up. Selection is read again
                 ' after the first Activate, so the second call starts from the new row and returns
                 ' to the original cell. On the sheet's last row there is no cell below, and the
-                ' exception goes to the caller's empty Catch.
+                ' exception goes to the caller's Catch, which reports it.
                 iareporter.TheApplication.Cells.item(iareporter.TheApplication.Selection.cells.item(1).row + 1, iareporter.TheApplication.Selection.cells.item(1).Column).Activate()
                 iareporter.TheApplication.Cells.item(iareporter.TheApplication.Selection.cells.item(1).row - 1, iareporter.TheApplication.Selection.cells.item(1).Column).Activate()
             End If
@@ -295,7 +297,7 @@ Partial Public NotInheritable Class Report
     End Sub
 
     Private Sub pumDrillModeExpand_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillModeExpand.Click
-        ' Any error while setting the mode is swallowed. The button states and the message after
+        ' Any error while setting the mode is reported. The button states and the message after
         ' it are then skipped.
         Try
             setDrillMode(IAReportClasses.clsSubReport.eDrillModes.eAlways)
@@ -304,6 +306,7 @@ Partial Public NotInheritable Class Report
             ' SystemModal and SetForeground keep the confirmation above Excel and other windows.
             MsgBox(_MSG_(TerminologyManager.TextType.errors, "Drill Mode is now set to 'Expand'"), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.SystemModal, _MSG_(TerminologyManager.TextType.captions, "Drill Mode"))
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, _MSG_(TerminologyManager.TextType.captions, "Drill Mode"))
         End Try
     End Sub
 
@@ -314,6 +317,7 @@ Partial Public NotInheritable Class Report
             pumDrillModeExpand.State = MsoButtonState.msoButtonUp
             MsgBox(_MSG_(TerminologyManager.TextType.errors, "Drill Mode is now set to 'Parent Only'"), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.SystemModal, _MSG_(TerminologyManager.TextType.captions, "Drill Mode"))
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, _MSG_(TerminologyManager.TextType.captions, "Drill Mode"))
         End Try
 
     End Sub
@@ -364,6 +368,7 @@ Partial Public NotInheritable Class Report
             theReport = iareporter.MainReport.itemByName(ReportName)
             theActionForm.theReport = theReport
             theActionForm.ShowDialog()
+            theActionForm.Dispose()
         End If
     End Sub
 
@@ -371,11 +376,13 @@ Partial Public NotInheritable Class Report
     Private Sub pumDrillInto_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillInto.Click
         Dim frmdrillinto As New IAReportClasses.frmDrillInto
         frmdrillinto.ShowDialog()
+        frmdrillinto.Dispose()
     End Sub
 
     Private Sub pumDrillAcross_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles pumDrillAcross.Click
         Dim frmdrillacross As New IAReportClasses.frmDrillAcross
         frmdrillacross.ShowDialog()
+        frmdrillacross.Dispose()
     End Sub
 
 
