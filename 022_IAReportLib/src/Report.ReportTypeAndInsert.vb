@@ -33,7 +33,7 @@ Partial Public NotInheritable Class Report
 
         rngActive = iareporter.TheApplication.ActiveCell
         ' A collapse works on one header cell only, so multi-cell selections are ignored.
-        If rngActive.Cells.Count <> 1 Then
+        If iareporter.TheApplication.Selection.Cells.Count <> 1 Then
             Exit Sub
         End If
         sOrigName = iareporter.GetReportAtCell(Nothing)
@@ -57,7 +57,7 @@ Partial Public NotInheritable Class Report
 
                     ' A top-level member has no parent, so nothing happens and no events are
                     ' raised.
-                    If origMember.ParentMember IsNot Nothing Then
+                    If origMember IsNot Nothing AndAlso origMember.ParentMember IsNot Nothing Then
                         args = New ArrayList
                         args.Add(iareporter.CurrentReport)
                         ' This before-event is raised even if the drill fails. The matching
@@ -198,6 +198,7 @@ Partial Public NotInheritable Class Report
                 Else
                     MessageBox.Show(sErrorMessage, "Information", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
+                dlg.Dispose()
             End If
         End If
     End Sub
@@ -229,6 +230,7 @@ Partial Public NotInheritable Class Report
                 Else
                     MessageBox.Show(sErrorMessage, "Information", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
+                dlg.Dispose()
             End If
         End If
     End Sub
