@@ -26,7 +26,7 @@ Partial Public NotInheritable Class Report
         ' controls, and a forward loop would skip the neighbour of each deleted item. Index 1 is
         ' the lowest because CommandBar controls are 1-based.
         For i = iareporter.TheApplication.CommandBars.Item(1).Controls.Count To lCount Step -1
-            If iareporter.TheApplication.CommandBars.Item(1).Controls(i).Caption = BrandingManager.mainMenu Then
+            If iareporter.TheApplication.CommandBars.Item(1).Controls(i).Tag = "mnuIA" Then
                 iareporter.TheApplication.CommandBars.Item(1).Controls(i).Delete()
             End If
         Next
