@@ -280,7 +280,7 @@ finishE:
         'check list separator
         iareporter.ListSeperator1 = iareporter.ListSeperator
         iareporter.RealListSeperator = iareporter.ListSeperator1
-        If iareporter.TheApplication.Version >= "11.0" Then
+        If Val(iareporter.TheApplication.Version) >= 11 Then
             iareporter.ListSeperator1 = ","
         End If
         iareporter.reportTypesDesc(1) = "Variable Rows & Columns Report"
@@ -420,7 +420,7 @@ finishE:
                         ' With name N, cell text "Sales" and parameters "a" and "b" this gives
                         ' =IADRILLRS("N","Sales","a","b"); the comma is used whatever the list
                         ' separator is.
-                        targetSheet.Cells(row, col).formula = "=IADRILLRS(""" & wrsReport.name & """" & "," & """" + targetSheet.Cells(row, col).text + Chr(34) + "," + Chr(34) + param1 + Chr(34) + "," + Chr(34) + param2 + Chr(34) + ")"
+                        targetSheet.Cells(row, col).formula = "=IADRILLRS(""" & wrsReport.name & """" & "," & """" + Microsoft.VisualBasic.Strings.Replace(CStr(targetSheet.Cells(row, col).text), """", """""") + Chr(34) + "," + Chr(34) + Microsoft.VisualBasic.Strings.Replace(param1, """", """""") + Chr(34) + "," + Chr(34) + Microsoft.VisualBasic.Strings.Replace(param2, """", """""") + Chr(34) + ")"
                         lastSheet = CStr(sheetName)
                     Next
                 End If
