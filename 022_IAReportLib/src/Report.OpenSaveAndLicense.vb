@@ -44,10 +44,11 @@ Partial Public NotInheritable Class Report
                             iareporter.LoadCyclesOnly()
                         Catch ex As Exception
                             ' Events must be switched back on even when opening fails, or Excel
-                            ' stays without events for the rest of the session. This failure is
-                            ' only traced, not shown to the user.
+                            ' stays without events for the rest of the session. The failure is
+                            ' traced and shown to the user.
                             iareporter.TheApplication.EnableEvents = True
                             Trace.WriteLine(ex.Message)
+                            MessageBox.Show(ex.Message, "Sage 200 BI")
                         End Try
                     Else
                         Dim reportLocation As String
@@ -132,9 +133,9 @@ Partial Public NotInheritable Class Report
                     Try
                         iareporter.GetActiveWorkbook().SaveAs(store.selectedFile)
                     Catch e As Exception
-                        ' A failed local save is swallowed. Clearing selectedFile is the only
-                        ' trace it leaves.
+                        ' A failed local save is shown to the user and selectedFile is cleared.
                         store.selectedFile = String.Empty
+                        MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.e_S_Message, e.Message), TerminologyManager._MSG_(TerminologyManager.TextType.e_S_Title, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End Try
                 Else
                     ' The GUID name keeps concurrent saves from colliding in FileRoot.
@@ -251,61 +252,64 @@ Partial Public NotInheritable Class Report
                 sub1 = iareporter.MainReport.get_itemByName(p)
                 Dim ok As Boolean = False
                 Me.screenOff()
-                If direction = eSubSetActions.SUB_TOP Then
-                    ' SUB_TOP resets both axes whenever either one has moved off its start.
-                    If sub1.Command_Renamed.PreviousRows Or sub1.Command_Renamed.PreviousColumns Then
-                        sub1.Command_Renamed.ResetToStartRow()
-                        sub1.Command_Renamed.ResetToStartColumn()
-                        ok = True
+                Try
+                    If direction = eSubSetActions.SUB_TOP Then
+                        ' SUB_TOP resets both axes whenever either one has moved off its start.
+                        If sub1.Command_Renamed.PreviousRows Or sub1.Command_Renamed.PreviousColumns Then
+                            sub1.Command_Renamed.ResetToStartRow()
+                            sub1.Command_Renamed.ResetToStartColumn()
+                            ok = True
+                        End If
+                    ElseIf Me.isPagingByRow() Then
+                        Select Case direction
+                            Case eSubSetActions.SUB_FIRST
+                                If sub1.Command_Renamed.PreviousRows Then
+                                    sub1.Command_Renamed.ResetToStartRow()
+                                    ok = True
+                                End If
+                            Case eSubSetActions.SUB_NEXT
+                                ' Advancing is always treated as a move, with no bound check here.
+                                ' Only the backward moves are skipped when there are no previous rows
+                                ' or columns.
+                                sub1.Command_Renamed.AdvanceRows()
+                                ok = True
+                            Case eSubSetActions.SUB_PREVIOUS
+                                If sub1.Command_Renamed.PreviousRows Then
+                                    sub1.Command_Renamed.BackStepRows()
+                                    ok = True
+                                End If
+                        End Select
+                    Else
+                        Select Case direction
+                            Case eSubSetActions.SUB_FIRST
+                                If sub1.Command_Renamed.PreviousColumns Then
+                                    sub1.Command_Renamed.ResetToStartColumn()
+                                    ok = True
+                                End If
+                            Case eSubSetActions.SUB_NEXT
+                                sub1.Command_Renamed.AdvanceColumns()
+                                ok = True
+                            Case eSubSetActions.SUB_PREVIOUS
+                                If sub1.Command_Renamed.PreviousColumns Then
+                                    sub1.Command_Renamed.BackStepColumns()
+                                    ok = True
+                                End If
+                        End Select
                     End If
-                ElseIf Me.isPagingByRow() Then
-                    Select Case direction
-                        Case eSubSetActions.SUB_FIRST
-                            If sub1.Command_Renamed.PreviousRows Then
-                                sub1.Command_Renamed.ResetToStartRow()
-                                ok = True
-                            End If
-                        Case eSubSetActions.SUB_NEXT
-                            ' Advancing is always treated as a move, with no bound check here.
-                            ' Only the backward moves are skipped when there are no previous rows
-                            ' or columns.
-                            sub1.Command_Renamed.AdvanceRows()
-                            ok = True
-                        Case eSubSetActions.SUB_PREVIOUS
-                            If sub1.Command_Renamed.PreviousRows Then
-                                sub1.Command_Renamed.BackStepRows()
-                                ok = True
-                            End If
-                    End Select
-                Else
-                    Select Case direction
-                        Case eSubSetActions.SUB_FIRST
-                            If sub1.Command_Renamed.PreviousColumns Then
-                                sub1.Command_Renamed.ResetToStartColumn()
-                                ok = True
-                            End If
-                        Case eSubSetActions.SUB_NEXT
-                            sub1.Command_Renamed.AdvanceColumns()
-                            ok = True
-                        Case eSubSetActions.SUB_PREVIOUS
-                            If sub1.Command_Renamed.PreviousColumns Then
-                                sub1.Command_Renamed.BackStepColumns()
-                                ok = True
-                            End If
-                    End Select
-                End If
 
-                ' The range is cleared before redrawing so cells from the old page do not remain.
-                ' Nothing is redrawn when the move was refused.
-                If ok Then
-                    sub1.clearRange(False)
-                    sub1.drawReport(False)
-                    ' The ribbon exists only from Excel 2007 (version 12) onwards.
-                    If iareporter.TheApplication.Version >= 12 Then
-                        UpdateRibbonPageMoved(sub1)
+                    ' The range is cleared before redrawing so cells from the old page do not remain.
+                    ' Nothing is redrawn when the move was refused.
+                    If ok Then
+                        sub1.clearRange(False)
+                        sub1.drawReport(False)
+                        ' The ribbon exists only from Excel 2007 (version 12) onwards.
+                        If iareporter.TheApplication.Version >= 12 Then
+                            UpdateRibbonPageMoved(sub1)
+                        End If
                     End If
-                End If
-                Me.screenOn()
+                Finally
+                    Me.screenOn()
+                End Try
             End If
         End If
     End Sub
