@@ -97,6 +97,9 @@ Partial Public NotInheritable Class Report
 						screenOn()
 						' CurrentReport has to follow the new name, because the old name no longer
 						' resolves through itemByName.
+						If currSheet = iareporter.CurrentReport Then
+							currSheet = newName
+						End If
 						iareporter.CurrentReport = newName
 						If iareporter.ActiveSheetContainReportInAdhoc() Then
 							' Excel versions before 12 get the floating ad hoc form rebuilt; 12
@@ -112,8 +115,8 @@ Partial Public NotInheritable Class Report
                     MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports in this sheet"), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
                 End If
 				
-				' This restores the value saved before the dialogs, so the name set after a rename
-				' lasts only until this line.
+				' This restores the value saved before the dialogs; if that report was renamed, the
+				' saved value already holds its new name.
 				iareporter.CurrentReport = currSheet
 			Else
                 MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports in this sheet"), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
