@@ -70,11 +70,15 @@ namespace ValmeVex.Utility
         if (rkregtopkey != null)
         {
           rkregtopkey.DeleteValue(keyValue);
-          rkregtopkey.Close();
         }
       }
       catch (Exception)
       {
+      }
+      finally
+      {
+        if (rkregtopkey != null)
+          rkregtopkey.Close();
       }
     }
 
@@ -117,7 +121,6 @@ namespace ValmeVex.Utility
           if (found)
           {
             returnValue = rkregtopkey.GetValue(keyValue, defaultValue);
-            rkregtopkey.Close();
             return 0;
           }
           else
@@ -135,6 +138,11 @@ namespace ValmeVex.Utility
       catch (Exception)
       {
         return 1;
+      }
+      finally
+      {
+        if (rkregtopkey != null)
+          rkregtopkey.Close();
       }
     }
 
@@ -155,8 +163,8 @@ namespace ValmeVex.Utility
           rkregtopkey = Registry.CurrentUser.OpenSubKey(key, true);
           if (rkregtopkey == null)
           {
-            // CreateSubKey's returned handle is discarded and the key is reopened writable.
-            Registry.CurrentUser.CreateSubKey(key);
+            // CreateSubKey's returned handle is closed and the key is reopened writable.
+            using (Registry.CurrentUser.CreateSubKey(key)) { }
             rkregtopkey = Registry.CurrentUser.OpenSubKey(key, true);
           }
           break;
@@ -164,7 +172,7 @@ namespace ValmeVex.Utility
           rkregtopkey = Registry.LocalMachine.OpenSubKey(key, true);
           if (rkregtopkey == null)
           {
-            Registry.LocalMachine.CreateSubKey(key);
+            using (Registry.LocalMachine.CreateSubKey(key)) { }
             rkregtopkey = Registry.LocalMachine.OpenSubKey(key, true);
           }
           break;
@@ -172,7 +180,7 @@ namespace ValmeVex.Utility
           rkregtopkey = Registry.ClassesRoot.OpenSubKey(key, true);
           if (rkregtopkey == null)
           {
-            Registry.ClassesRoot.CreateSubKey(key);
+            using (Registry.ClassesRoot.CreateSubKey(key)) { }
             rkregtopkey = Registry.ClassesRoot.OpenSubKey(key, true);
           }
           break;
@@ -183,7 +191,6 @@ namespace ValmeVex.Utility
         if (rkregtopkey != null)
         {
           rkregtopkey.SetValue(keyValue, newValue);
-          rkregtopkey.Close();
           return 0;
         }
         else
@@ -194,6 +201,11 @@ namespace ValmeVex.Utility
       catch (Exception)
       {
         return 1;
+      }
+      finally
+      {
+        if (rkregtopkey != null)
+          rkregtopkey.Close();
       }
     }
     }
