@@ -13,11 +13,9 @@ Public NotInheritable Class stack
 
     Public Sub New(ByVal aParser As IAEngine.IAEngineMDX.IA_MDX_Expression_Engine)
         MyBase.new()
-        Dim tempStackItem As stackItem
 
         Me.Clear()
-        tempStackItem = New stackItem(aParser, 0)
-        Me.Add(tempStackItem)
+        Me.Add(New stackItem(aParser, 0))
     End Sub
 
     ''' <summary>
@@ -62,8 +60,6 @@ Public NotInheritable Class stack
         Dim anRTB As IARichText.IARichText
         Dim aGroup As GroupBox
         Dim aToken As IAEngine.IAEngineMDX.Token
-        Dim l As Integer
-        Dim L2 As Integer
         Dim L3 As Integer
         Dim L4 As Integer
         Dim sizD As SizeF
