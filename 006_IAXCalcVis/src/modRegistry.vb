@@ -10,9 +10,7 @@ Module modRegistry
     ''' other name or a missing key does nothing, and deletion errors are swallowed.
     ''' </summary>
     Public Sub fDeleteKeyValues(ByVal topKey As String, ByVal key As String, ByVal subkey As String)
-        Dim theTopKey As RegistryKey
         Dim theKey As RegistryKey
-        Dim e As Exception
 
         topKey = UCase(topKey)
         Select Case topKey
@@ -29,7 +27,6 @@ Module modRegistry
                 theKey.DeleteSubKeyTree(subkey)
             End If
         Catch ex As Exception
-            e = ex
         End Try
         If Not theKey Is Nothing Then
             theKey.Close()
@@ -41,7 +38,6 @@ Module modRegistry
     ''' without regard to case. Otherwise returns 1 with defaultValue.
     ''' </summary>
     Public Function fReadValue(ByVal topKey As String, ByVal key As String, ByVal keyValue As String, ByVal defaultValue As Object, ByRef returnValue As Object) As Integer
-        Dim theTopKey As RegistryKey
         Dim theKey As RegistryKey
         topKey = UCase(topKey)
         Select Case topKey
@@ -88,7 +84,6 @@ Module modRegistry
     ''' an unknown top key, a key that cannot be opened, or a failed SetValue.
     ''' </summary>
     Public Function fWriteValue(ByVal topKey As String, ByVal key As String, ByVal keyValue As String, ByRef newValue As Object) As Integer
-        Dim theTopKey As RegistryKey
         Dim theKey As RegistryKey
 
         topKey = UCase(topKey)
@@ -135,7 +130,6 @@ Module modRegistry
     ''' missing value, are swallowed.
     ''' </summary>
     Public Sub fDeleteValue(ByVal topKey As String, ByVal key As String, ByVal keyValue As String)
-        Dim theTopKey As RegistryKey
         Dim theKey As RegistryKey
 
         topKey = UCase(topKey)
