@@ -163,10 +163,10 @@ Public NotInheritable Class IACalcVis
             ' Element 8 holds the page dimension count. Page member names start at index 10 and
             ' sit three slots apart, so with two page dimensions the names are read from indexes
             ' 10 and 13.
-            Dim pageDiminList As Integer = theTuple(8)
+            Dim pageDimCount As Integer = theTuple(8)
 
             Dim Mult As Boolean = False
-            For i As Integer = 0 To pageDiminList - 1
+            For i As Integer = 0 To pageDimCount - 1
                 Dim pageMemberName As String = theTuple((i * 3) + 10)
                 Dim pageMember As IAEngine.IAUserSession.IAMember = theSess.FindSchemaMemberByName(pageMemberName)
                 ' A name that is not a schema member is treated as a named set. The set counts as
