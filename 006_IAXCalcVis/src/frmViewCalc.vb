@@ -995,7 +995,7 @@ Friend Class frmViewCalc
         Dim raV As String
         Dim rbV As String
         Dim riV As String
-        Dim mio As stackItem
+        Dim thisItem As stackItem
 
         ' After Cancel, every later callback returns at once, so the engine runs to the end
         ' without pausing and SingleStep can return.
@@ -1022,10 +1022,10 @@ Friend Class frmViewCalc
         Me.fDebug.lblInstruction.Text = instruct
 
         ' setup the item just passed to the debug callback
-        mio = New stackItem(parser, tokenPos)
+        thisItem = New stackItem(parser, tokenPos)
 
-        ' insert checkThis object into the stack and
-        Me.theStack.checkThis(mio)
+        ' insert this item into the stack and
+        Me.theStack.checkThis(thisItem)
         ' While the debug window is hidden, execution pauses only when the position moves past the
         ' top stack item, or stays the same but comes from a different parser. Moving back returns
         ' without pausing. The top item's position is then advanced to the current one.
