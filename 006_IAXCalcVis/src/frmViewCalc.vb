@@ -793,7 +793,7 @@ Friend Class frmViewCalc
     ''' </summary>
     Private Sub showDependantMembers(ByVal t As Token, ByVal aNod As TreeNode)
         Dim tk As Token
-        Dim x As TreeNode
+        Dim leafNode As TreeNode
         Dim cNode As TreeNode
         Dim Cap As String
         Dim X2 As Integer
@@ -830,18 +830,18 @@ Friend Class frmViewCalc
                                 showDependantMembers(tk, cNode)
                             Else
                                 If nodeExists(cNode, tk.Member.Caption) = False Then
-                                    x = cNode.Nodes.Add(tk.Member.Caption)
-                                    x.ForeColor = Color.Black
-                                    x.Tag = tk
+                                    leafNode = cNode.Nodes.Add(tk.Member.Caption)
+                                    leafNode.ForeColor = Color.Black
+                                    leafNode.Tag = tk
                                 End If
                             End If
                         Else
                             ' A member-name token that matched no member is shown by its raw name
                             ' in maroon.
                             If nodeExists(cNode, tk.Name) = False Then
-                                x = cNode.Nodes.Add(tk.Name)
-                                x.ForeColor = Color.Maroon
-                                x.Tag = tk
+                                leafNode = cNode.Nodes.Add(tk.Name)
+                                leafNode.ForeColor = Color.Maroon
+                                leafNode.Tag = tk
                             End If
                         End If
                     End If
