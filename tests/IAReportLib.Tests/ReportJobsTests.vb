@@ -135,6 +135,18 @@ Public Class ReportJobsTests
     End Sub
 
     <Fact>
+    Public Sub UndoWithTheCellOutsideWorksOnTheReportJustRenamed()
+        WithNewReport(
+            Sub(addIn, excel)
+                AnalysisJobsTests.Click(excel, addIn.pumDrillInto, "A3")
+                CType(excel.ActiveSheet, Excel.Worksheet).Range("F10").Select()
+                AnswerDialogs(Sub() addIn.EditReport(New Control("mnuRenameRep")), Sub(d) If TypeOf d Is frmRename Then CType(d, frmRename).edtName.Text = "Sales")
+                addIn.EditReport(New Control("mnuUndo"))
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Parts", 12.0}, {Nothing, Nothing}}, Cells(excel, "A3:B5"))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DrillIntoShowsTheMemberWithItsChildrenAndUndoTakesThemAway()
         WithNewReport(
             Sub(addIn, excel)
