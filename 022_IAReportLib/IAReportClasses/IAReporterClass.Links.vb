@@ -59,7 +59,7 @@ Partial Public Class IAReporterClass
             For Each cellInfo As Object() In drillCells
                 If CStr(cellInfo(2)) <> "" AndAlso CStr(cellInfo(2)) <> first.Name Then Continue For
                 Dim cell As Range = sheet.Cells(CInt(cellInfo(0)) + 1, CInt(cellInfo(1)) + 1)
-                cell.Formula = "=IADRILLRS(""" & wrs.name & """,""" & cell.Text & """,""" & CStr(cellInfo(3)) & """,""" & CStr(cellInfo(4)) & """)"
+                cell.Formula = "=IADRILLRS(""" & wrs.name & """,""" & CStr(cell.Text).Replace("""", """""") & """,""" & CStr(cellInfo(3)).Replace("""", """""") & """,""" & CStr(cellInfo(4)).Replace("""", """""") & """)"
             Next
         End If
         rendered.Close()
