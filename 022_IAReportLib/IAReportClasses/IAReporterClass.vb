@@ -147,7 +147,7 @@ Public Partial Class IAReporterClass
         If TheApplication Is Nothing Then Return
         Dim bars As CommandBars = TheApplication.CommandBars
         For i As Integer = bars(1).Controls.Count To 1 Step -1
-            If bars(1).Controls(i).Caption = BrandingManager.mainMenu Then bars(1).Controls(i).Delete()
+            If bars(1).Controls(i).Caption = BrandingManager.mainMenu OrElse bars(1).Controls(i).Tag = "mnuIA" Then bars(1).Controls(i).Delete()
         Next
         For i As Integer = bars.Count To 1 Step -1
             Dim name As String = bars(i).Name
