@@ -37,6 +37,7 @@ Partial Public NotInheritable Class Report
 		If (iareporter.MainReport.countForSheet + iareporter.MainReport.WRSReports.Count) > 0 Then
 			frmDeleteReport = New IAReportClasses.frmDeleteReport
             frmDeleteReport.ShowDialog()
+            frmDeleteReport.Dispose()
 		Else
             MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports on this sheet to delete"), MsgBoxStyle.Exclamation, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
         End If
@@ -71,6 +72,7 @@ Partial Public NotInheritable Class Report
 				If numRepsSh > 1 Then
 					frmSel = New IAReportClasses.frmSelectReport
                     frmSel.ShowDialog()
+                    frmSel.Dispose()
 					' The selection dialog leaves CurrentReport empty when nothing was picked, and
 					' that ends the command.
 					If iareporter.CurrentReport = "" Then
@@ -111,6 +113,7 @@ Partial Public NotInheritable Class Report
 							End If
 						End If
 					End If
+					frmRen.Dispose()
 				Else
                     MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports in this sheet"), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
                 End If
@@ -146,6 +149,7 @@ Partial Public NotInheritable Class Report
 			If iareporter.MainReport.totalCount > 1 Then
                 frmS = New IAReportClasses.frmSelectReport
                 frmS.ShowDialog()
+                frmS.Dispose()
 			Else
                 iareporter.CurrentReport = iareporter.MainReport.totalItem(1).name
             End If
@@ -209,6 +213,7 @@ Partial Public NotInheritable Class Report
 				If iareporter.MainReport.totalCount > 1 Then
 					frmS = New IAReportClasses.frmSelectReport
                     frmS.ShowDialog()
+                    frmS.Dispose()
 				Else
 					iareporter.CurrentReport = iareporter.MainReport.totalItem(1).name
 				End If
@@ -299,6 +304,7 @@ Partial Public NotInheritable Class Report
 
         Dim frmSetMain As New IAReportClasses.frmSetMainReport
         frmSetMain.ShowDialog()
+        frmSetMain.Dispose()
     End Sub
 	
 	Private Sub mnuIAEditReportSetDefinition_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportSetDefinition.Click
@@ -345,6 +351,7 @@ Partial Public NotInheritable Class Report
         If Not iareporter.TheApplication.ActiveSheet Is Nothing AndAlso Not iareporter.MainReport Is Nothing AndAlso iareporter.MainReport.count > 0 Then
             frmC = New IAReportClasses.frmReportGeneration
             frmC.ShowDialog()
+            frmC.Dispose()
         End If
     End Sub
 	
@@ -360,6 +367,7 @@ Partial Public NotInheritable Class Report
         If Not iareporter.MainReport Is Nothing AndAlso iareporter.MainReport.count > 0 Then
             frmO = New IAReportClasses.frmOutputOptions
             frmO.ShowDialog()
+            frmO.Dispose()
         Else
             MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports on this sheet"), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
         End If
@@ -381,6 +389,7 @@ Partial Public NotInheritable Class Report
             frmN = New IAReportClasses.frmNaming
             frmN.Axis = ax
             frmN.ShowDialog()
+            frmN.Dispose()
         Else
             MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports on this sheet"), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
         End If
@@ -424,12 +433,14 @@ Partial Public NotInheritable Class Report
                 Dim frmSel As IAReportClasses.frmSelectReport
                 frmSel = New IAReportClasses.frmSelectReport
                 frmSel.ShowDialog()
+                frmSel.Dispose()
             End If
 
             ' An empty CurrentReport means nothing was picked, so the formats form is not opened.
             If iareporter.CurrentReport <> "" Then
                 frmF = New IAReportClasses.frmCubeFormats
                 frmF.ShowDialog()
+                frmF.Dispose()
             End If
         Else
             MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports on this sheet"), MsgBoxStyle.Exclamation, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
@@ -536,12 +547,14 @@ Partial Public NotInheritable Class Report
 		Dim fPl As IAReportClasses.frmPortal
 		fPl = New IAReportClasses.frmPortal
 		fPl.ShowDialog()
+		fPl.Dispose()
 	End Sub
 	
 	Private Sub mnuPersonalise_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAPersonalise.Click
 		Dim fP As IAReportClasses.frmPersonalise
 		fP = New IAReportClasses.frmPersonalise
         fP.ShowDialog()
+        fP.Dispose()
 
     End Sub
 	
@@ -560,6 +573,7 @@ Partial Public NotInheritable Class Report
 		' forEdit is set before ShowDialog so the manager opens for editing.
 		frmConn.forEdit = True
         frmConn.ShowDialog()
+        frmConn.Dispose()
     End Sub
 	
 	Private Sub mnuIAHelpContents_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAHelpContents.Click
