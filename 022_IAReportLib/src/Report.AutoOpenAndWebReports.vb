@@ -74,6 +74,7 @@ Partial Public NotInheritable Class Report
 OpenDialog:
         aFrmRepOptions = New IAReportClasses.frmReportOptions
         aFrmRepOptions.ShowDialog()
+        aFrmRepOptions.Dispose()
     End Sub
 
     Private Sub mnuWizard_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuWizard.Click
@@ -110,11 +111,13 @@ OpenDialog:
         End If
         Dim linksFrm As New frmIARSLinks
         linksFrm.ShowDialog()
+        linksFrm.Dispose()
     End Sub
 
     Private Sub mnuIAEditWRSReports_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditWRSReports.Click
         Dim frmPage As New frmWRSProperties
         frmPage.ShowDialog()
+        frmPage.Dispose()
     End Sub
 
 #End Region
