@@ -45,7 +45,7 @@ Partial Public NotInheritable Class Report
 	
 	Private Sub mnuIAEditReportQueryRename_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAEditReportQueryRename.Click
 		
-		Dim currSheet As Object
+		Dim savedReport As Object
 		Dim numRepsSh As Object
 		Dim frmRen As IAReportClasses.frmRename
 		Dim frmSel As IAReportClasses.frmSelectReport
@@ -60,7 +60,7 @@ Partial Public NotInheritable Class Report
 		
 		' The current selection is saved here because the dialogs below overwrite CurrentReport;
 		' it is put back once the rename branch finishes.
-		currSheet = iareporter.CurrentReport
+		savedReport = iareporter.CurrentReport
 		
 		If Not iareporter.mainReport Is Nothing Then
 			If iareporter.MainReport.totalCount > 0 Then
@@ -99,8 +99,8 @@ Partial Public NotInheritable Class Report
 						screenOn()
 						' CurrentReport has to follow the new name, because the old name no longer
 						' resolves through itemByName.
-						If currSheet = iareporter.CurrentReport Then
-							currSheet = newName
+						If savedReport = iareporter.CurrentReport Then
+							savedReport = newName
 						End If
 						iareporter.CurrentReport = newName
 						If iareporter.ActiveSheetContainReportInAdhoc() Then
@@ -120,7 +120,7 @@ Partial Public NotInheritable Class Report
 				
 				' This restores the value saved before the dialogs; if that report was renamed, the
 				' saved value already holds its new name.
-				iareporter.CurrentReport = currSheet
+				iareporter.CurrentReport = savedReport
 			Else
                 MsgBox(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "You have no reports in this sheet"), MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground, TerminologyManager._MSG_(TerminologyManager.TextType.Caption, "Error"))
             End If
