@@ -464,7 +464,7 @@ Partial Public NotInheritable Class Report
 	
 	Private Sub mnuIASaveIPAD_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIASaveIPAD.Click
 		Dim strForIPAD As String
-        Dim fegSaveRep As String
+        Dim ipadFileName As String
         Dim fileIPAD As System.IO.StreamWriter
         Dim frmSave As SaveFileDialog
         'check if not in edit mode
@@ -475,13 +475,13 @@ Partial Public NotInheritable Class Report
         ' The data is built before the file dialog opens, so it is built even if the user cancels.
         strForIPAD = iareporter.MainReport.saveInfoForIPAD()
 
-        fegSaveRep = iareporter.GetActiveWorkbook.Name
+        ipadFileName = iareporter.GetActiveWorkbook.Name
         ' Only the extension is swapped, e.g. "Book1.xlsx" becomes "Book1.XDA"; a name with no
         ' extension gets ".XDA" added.
-        fegSaveRep = System.IO.Path.ChangeExtension(fegSaveRep, ".XDA")
+        ipadFileName = System.IO.Path.ChangeExtension(ipadFileName, ".XDA")
 
         frmSave = New SaveFileDialog
-        frmSave.FileName = fegSaveRep
+        frmSave.FileName = ipadFileName
 
 
         ' Nothing is written when the dialog is cancelled. StreamWriter(path) overwrites an
