@@ -178,18 +178,18 @@ Partial Public NotInheritable Class Report
         ' The Actions item is also stored separately on the reporter, besides being in the list.
         iareporter.TheActionMenuItem = pumAction
 
-        Dim theASCMenuItem As CommandBarPopup
-        theASCMenuItem = theCellCommandBar.Controls.Add(MsoControlType.msoControlPopup, Missing.Value, Missing.Value, Missing.Value, Missing.Value)
-        theASCMenuItem.Caption = _MSG_(TerminologyManager.TextType.menu, "Insert in Report")
-        theASCMenuItem.Tag = "pumInsertIn"
-        iareporter.popupMenuItems.Add(theASCMenuItem)
+        Dim theInsertInMenuItem As CommandBarPopup
+        theInsertInMenuItem = theCellCommandBar.Controls.Add(MsoControlType.msoControlPopup, Missing.Value, Missing.Value, Missing.Value, Missing.Value)
+        theInsertInMenuItem.Caption = _MSG_(TerminologyManager.TextType.menu, "Insert in Report")
+        theInsertInMenuItem.Tag = "pumInsertIn"
+        iareporter.popupMenuItems.Add(theInsertInMenuItem)
 
-        pumInsertRow = theASCMenuItem.Controls.Add(MsoControlType.msoControlButton, Missing.Value, Missing.Value, Missing.Value, Missing.Value)
+        pumInsertRow = theInsertInMenuItem.Controls.Add(MsoControlType.msoControlButton, Missing.Value, Missing.Value, Missing.Value, Missing.Value)
         pumInsertRow.Caption = _MSG_(TerminologyManager.TextType.menu, "Row")
         pumInsertRow.Tag = "pumInsertRow"
         iareporter.popupMenuItems.Add(pumInsertRow)
 
-        pumInsertColumn = theASCMenuItem.Controls.Add(MsoControlType.msoControlButton, Missing.Value, Missing.Value, Missing.Value, Missing.Value)
+        pumInsertColumn = theInsertInMenuItem.Controls.Add(MsoControlType.msoControlButton, Missing.Value, Missing.Value, Missing.Value, Missing.Value)
         pumInsertColumn.Caption = _MSG_(TerminologyManager.TextType.menu, "Column")
         pumInsertColumn.Tag = "pumInsertColumn"
         iareporter.popupMenuItems.Add(pumInsertColumn)
