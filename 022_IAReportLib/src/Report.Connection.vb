@@ -73,7 +73,7 @@ Partial Public NotInheritable Class Report
 
         Dim sMsg As StringBuilder
 
-        Dim error_Renamed As IAEngine.IASource
+        Dim olapSource As IAEngine.IASource
         Dim msg As String
 
         Dim outputDir As String
@@ -158,10 +158,10 @@ Partial Public NotInheritable Class Report
             checkRegKeys()
             TerminologyManager.TerminologyEnabled = ValmeVex.Client.Environment.Terminology.TerminologyEnabled
 
-            error_Renamed = New IASource()
+            olapSource = New IASource()
 
             'check the oledb for olap providers are available
-            If error_Renamed.Providers.Count = 0 Then
+            If olapSource.Providers.Count = 0 Then
                 sMsg = New StringBuilder(TerminologyManager._MSG_(TerminologyManager.TextType.Critical, "Unable to find any OLE DB for OLAP providers"))
                 sMsg.AppendLine()
                 sMsg.AppendLine(TerminologyManager._MSG_(TerminologyManager.TextType.Critical, "BridaTix will not be available."))
