@@ -190,7 +190,7 @@ OpenDialog:
             firstWB = iareporter.CreateNewWorkbook()
         End If
 
-        Dim installAinEx As Boolean = False
+        Dim xllAddInFound As Boolean = False
         'check if the XLL add-in is activated
         For cnt = 1 To iareporter.TheApplication.AddIns.Count
             xlAI = iareporter.TheApplication.AddIns.Item(cnt)
@@ -200,7 +200,7 @@ OpenDialog:
                     ' Excel, so an already listed add-in becomes active again.
                     xlAI.Installed = False
                     xlAI.Installed = True
-                    installAinEx = True
+                    xllAddInFound = True
                     Exit For
                 End If
             Catch ex As Exception
@@ -208,7 +208,7 @@ OpenDialog:
             End Try
             xlAI = Nothing
         Next
-        If Not installAinEx Then
+        If Not xllAddInFound Then
             Dim installedProduct As String
             iareporter.fReadValue("HKLM", ValmeVex.Client.Environment.Registry.ReporterTopRegKey, "InstalledProduct", "", installedProduct)
             If (Not installedProduct.EndsWith("\")) Then installedProduct += "\"
