@@ -90,13 +90,12 @@ OpenDialog:
         Call NewWebServicesReport()
     End Sub
     Private Sub mnuIAHelpRegister_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean) Handles mnuIAHelpRegister.Click
-        Dim regProc As System.Diagnostics.Process
         Dim pageAddress As String
         ' A blank or whitespace-only registry value launches nothing.
         iareporter.fReadValue("HKLM", ValmeVex.Client.Environment.Registry.ReporterTopRegKey, "RegisterPage", "", pageAddress)
         pageAddress = pageAddress.Trim
         If pageAddress <> "" Then
-            regProc = Process.Start(pageAddress)
+            Process.Start(pageAddress)
         End If
     End Sub
 
@@ -163,7 +162,7 @@ OpenDialog:
         Dim queriesInSheetCount As Integer
 
         ' The toolbar buttons are only updated for Excel versions before 12.
-        If CDbl(iareporter.TheApplication.Version) < CDbl("12") Then
+        If CDbl(iareporter.TheApplication.Version) < 12 Then
             'get dataprovider in current sheet
             queriesInSheetCount = iareporter.QueriesInThisSheet().Count
             If queriesInSheetCount = 0 Then
