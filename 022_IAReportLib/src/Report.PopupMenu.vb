@@ -210,7 +210,7 @@ Partial Public NotInheritable Class Report
                 ' The formula is trimmed and upper-cased first, so a lower-case "=cellvaluexy("
                 ' also counts. InStr returning 1 means the text starts with the function name, not
                 ' just contains it.
-                TestFormula = UCase(aFormula.ToUpper.Trim)
+                TestFormula = aFormula.ToUpper.Trim
                 If InStr(TestFormula, "=CELLVALUEXY") = 1 Then DrillValid = True
             End If
         End If
