@@ -80,6 +80,16 @@ Public Class AnalysisJobsTests
     End Sub
 
     <Fact>
+    Public Sub CollapseParentLeavesTheReportAsItIsForASelectionOfSeveralCells()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                Click(excel, addIn.pumDrillInto, "A3")
+                Click(excel, addIn.pumDrillCollapseParent, "A4:B5")
+                Assert.Equal(New Object(,) {{"Bikes", 450.5}, {"Road", 250.0}, {"Mountain", 200.5}, {"Parts", 12.0}}, ReportJobsTests.Cells(excel, "A3:B6"))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub StaticReportIsNotRecalculatedUntilItIsDynamicAgain()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
