@@ -108,13 +108,12 @@ Public NotInheritable Class IACalcVis
         If theApplication.Version < 12 Then
             ' Find Altalix Menu 
             For i = theApplication.CommandBars.Item(1).Controls.Count To 1 Step -1
-                If theApplication.CommandBars.Item(1).Controls.Item(i).Caption = ValmeVex.Branding.BrandingManager.mainMenu Then
+                If theApplication.CommandBars.Item(1).Controls.Item(i).Caption = ValmeVex.Branding.BrandingManager.mainMenu OrElse theApplication.CommandBars.Item(1).Controls.Item(i).Tag = "mnuIA" Then
                     mnuHelp = theApplication.CommandBars.Item(1).Controls.Item(i)
                     Exit For
                 End If
             Next
             If mnuHelp Is Nothing Then Exit Function
-            mnuHelp = theApplication.CommandBars.Item(1).Controls.Item(ValmeVex.Branding.BrandingManager.mainMenu)
 
         Else
 
