@@ -146,7 +146,7 @@ Public NotInheritable Class IACalcVis
         ' Make sure they really clicked on a cell in the report
         Dim theCell As Excel.Range = theApplication.ActiveCell
         ' A selection of more than one cell is ignored without a message.
-        If theCell.Cells.Count <> 1 Then
+        If theApplication.Selection.Cells.Count <> 1 Then
             Exit Sub
         End If
         ' Get the tuple for the cell clicked on
