@@ -130,6 +130,18 @@ Public Class LibraryJobsTests
     End Sub
 
     <Fact>
+    Public Sub LocalReportThatExcelCannotOpenIsToldToTheUser()
+        WithReportAndServers(
+            Sub(addIn, excel)
+                File.WriteAllText(Path.Combine(Library, "Stock.xls"), "stock")
+                Dim messages As List(Of String) = AnswerStore(Sub() addIn.NewReport(New Control("mnuOpenRep")), False, "Stock.xls")
+                Assert.Contains("Stock.xls", messages.Single())
+                Assert.Equal("Book1", excel.ActiveWorkbook.Name)
+                Assert.True(excel.EnableEvents)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ReportWhoseLinkIsBrokenKeepsItsConnectionWhenTheFileChanges()
         WithReportAndServers(
             Sub(addIn, excel)
