@@ -29,24 +29,24 @@ Partial Public NotInheritable Class Report
         Dim TBS As CommandBar
         'removing the old toolbar
 
-        For i = CType(iareporter.TheApplication, Excel.Application).CommandBars.Count To 1 Step -1
+        For i = iareporter.TheApplication.CommandBars.Count To 1 Step -1
             ' Counting down from Count keeps the indexes not yet visited valid after Delete
             ' removes a bar. doit is reset on every pass so a match on one bar never deletes the
             ' next.
             doit = False
-            If CType(CType(iareporter.TheApplication, Excel.Application).CommandBars, CommandBars)(i).Name = BrandingManager.mainToolbar Then doit = True
-            If CType(CType(iareporter.TheApplication, Excel.Application).CommandBars, CommandBars)(i).Name = BrandingManager.sliceToolbar Then doit = True
-            If CType(CType(iareporter.TheApplication, Excel.Application).CommandBars, CommandBars)(i).Name = BrandingManager.rowColToolbar Then doit = True
+            If iareporter.TheApplication.CommandBars(i).Name = BrandingManager.mainToolbar Then doit = True
+            If iareporter.TheApplication.CommandBars(i).Name = BrandingManager.sliceToolbar Then doit = True
+            If iareporter.TheApplication.CommandBars(i).Name = BrandingManager.rowColToolbar Then doit = True
             ' Any bar whose name starts with "IAWRS" is also removed, whether or not it matches
             ' one of the three branded names.
-            If CType(CType(iareporter.TheApplication, Excel.Application).CommandBars, CommandBars)(i).Name.StartsWith("IAWRS") Then doit = True
+            If iareporter.TheApplication.CommandBars(i).Name.StartsWith("IAWRS") Then doit = True
 
-            If doit Then CType(CType(iareporter.TheApplication, Excel.Application).CommandBars, CommandBars)(i).Delete()
+            If doit Then iareporter.TheApplication.CommandBars(i).Delete()
         Next
 
         ' The old bars must already be gone here, because CommandBars.Add fails when a bar with
         ' the same name still exists.
-        TBS = CType(iareporter.TheApplication, Excel.Application).CommandBars.Add(BrandingManager.mainToolbar)
+        TBS = iareporter.TheApplication.CommandBars.Add(BrandingManager.mainToolbar)
 
         tbbNew = TBS.Controls.Add
 
@@ -80,7 +80,7 @@ Partial Public NotInheritable Class Report
 
         Dim SLTBS As CommandBar
 
-        SLTBS = CType(iareporter.TheApplication, Excel.Application).CommandBars.Add(BrandingManager.sliceToolbar)
+        SLTBS = iareporter.TheApplication.CommandBars.Add(BrandingManager.sliceToolbar)
 
         ' The slice bar is published on iareporter before its controls are added.
         iareporter.TheSliceToolbar = SLTBS
@@ -131,7 +131,7 @@ Partial Public NotInheritable Class Report
 
         Dim COLTBS As CommandBar
 
-        COLTBS = CType(iareporter.TheApplication, Excel.Application).CommandBars.Add(BrandingManager.rowColToolbar)
+        COLTBS = iareporter.TheApplication.CommandBars.Add(BrandingManager.rowColToolbar)
 
         ' The row/column bar is published on iareporter.
         iareporter.TheRowColToolbar = COLTBS
@@ -216,8 +216,8 @@ Partial Public NotInheritable Class Report
 
     Private Sub setToolbarIcon(ByVal tbb As CommandBarButton, ByVal bitmap As String, ByVal mask As String, ByVal xl2000Index As Integer)
 
-        If CType(iareporter.TheApplication, Excel.Application).Version = "10.0" _
-       OrElse CType(iareporter.TheApplication, Excel.Application).Version >= "11.0" _
+        If iareporter.TheApplication.Version = "10.0" _
+       OrElse iareporter.TheApplication.Version >= "11.0" _
        Then
             Dim assy As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
             Dim s As String = assy.FullName.Substring(0, assy.FullName.IndexOf(","))
@@ -226,19 +226,19 @@ Partial Public NotInheritable Class Report
             ' The images are not disposed: a picture may keep its image (ImageAxHost's managed picture).
             Dim img As System.Drawing.Image
             img = System.Drawing.Image.FromStream(enumStream)
-            CType(tbb, CommandBarButton).Picture = ImageAxHost.ImageToPictureDisp(img)
+            tbb.Picture = ImageAxHost.ImageToPictureDisp(img)
             enumStream.Close()
 
             ' The mask image is loaded the same way and assigned to Mask, which marks the
             ' transparent pixels of the button face.
             enumStream = assy.GetManifestResourceStream(s & "." & mask)
             img = System.Drawing.Image.FromStream(enumStream)
-            CType(tbb, CommandBarButton).Mask = ImageAxHost.ImageToPictureDisp(img)
+            tbb.Mask = ImageAxHost.ImageToPictureDisp(img)
             enumStream.Close()
         Else
             ' The built-in FaceId is used instead of the bitmaps. -1 means leave the face unset,
             ' but every caller in addToolbar passes a real index.
-            If xl2000Index <> -1 Then CType(tbb, CommandBarButton).FaceId = xl2000Index
+            If xl2000Index <> -1 Then tbb.FaceId = xl2000Index
         End If
 
     End Sub
@@ -470,7 +470,7 @@ Partial Public NotInheritable Class Report
         'the active sheet contains an IA Report, use the Activesheet Object
         Dim pageno As Integer
         Dim l_Report As clsSubReport
-        newtext = CType(tbbRowColPage, CommandBarComboBox).Text
+        newtext = tbbRowColPage.Text
 
         ' Empty text is ignored. This also covers the box being cleared.
         If tbbRowColPage.Text = "" Then Exit Sub
@@ -487,7 +487,7 @@ Partial Public NotInheritable Class Report
         Try
             'Takes Care of truncation for display
             'strip of Page and return the remainder to page no.
-            If UCase(Left(CType(tbbRowColPage, CommandBarComboBox).Text, 4)) = "PAGE" Then
+            If UCase(Left(tbbRowColPage.Text, 4)) = "PAGE" Then
                 PageString = newtext.Substring(4)
                 pageno = Convert.ToInt32(PageString)
             Else
@@ -496,7 +496,7 @@ Partial Public NotInheritable Class Report
             'if Rows is selected then change the page on the rows
             'otherwise we are working with columns
 
-            If CType(tbbRowColWhat, CommandBarComboBox).ListIndex = 1 Then
+            If tbbRowColWhat.ListIndex = 1 Then
                 'Rows
                 If (pageno < 0) Then pageno = 0
 
@@ -516,7 +516,7 @@ Partial Public NotInheritable Class Report
                 If IAUserCommand.IACommand.IsPaging Then
                     pagetext = pagetext + " of " + l_Report.maxRowPages.ToString
                 End If
-                CType(tbbRowColPage, CommandBarComboBox).Text = pagetext
+                tbbRowColPage.Text = pagetext
             Else
 
                 'Columns
@@ -532,7 +532,7 @@ Partial Public NotInheritable Class Report
                 If IAUserCommand.IACommand.IsPaging Then
                     pagetext = pagetext + " of " + l_Report.maxColPages.ToString
                 End If
-                CType(tbbRowColPage, CommandBarComboBox).Text = pagetext
+                tbbRowColPage.Text = pagetext
 
             End If
 
