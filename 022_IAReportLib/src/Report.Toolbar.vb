@@ -220,21 +220,21 @@ Partial Public NotInheritable Class Report
        OrElse iareporter.TheApplication.Version >= "11.0" _
        Then
             Dim assy As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim s As String = assy.FullName.Substring(0, assy.FullName.IndexOf(","))
+            Dim assemblyName As String = assy.FullName.Substring(0, assy.FullName.IndexOf(","))
 
-            Dim enumStream As System.IO.Stream = assy.GetManifestResourceStream(s & "." & bitmap)
+            Dim resourceStream As System.IO.Stream = assy.GetManifestResourceStream(assemblyName & "." & bitmap)
             ' The images are not disposed: a picture may keep its image (ImageAxHost's managed picture).
             Dim img As System.Drawing.Image
-            img = System.Drawing.Image.FromStream(enumStream)
+            img = System.Drawing.Image.FromStream(resourceStream)
             tbb.Picture = ImageAxHost.ImageToPictureDisp(img)
-            enumStream.Close()
+            resourceStream.Close()
 
             ' The mask image is loaded the same way and assigned to Mask, which marks the
             ' transparent pixels of the button face.
-            enumStream = assy.GetManifestResourceStream(s & "." & mask)
-            img = System.Drawing.Image.FromStream(enumStream)
+            resourceStream = assy.GetManifestResourceStream(assemblyName & "." & mask)
+            img = System.Drawing.Image.FromStream(resourceStream)
             tbb.Mask = ImageAxHost.ImageToPictureDisp(img)
-            enumStream.Close()
+            resourceStream.Close()
         Else
             ' The built-in FaceId is used instead of the bitmaps. -1 means leave the face unset,
             ' but every caller in addToolbar passes a real index.
@@ -461,7 +461,6 @@ Partial Public NotInheritable Class Report
 
         Dim pagetext As String
         Dim newtext As String
-        Dim ppos As Integer
         Dim PageString As String
         Dim thisReport As String
 
