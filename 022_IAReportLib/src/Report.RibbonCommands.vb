@@ -175,7 +175,6 @@ Partial Public NotInheritable Class Report
         Dim CurrentReportName As String = ""
         Dim thisRep As IAReportClasses.clsSubReport
         Dim pageNumber As Integer
-        Dim newTextString As String = text
         Dim shtUpdate As Boolean
         ' Page changes are refused while the reporter is in edit mode. The message shows the
         ' reporter's own edit text.
@@ -196,8 +195,7 @@ Partial Public NotInheritable Class Report
                 ' spaces. Text that is not a number (or is too large) throws, and the Catch below
                 ' ends the change with nothing redrawn.
                 If UCase(VB.Left(text, 4)) = "PAGE" Then
-                    newTextString = newTextString.Substring(4)
-                    pageNumber = Convert.ToInt32(newTextString)
+                    pageNumber = Convert.ToInt32(text.Substring(4))
                 Else
                     pageNumber = Convert.ToInt32(text)
                 End If
@@ -383,8 +381,7 @@ Partial Public NotInheritable Class Report
                 Case "bmp"
                     ' The bitmap is not disposed: the picture may keep it (ImageAxHost's managed picture).
                     Dim myBitmap As New System.Drawing.Bitmap(resourceStream)
-                    Dim myImage As System.Drawing.Image = myBitmap
-                    GetResourcePicture = ImageAxHost.ImageToPictureDisp(myImage)
+                    GetResourcePicture = ImageAxHost.ImageToPictureDisp(myBitmap)
                 Case Else
                     GetResourcePicture = Nothing
             End Select
