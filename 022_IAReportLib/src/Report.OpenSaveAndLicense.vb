@@ -107,7 +107,7 @@ Partial Public NotInheritable Class Report
 
         Dim filename As String = String.Empty
 
-        Dim tempCell As Object
+        Dim connectionSheet As Object
         Dim tempfilename As String
         Dim store As IAStore.IAStore
         Dim activeBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
@@ -141,10 +141,10 @@ Partial Public NotInheritable Class Report
                     ' The GUID name keeps concurrent saves from colliding in FileRoot.
                     tempfilename = location & Guid.NewGuid.ToString & ".xls"
                     If Not iareporter.MainReport Is Nothing Then
-                        tempCell = iareporter.GetConnectionSheet(Nothing)
+                        connectionSheet = iareporter.GetConnectionSheet(Nothing)
                         ' The report state is written into the connection sheet first, so the copy
                         ' sent to the server carries it.
-                        iareporter.MainReport.saveInfo(tempCell, False)
+                        iareporter.MainReport.saveInfo(connectionSheet, False)
                     End If
                     ' SaveCopyAs leaves the open workbook's name and path unchanged. SaveAs would
                     ' rebind it to the temporary file.
@@ -246,10 +246,10 @@ Partial Public NotInheritable Class Report
         'get the selection
         'find report object 
         If Not iareporter.MainReport Is Nothing Then
-            Dim p As String = iareporter.GetReportAtCell(Nothing)
-            If p <> "" Then
+            Dim reportName As String = iareporter.GetReportAtCell(Nothing)
+            If reportName <> "" Then
                 Dim sub1 As IAReportClasses.clsSubReport
-                sub1 = iareporter.MainReport.get_itemByName(p)
+                sub1 = iareporter.MainReport.get_itemByName(reportName)
                 Dim ok As Boolean = False
                 Me.screenOff()
                 Try
@@ -429,12 +429,10 @@ Partial Public NotInheritable Class Report
     ''' <returns>A full Custom UI XML definition</returns>
     ''' <remarks></remarks>
     Public Function GetCustomUI(ByVal RibbonID As String) As String Implements Microsoft.Office.Core.IRibbonExtensibility.GetCustomUI
-        Dim s As String
 
         ' When menus are hidden the basic ribbon is used whatever the branding.
-        If Not CType(iareporter, IAReportClasses.IAReporterClass).ShowMenus Then
-            s = "IAReportLib.BasicMIDENIARibbon.xml"
-            GetCustomUI = GetResourceXML(s)
+        If Not iareporter.ShowMenus Then
+            GetCustomUI = GetResourceXML("IAReportLib.BasicMIDENIARibbon.xml")
         Else
             Dim resourceName As String
             If brandingIsCyralia Then
