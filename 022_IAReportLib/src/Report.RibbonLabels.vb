@@ -35,82 +35,82 @@ Partial Public NotInheritable Class Report
     Public Function isEnabled(ByVal control As Microsoft.Office.Core.IRibbonControl) As Boolean
         ' Defaults to False, so any id not listed below, including group and tab ids, is reported
         ' as disabled.
-        Dim callback As Boolean
+        Dim enabled As Boolean
         ' Visibility is checked first so hidden controls never reach ribbonbuttonsstate.
         If getVisibleCallback(control) = True Then
             Select Case control.Id
                 Case "mnuSaveReportView"
-                    callback = ribbonbuttonsstate.SaveReportViewEnabled
+                    enabled = ribbonbuttonsstate.SaveReportViewEnabled
                 Case "mnuSaveReportConnection"
-                    callback = ribbonbuttonsstate.SaveReportConnectionEnabled
+                    enabled = ribbonbuttonsstate.SaveReportConnectionEnabled
                 Case "mnuBreakLink"
-                    callback = ribbonbuttonsstate.BreakLinkToConnectionEnabled
+                    enabled = ribbonbuttonsstate.BreakLinkToConnectionEnabled
                 Case "mnuChangeRepConnection"
-                    callback = ribbonbuttonsstate.ChangeRepConnectionEnabled
+                    enabled = ribbonbuttonsstate.ChangeRepConnectionEnabled
                 Case "mnuUndo"
-                    callback = ribbonbuttonsstate.UndoEnabled
+                    enabled = ribbonbuttonsstate.UndoEnabled
                 Case "mnuRedo"
-                    callback = ribbonbuttonsstate.RedoEnabled
+                    enabled = ribbonbuttonsstate.RedoEnabled
                 Case "mnuAddChart"
-                    callback = ribbonbuttonsstate.AddChartEnabled
+                    enabled = ribbonbuttonsstate.AddChartEnabled
                 Case "mnuCustomMDX"
-                    callback = ribbonbuttonsstate.CustomMDXEnabled
+                    enabled = ribbonbuttonsstate.CustomMDXEnabled
                 Case "mnuEditRepLinks"
-                    callback = ribbonbuttonsstate.EditRepLinksEnabled
+                    enabled = ribbonbuttonsstate.EditRepLinksEnabled
                 Case "mnuSort"
-                    callback = ribbonbuttonsstate.SortEnabled
+                    enabled = ribbonbuttonsstate.SortEnabled
                 Case "mnuFilter"
-                    callback = ribbonbuttonsstate.FilterEnabled
+                    enabled = ribbonbuttonsstate.FilterEnabled
                 Case "mnuSubTotal"
-                    callback = ribbonbuttonsstate.SubTotalEnabled
+                    enabled = ribbonbuttonsstate.SubTotalEnabled
                 Case "mnuSetsAndCalcs"
-                    callback = ribbonbuttonsstate.SetsAndCalcsEnabled
+                    enabled = ribbonbuttonsstate.SetsAndCalcsEnabled
                 Case "mnuInsertions"
-                    callback = ribbonbuttonsstate.InsertionsEnabled
+                    enabled = ribbonbuttonsstate.InsertionsEnabled
                 Case "mnuActions"
-                    callback = ribbonbuttonsstate.ActionsEnabled
+                    enabled = ribbonbuttonsstate.ActionsEnabled
                 Case "mnuMembers"
-                    callback = ribbonbuttonsstate.NavigateByMembersEnabled
+                    enabled = ribbonbuttonsstate.NavigateByMembersEnabled
                 Case "mnuNavMember"
-                    callback = ribbonbuttonsstate.NavigateToMemberEnabled
+                    enabled = ribbonbuttonsstate.NavigateToMemberEnabled
                 ' The row/column paging dropdown follows its own flag, separate from the
                 ' individual page buttons below.
                 Case "drpRowColContext"
-                    callback = ribbonbuttonsstate.PagingByRowColContextEnabled
+                    enabled = ribbonbuttonsstate.PagingByRowColContextEnabled
                 Case "mnuPageTop"
-                    callback = ribbonbuttonsstate.GoToPageTopEnabled
+                    enabled = ribbonbuttonsstate.GoToPageTopEnabled
                 Case "mnuPageFirst"
-                    callback = ribbonbuttonsstate.GoToFirstPageEnabled
+                    enabled = ribbonbuttonsstate.GoToFirstPageEnabled
                 Case "mnuPagePrev"
-                    callback = ribbonbuttonsstate.GoToPrevPageEnabled
+                    enabled = ribbonbuttonsstate.GoToPrevPageEnabled
                 Case "mnuPageNext"
-                    callback = ribbonbuttonsstate.GoToNextPageEnabled
+                    enabled = ribbonbuttonsstate.GoToNextPageEnabled
                 Case "mnuPageNumber"
-                    callback = ribbonbuttonsstate.GoToPageNumberEnabled
+                    enabled = ribbonbuttonsstate.GoToPageNumberEnabled
                 Case "mnuMemPrev"
-                    callback = ribbonbuttonsstate.GotoPreviousMemberEnabled
+                    enabled = ribbonbuttonsstate.GotoPreviousMemberEnabled
                 Case "mnuMemNext"
-                    callback = ribbonbuttonsstate.GotoNextMemberEnabled
+                    enabled = ribbonbuttonsstate.GotoNextMemberEnabled
                 Case "mnuMemParent"
-                    callback = ribbonbuttonsstate.GotoParentMemberEnabled
+                    enabled = ribbonbuttonsstate.GotoParentMemberEnabled
                 Case "mnuMemChild"
-                    callback = ribbonbuttonsstate.GotoChildMemberEnabled
+                    enabled = ribbonbuttonsstate.GotoChildMemberEnabled
                 ' The exception-highlighting button is driven by the conditional format flag, not
                 ' a flag named after the button.
                 Case "mnuExceptionStyle"
-                    callback = ribbonbuttonsstate.ConditionalFormatEnabled
+                    enabled = ribbonbuttonsstate.ConditionalFormatEnabled
                 Case "mnuStyles"
-                    callback = ribbonbuttonsstate.StylesEnabled
+                    enabled = ribbonbuttonsstate.StylesEnabled
                 Case "mnuCubeFormats"
-                    callback = ribbonbuttonsstate.CubeFormatsEnabled
+                    enabled = ribbonbuttonsstate.CubeFormatsEnabled
                 Case "mnuMemberFormats"
-                    callback = ribbonbuttonsstate.MemberFormatsEnabled
+                    enabled = ribbonbuttonsstate.MemberFormatsEnabled
                 Case "mnuApplyStyles"
-                    callback = ribbonbuttonsstate.ApplyStylesEnabled
+                    enabled = ribbonbuttonsstate.ApplyStylesEnabled
                 Case "mnuViewStyles"
-                    callback = ribbonbuttonsstate.ViewStylesEnabled
+                    enabled = ribbonbuttonsstate.ViewStylesEnabled
             End Select
-            Return callback
+            Return enabled
         Else
             Return False
         End If
