@@ -217,7 +217,7 @@ Partial Public NotInheritable Class Report
     Private Sub setToolbarIcon(ByVal tbb As CommandBarButton, ByVal bitmap As String, ByVal mask As String, ByVal xl2000Index As Integer)
 
         If iareporter.TheApplication.Version = "10.0" _
-       OrElse iareporter.TheApplication.Version >= "11.0" _
+       OrElse Val(iareporter.TheApplication.Version) >= 11 _
        Then
             Dim assy As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
             Dim assemblyName As String = assy.FullName.Substring(0, assy.FullName.IndexOf(","))
