@@ -55,35 +55,38 @@ Partial Public NotInheritable Class Report
                 theReport = iareporter.MainReport.itemByName(ReportName)
                 ' Screen updating stays off until the report has been redrawn below.
                 screenOff()
-                ' Resets both row and column start whatever direction the combo shows, so the
-                ' report goes back to its first page both ways.
-                theReport.Command_Renamed.ResetToStartRow()
-                theReport.Command_Renamed.ResetToStartColumn()
+                Try
+                    ' Resets both row and column start whatever direction the combo shows, so the
+                    ' report goes back to its first page both ways.
+                    theReport.Command_Renamed.ResetToStartRow()
+                    theReport.Command_Renamed.ResetToStartColumn()
 
-                If tbbRowColWhat.Enabled Then 'Can be disabled during toggle state
-                    Dim caption As String
-                    If isPagingByRow() Then 'Row Paging
-                        ' With IACommand.IsPaging set and 7 row pages, the caption reads "Page 1
-                        ' of 7". Without it the caption is just "Page 1".
-                        caption = "Page " & theReport.Command_Renamed.OnRowPage().ToString
-                        If IACommand.IsPaging = True Then
-                            caption = caption & " of " & theReport.maxRowPages.ToString
+                    If tbbRowColWhat.Enabled Then 'Can be disabled during toggle state
+                        Dim caption As String
+                        If isPagingByRow() Then 'Row Paging
+                            ' With IACommand.IsPaging set and 7 row pages, the caption reads "Page 1
+                            ' of 7". Without it the caption is just "Page 1".
+                            caption = "Page " & theReport.Command_Renamed.OnRowPage().ToString
+                            If IACommand.IsPaging = True Then
+                                caption = caption & " of " & theReport.maxRowPages.ToString
+                            End If
+                            tbbRowColPage.Text = caption
+                        Else
+                            caption = "Page " & theReport.Command_Renamed.OnColumnPage().ToString
+                            If IACommand.IsPaging = True Then
+                                caption = caption & " of " & theReport.maxColPages.ToString
+                            End If
+                            tbbRowColPage.Text = caption
                         End If
-                        tbbRowColPage.Text = caption
-                    Else
-                        caption = "Page " & theReport.Command_Renamed.OnColumnPage().ToString
-                        If IACommand.IsPaging = True Then
-                            caption = caption & " of " & theReport.maxColPages.ToString
-                        End If
-                        tbbRowColPage.Text = caption
                     End If
-                End If
 
-                ' Clears the old range before drawing, so cells from the previous page do not
-                ' remain.
-                theReport.clearRange(False)
-                theReport.drawReport(False)
-                screenOn()
+                    ' Clears the old range before drawing, so cells from the previous page do not
+                    ' remain.
+                    theReport.clearRange(False)
+                    theReport.drawReport(False)
+                Finally
+                    screenOn()
+                End Try
             End If
         End If
     End Sub
