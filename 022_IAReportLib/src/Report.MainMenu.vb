@@ -33,7 +33,7 @@ Partial Public NotInheritable Class Report
 
     ''' <summary>
     ''' Rebuilds the add-in menu on the first command bar. Any control whose caption equals
-    ''' BrandingManager.mainMenu, raw or as shown through _MSG_, is deleted first, then every
+    ''' BrandingManager.mainMenu, or whose Tag is the menu's "mnuIA", is deleted first, then every
     ''' popup and button is created again.
     ''' iareporter.MenuItems is replaced by a new list on each call, so it only ever holds the
     ''' controls from the latest build, in creation order, parents before their children.
@@ -54,7 +54,7 @@ Partial Public NotInheritable Class Report
         ' exits are all removed. When the bar has no controls, Count is 0 and the loop body never
         ' runs.
         For i = iareporter.TheApplication.CommandBars(1).Controls.Count To startingIndex Step -1
-            If iareporter.TheApplication.CommandBars(1).Controls(i).Caption = BrandingManager.mainMenu OrElse iareporter.TheApplication.CommandBars(1).Controls(i).Caption = _MSG_(TextType.MenuButton, BrandingManager.mainMenu) Then
+            If iareporter.TheApplication.CommandBars(1).Controls(i).Caption = BrandingManager.mainMenu OrElse iareporter.TheApplication.CommandBars(1).Controls(i).Tag = "mnuIA" Then
                 iareporter.TheApplication.CommandBars(1).Controls(i).Delete()
             End If
         Next
