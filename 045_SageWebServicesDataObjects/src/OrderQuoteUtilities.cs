@@ -215,10 +215,6 @@ namespace Sage.Web.Services.DataObjects
 
                     try
                     {
-                        // The customer passed in here is disposed inside
-                        // SetFreeTextAndStandardLineItemValues once each free-text or standard
-                        // line has been handled. Any later use of _newOrder.Customer in this call
-                        // sees that disposed object.
                         _lines = ProcessLineItems(_newOrder, erpData.DataList, _warehouseCode, Convert.ToString(_orderType), _newOrder.SOPUserPermission.OverrideFulfilmentMethod, bIsOrder, _newOrder.Customer, _financialCurrency);
                     }
                     catch (Sage.Web.Services.Framework.Exceptions.NoWarehouseInfoForStockItemException nex)
@@ -1005,13 +1001,8 @@ namespace Sage.Web.Services.DataObjects
                     setting.Dispose();
 
                 }
-                // This disposes the customer that the caller passed in. After this runs, the
-                // caller's customer object, which is also the document's customer, has been
-                // disposed.
-                if (oCustomer != null)
-                {
-                    oCustomer.Dispose();
-                }
+                // The customer is the caller's, and the document's: later lines and the document
+                // still use it, so it is not disposed here.
 
 
             }
