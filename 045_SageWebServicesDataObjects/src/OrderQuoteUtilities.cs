@@ -1283,23 +1283,15 @@ namespace Sage.Web.Services.DataObjects
             }
             finally
             {
-                // The stock item and warehouse item are disposed even though the line still refers
-                // to them through Item and WarehouseItem.
+                // Only the search collections are disposed: the line keeps the stock item and
+                // warehouse item through Item, PricingStockItem and WarehouseItem.
                 if (warehouseItems != null)
                 {
                     warehouseItems.Dispose();
                 }
-                if (warehouseItem != null)
-                {
-                    warehouseItem.Dispose();
-                }
                 if (singleComponentStockItems != null)
                 {
                     singleComponentStockItems.Dispose();
-                }
-                if (singleStockItem != null)
-                {
-                    singleStockItem.Dispose();
                 }
             }
 
