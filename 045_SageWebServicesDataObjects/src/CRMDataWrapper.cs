@@ -1,4 +1,5 @@
 using System;
+using System.Configuration;
 using Sage.Web.Services.DataObjects.CRM.WebServices;
 using Sage.Web.Services.Framework;
 
@@ -110,7 +111,9 @@ namespace Sage.Web.Services.DataObjects
             
             try
             {
-                Logon("admin", String.Empty);
+                // The CRM account comes from appSettings, else admin with an empty password.
+                Logon(ConfigurationManager.AppSettings["Sage.Web.Services.DataObjects.CRMDataWrapper.UserName"] ?? "admin",
+                    ConfigurationManager.AppSettings["Sage.Web.Services.DataObjects.CRMDataWrapper.Password"] ?? String.Empty);
                
                 ewarebase[] list = new ewarebase[1];
                 orders newOrder = new orders();
