@@ -158,7 +158,7 @@ namespace Sage.Web.Services.DataObjects
         }
 
         /// <summary>
-        /// Each deletion becomes a NoChange message carrying only the deleted record's foreign ID.
+        /// Each deletion becomes a ChangeDelete message carrying only the deleted record's foreign ID.
         /// The token is the log entry's oplock, the same value GetDeleted compares lastToken
         /// against.
         /// </summary>

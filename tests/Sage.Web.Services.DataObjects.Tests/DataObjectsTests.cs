@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using Mono.Data.Sqlite;
+using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.OrderProcessing;
 using Sage.Accounting.PriceBook;
 using Sage.Accounting.TaxModule;
@@ -88,6 +89,17 @@ namespace Sage.Web.Services.DataObjects.Tests
 
             Assert.Equal(string.Empty, data.DataList[Person.CHANGE_SALUTATION]);
             Assert.Equal("Ann Abbey", data.DataList[Person.CHANGE_CONTACTNAME]);
+        }
+
+        [Fact]
+        public void DeletedDeliveryAddressIsSentAsADeletion()
+        {
+            new DeleteLog { EntityName = DeleteLog.DELMSG_CUSTOMERDELIVERYADDRESS, ForeignID = "7", ParentKey = "1" }.Update();
+
+            ERPData deletion = new CustomerDeliveryAddressDataWrapper().GetDeleted(new CyraliaApplication(), CyraliaDataWrapper.FIRSTTOKEN, null).DataList.Single();
+
+            Assert.Equal(ERPChangeTypeEnum.ChangeDelete, deletion.ChangeType);
+            Assert.Equal("7", deletion.DataList[ERPData.FOREIGN_ID]);
         }
 
         private static ERPData PricingLine(LineTypeEnum lineType, decimal total)
