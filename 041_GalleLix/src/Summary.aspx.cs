@@ -143,7 +143,7 @@ public partial class FensaTec_Orders_Summary : System.Web.UI.Page
         try
         {
             lb_error.Text = string.Empty;
-            oSessionContext = CRMIntegration.OpenSession("2", string.Empty, "demodata_2", Session.SessionID);
+            oSessionContext = CRMIntegration.OpenSession(ConfigurationService.GetConfigFileValue("OrderPagesUserName"), ConfigurationService.GetConfigFileValue("OrderPagesPassword"), ConfigurationService.GetConfigFileValue("OrderPagesCompanyName"), Session.SessionID);
             if (!Page.IsPostBack)
             {
                 BuildPageContent();

@@ -33,7 +33,6 @@ namespace GalleLix.Tests
             SoapSite.Post("SageSLX.asmx", "http://www.erp-vendor.example/", "HelloWorld", "");
             ObjectStoreDatabase.Path = System.IO.Path.Combine(SoapSite.Folder, "erp.sqlite");
             new Company { Name = "Demo" }.Update();
-            new Company { Name = "demodata_2" }.Update();
             ErpStore.SeedCustomerAccounts();
             Stock = new StockedCompany();
             SqliteConnection.ClearAllPools();

@@ -39,9 +39,9 @@ namespace GalleLix.Tests
                         Directory.CreateDirectory(Path.GetDirectoryName(target));
                         File.Copy(file, target);
                     }
-                    // The site's ERP store and SAA service address point at this test's store and at no service.
+                    // The site's ERP store and SAA service address point at this test's store and at no service; its order pages log on to the company "Demo".
                     File.WriteAllText(Path.Combine(Folder, "web.config"), File.ReadAllText(Path.Combine(source, "web.config"))
-                        .Replace("/tmp/galleLix/erp.sqlite", Path.Combine(Folder, "erp.sqlite")).Replace("127.0.0.1:8080", "127.0.0.1:9"));
+                        .Replace("/tmp/galleLix/erp.sqlite", Path.Combine(Folder, "erp.sqlite")).Replace("127.0.0.1:8080", "127.0.0.1:9").Replace("\"demodata_2\"", "\"Demo\""));
                     foreach (string file in Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
                     {
                         File.Copy(file, Path.Combine(Folder, "bin", Path.GetFileName(file)));
