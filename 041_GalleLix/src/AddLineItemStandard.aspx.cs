@@ -47,7 +47,7 @@ public partial class FensaTec_Orders_AddLineItemStandard : System.Web.UI.Page
         try
         {
             lb_error.Text = string.Empty;
-            oSessionContext = CRMIntegration.OpenSession("2", string.Empty, "demodata_2", Session.SessionID);
+            oSessionContext = CRMIntegration.OpenSession(ConfigurationService.GetConfigFileValue("OrderPagesUserName"), ConfigurationService.GetConfigFileValue("OrderPagesPassword"), ConfigurationService.GetConfigFileValue("OrderPagesCompanyName"), Session.SessionID);
             if (!Page.IsPostBack)
             {
                 BuildPageContent();
@@ -200,7 +200,7 @@ public partial class FensaTec_Orders_AddLineItemStandard : System.Web.UI.Page
         try
         {
             lb_error.Text = string.Empty;
-            oSessionContext = CRMIntegration.OpenSession("2", string.Empty, "demodata_2", Session.SessionID);
+            oSessionContext = CRMIntegration.OpenSession(ConfigurationService.GetConfigFileValue("OrderPagesUserName"), ConfigurationService.GetConfigFileValue("OrderPagesPassword"), ConfigurationService.GetConfigFileValue("OrderPagesCompanyName"), Session.SessionID);
             int _iProductGroupID = Convert.ToInt32(dp_productFamily.SelectedValue);
             PopulateProductControl(_iProductGroupID);
         }
@@ -225,7 +225,7 @@ public partial class FensaTec_Orders_AddLineItemStandard : System.Web.UI.Page
         try
         {
             lb_error.Text = string.Empty;
-            oSessionContext = CRMIntegration.OpenSession("2", string.Empty, "demodata_2", Session.SessionID);
+            oSessionContext = CRMIntegration.OpenSession(ConfigurationService.GetConfigFileValue("OrderPagesUserName"), ConfigurationService.GetConfigFileValue("OrderPagesPassword"), ConfigurationService.GetConfigFileValue("OrderPagesCompanyName"), Session.SessionID);
             int _iProductID = Convert.ToInt32(dp_product.SelectedValue);
             PopulateSeelingUnitControl(_iProductID);
         }

@@ -108,6 +108,13 @@ namespace GalleLix.Tests
         }
 
         [Fact]
+        public void TheLineItemPageOffersTheStockedProducts()
+        {
+            string page = SoapSite.Get("FensaTec/Orders/AddLineItemStandard.aspx", "");
+            Assert.Matches("<select [^>]*dp_product\"[^>]*>\\s*<option value=\"" + _site.Stock.Widget.PrimaryKey.GetInt64() + "\">Widget</option>", page);
+        }
+
+        [Fact]
         public void TheCardServiceGivesTransactionIDsAndAnswersAGatewayErrorWithoutItsSettings()
         {
             const string ns = "http://www.cardservices.example";
