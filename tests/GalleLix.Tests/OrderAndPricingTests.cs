@@ -120,6 +120,18 @@ namespace GalleLix.Tests
         }
 
         [Fact]
+        public void AProductFamilyLineGoesToTheCrmAsAnInventoryItem()
+        {
+            Assert.Equal(TransactionStatus.Success, Execute("orders", _stock.OrderXml()).Status);
+            SOPOrderReturnLine line = new SOPOrders().First.Lines[0];
+            line.StockItemType = StockItemTypeEnum.ProductFamily;
+            line.Update();
+
+            ChangeLog log = _integration.GetChangeLog(new CyraliaSessionContext(1, "Demo"), "orders", null, null);
+            Assert.Equal("i", log.ChangeLogInstances[0].Instance.SelectSingleNode("orderitems/orderitems/linetype").InnerText);
+        }
+
+        [Fact]
         public void AnOrderHeaderIsTotalledFromItsLines()
         {
             OrderHeader header = new OrderHeader { DiscountOrSurchargeType = DiscountOrSurchargeTypeEnum.Discount, Lines = new List<OrderLine>

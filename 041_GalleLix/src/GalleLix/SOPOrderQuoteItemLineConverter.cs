@@ -312,11 +312,8 @@ namespace GalleLix
 					{
 					case StockItemTypeEnum.BillOfMaterials:
 					case StockItemTypeEnum.ProductFamily:
-					// Bill of materials, product family and phantom items become free text rather
-					// than inventory lines. This means a value of i is only produced for plain
-					// stock items.
 					case StockItemTypeEnum.Phantom:
-						lineType = "f"; // Free Text
+						lineType = "i"; // Inventory Item
 						break;
 					default:
 						lineType = "i"; // Inventory Item
