@@ -538,9 +538,9 @@ Friend Class frmViewCalc
                     ' sorting applied.
                     row = Me.dvwEditable.Item(x)
                     v = row(2)
-                    ' An empty New Value cell leaves that heap entry unchanged. Any other content
-                    ' is passed to the engine as it is.
-                    If Not v Is System.DBNull.Value Then
+                    ' An empty New Value cell, null or the empty text of an unset value, leaves that
+                    ' heap entry unchanged. Any other content is passed to the engine as it is.
+                    If Not v Is System.DBNull.Value AndAlso CStr(v) <> "" Then
                         h.SetObject = v
                     End If
                 Next x

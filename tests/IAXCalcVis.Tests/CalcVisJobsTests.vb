@@ -98,18 +98,18 @@ Public Class CalcVisJobsTests
     End Sub
 
     ''' <summary>
-    ''' The report with the session's calculated member Avg Price = Amount / Units added to its columns and
-    ''' recalculated, so that D3 is Avg Price of Bikes (450.5 / 4).
+    ''' The report with the session's calculated member Avg Price = Amount / Units (or the formula given) added
+    ''' to its columns and recalculated, so that D3 is Avg Price of Bikes (450.5 / 4, or the value given).
     ''' </summary>
-    Private Shared Sub WithCalculatedMember(ByVal action As Action(Of Excel.Application))
+    Private Shared Sub WithCalculatedMember(ByVal action As Action(Of Excel.Application), Optional ByVal formula As String = "[Measures].[Amount] / [Measures].[Units]", Optional ByVal value As Double = 112.625)
         WithReportAndViewer(
             Sub(viewer, excel, report)
                 Dim query As clsSubReport = IAReporterClass.MainReport.itemByName("Query1")
                 Dim avg As IACalcMember = query.session.CalcMembers.CreateCalcMemberFromString(query.session.Dimensions("Measures"), Nothing, "Avg Price",
-                    "[Measures].[Amount] / [Measures].[Units]", "", 0, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, True, "Avg Price", Nothing)
+                    formula, "", 0, IA_DDLScopeConstants.IA_DDL_SCOPE_SESSION, True, "Avg Price", Nothing)
                 query.Command_Renamed.Axes(IAAxisConstants.AXIS_COLUMNS).DimSelections(0).AddMember(avg)
                 report.EditReport(New Control("mnuRecalculateRep"))
-                Assert.Equal(112.625, CType(excel.ActiveSheet, Excel.Worksheet).Range("D3").Value)
+                Assert.Equal(value, CType(excel.ActiveSheet, Excel.Worksheet).Range("D3").Value)
                 action(excel)
             End Sub)
     End Sub
@@ -192,14 +192,14 @@ Public Class CalcVisJobsTests
     End Sub
 
     ''' <summary>Views the calculated cell D3 and hands the viewer, with Avg Price selected in its tree, to look.</summary>
-    Private Shared Sub ViewCalculatedMember(ByVal look As Action(Of Form, TreeView))
+    Private Shared Sub ViewCalculatedMember(ByVal look As Action(Of Form, TreeView), Optional ByVal formula As String = "[Measures].[Amount] / [Measures].[Units]", Optional ByVal value As Double = 112.625)
         WithCalculatedMember(
             Sub(excel) ViewCalculation(excel, "D3",
                 Sub(f)
                     Dim tree As TreeView = Find(Of TreeView)(f, "trvTuple")
                     tree.SelectedNode = tree.Nodes(1).Nodes(0)
                     look(f, tree)
-                End Sub))
+                End Sub), formula, value)
     End Sub
 
     <Fact>
@@ -232,6 +232,19 @@ Public Class CalcVisJobsTests
                 Assert.Equal("450.50 / 5.00 ", Find(Of RichTextBox)(f, "txtValues").Text)
                 Assert.Equal("Avg Price|90.1", Grid(f, "dvwEditable")(0).Substring(0, 14))
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub WhatIfWithAnEmptyValueLeftAloneIsRecalculated()
+        ' Avg Price here adds the Units of Parts in 2024, an empty cell, to the Amount of Bikes.
+        ViewCalculatedMember(
+            Sub(f, tree)
+                Assert.Equal(New String() {"Avg Price|450.5|450.5", "Amount|450.5|450.5", "Units||"}, Grid(f, "dvwEditable"))
+                ' Amount 500 in place of 450.5, the empty Units left alone: Avg Price is worked out again.
+                WhatIf(f, 1, "500")
+                Assert.Equal("500.00 + ([Measures].[Units], [Product].[Parts], [Year].[2024]) ", Find(Of RichTextBox)(f, "txtValues").Text)
+                Assert.Equal("Avg Price|500|", Grid(f, "dvwEditable")(0).Substring(0, 14))
+            End Sub, "[Measures].[Amount] + ([Measures].[Units], [Product].[Parts], [Year].[2024])", 450.5)
     End Sub
 
     <Fact>
