@@ -539,8 +539,9 @@ Friend Class frmViewCalc
                     row = Me.dvwEditable.Item(x)
                     v = row(2)
                     ' An empty New Value cell, null or the empty text of an unset value, leaves that
-                    ' heap entry unchanged. Any other content is passed to the engine as it is.
-                    If Not v Is System.DBNull.Value AndAlso CStr(v) <> "" Then
+                    ' heap entry unchanged, and so does a cell still showing the entry's value. Any
+                    ' other content is passed to the engine as it is.
+                    If Not v Is System.DBNull.Value AndAlso CStr(v) <> "" AndAlso CStr(v) <> Convert.ToString(h.SetObject) Then
                         h.SetObject = v
                     End If
                 Next x

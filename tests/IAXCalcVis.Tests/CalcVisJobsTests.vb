@@ -235,6 +235,16 @@ Public Class CalcVisJobsTests
     End Sub
 
     <Fact>
+    Public Sub WhatIfOverridesOnlyTheValueEdited()
+        ViewCalculatedMember(
+            Sub(f, tree)
+                ' Only Units is given a new value; Avg Price's new value is the one worked out again.
+                WhatIf(f, 2, "5")
+                Assert.Equal(New String() {"Avg Price|90.1|90.1", "Amount|450.5|450.5", "Units|4|5"}, Grid(f, "dvwEditable"))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub WhatIfWithAnEmptyValueLeftAloneIsRecalculated()
         ' Avg Price here adds the Units of Parts in 2024, an empty cell, to the Amount of Bikes.
         ViewCalculatedMember(
