@@ -196,7 +196,7 @@ namespace IANamedSetCtrl
 			}
 
 			this.Cursor = Cursors.WaitCursor;
-			IANamedSet ns;
+			IANamedSet ns = null;
 			try
 			{
 				if (p_theSet != null)
@@ -269,6 +269,12 @@ namespace IANamedSetCtrl
 			}
 			catch
 			{
+				// Creation that throws after the drop loses the old set too, so it is added back
+				// as when creation fails.
+				if (ns != null && ns.Session.NamedSets[ns.Name] == null)
+				{
+					ns.Session.NamedSets.Add(ns);
+				}
 				ns = null;
 				MessageBox.Show(TerminologyManager._MSG_(TerminologyManager.TextType.Message, "Unable to create Named Set") ,
 					TerminologyManager._MSG_(TerminologyManager.TextType.CAPTION, "Error"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
