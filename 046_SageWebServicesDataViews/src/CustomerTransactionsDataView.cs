@@ -75,8 +75,7 @@ namespace Sage.Web.Services.DataViews
         }
 
         /// <summary>
-        /// Every sort is added as Sort(name, false); the direction on the incoming OrderBy is not
-        /// used.
+        /// Each sort is added in the caller's order and in the direction its OrderBy asks for.
         /// </summary>
         public override void ApplySorts(ViewCollection collection, List<OrderBy> orderBy)
         {
@@ -85,7 +84,7 @@ namespace Sage.Web.Services.DataViews
 
             foreach (OrderBy order in orderBy)
             {
-                ((PersistentObjectCollection)collection).Query.Sorts.Add(new Sort(order.Name, false));
+                ((PersistentObjectCollection)collection).Query.Sorts.Add(new Sort(order.Name, order.Ascending));
             }
         }
 
