@@ -132,11 +132,11 @@ namespace Sage.Web.Services.DataViews
             if (orderBy == null)
                 throw new ArgumentNullException("orderBy");
 
-            // Each sort is added with the same direction flag, whatever the OrderBy asks for, so
-            // only the caller's field order is kept.
+            // Each sort is added in the caller's field order and in the direction its OrderBy
+            // asks for.
             foreach (OrderBy order in orderBy)
             {
-                collection.Query.Sorts.Add(new Sort(order.Name, false));
+                collection.Query.Sorts.Add(new Sort(order.Name, order.Ascending));
             }
         }
 
