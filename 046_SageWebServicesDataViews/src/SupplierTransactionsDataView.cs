@@ -136,11 +136,11 @@ namespace Sage.Web.Services.DataViews
             if (orderBy == null)
                 throw new ArgumentNullException("orderBy");
 
-            // Every sort is added as a descending-flag false sort regardless of what the OrderBy
-            // requests, so only the field order from the caller is honoured.
+            // Each sort is added in the caller's field order and in the direction its OrderBy
+            // asks for.
             foreach (OrderBy order in orderBy)
             {
-                collection.Query.Sorts.Add(new Sort(order.Name, false));
+                collection.Query.Sorts.Add(new Sort(order.Name, order.Ascending));
             }
         }
 

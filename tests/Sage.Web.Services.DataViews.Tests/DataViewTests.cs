@@ -115,20 +115,22 @@ namespace Sage.Web.Services.DataViews.Tests
             Assert.Equal("Invoice", only.DataList["SYSTraderTranType"]);
         }
 
-        [Fact]
-        public void CustomerTransactionsViewSortsInTheRequestedDirection()
+        [Theory]
+        [InlineData("CustomerTransactionsDataView", "SLPostedCustomerTran", "SLCustomerAccountID")]
+        [InlineData("SupplierTransactionsDataView", "PLPostedSupplierTran", "PLSupplierAccountID")]
+        public void TransactionsViewSortsInTheRequestedDirection(string view, string table, string account)
         {
-            Run("CREATE TABLE SLPostedCustomerTran (SLPostedCustomerTranID INTEGER, SLCustomerAccountID INTEGER, SYSTraderTranTypeID INTEGER, Source INTEGER," +
+            Run("CREATE TABLE " + table + " (" + table + "ID INTEGER, " + account + " INTEGER, SYSTraderTranTypeID INTEGER, Source INTEGER," +
                 " TransactionDate DATETIME, TransactionReference TEXT, GoodsValueInAccountCurrency NUMERIC, TaxValue NUMERIC, DiscountValue NUMERIC," +
                 " DiscountPercentage NUMERIC, DaysDiscountValid TEXT, AllocatedValue NUMERIC, DueDate DATETIME, PostedDate DATETIME, UniqueReferenceNumber TEXT);" +
                 "CREATE TABLE SYSTraderTranType (SYSTraderTranTypeID INTEGER, Name TEXT); CREATE TABLE SYSModule (SYSModuleID INTEGER, Name TEXT);" +
-                "INSERT INTO SYSTraderTranType VALUES (4, 'Invoice'); INSERT INTO SYSModule VALUES (1, 'Sales Ledger');" +
-                "INSERT INTO SLPostedCustomerTran VALUES (1, 9, 4, 1, '2026-02-01 00:00:00', 'INV2', 100, 20, 0, 0, '0', 0, NULL, NULL, 'U2')," +
+                "INSERT INTO SYSTraderTranType VALUES (4, 'Invoice'); INSERT INTO SYSModule VALUES (1, 'Ledger');" +
+                "INSERT INTO " + table + " VALUES (1, 9, 4, 1, '2026-02-01 00:00:00', 'INV2', 100, 20, 0, 0, '0', 0, NULL, NULL, 'U2')," +
                 " (2, 9, 4, 1, '2026-01-01 00:00:00', 'INV1', 50, 10, 0, 0, '0', 0, NULL, NULL, 'U1')," +
                 " (3, 9, 4, 1, '2026-03-01 00:00:00', 'INV3', 70, 14, 0, 0, '0', 0, NULL, NULL, 'U3');");
 
-            ERPDataList ascending = Fetch("CustomerTransactionsDataView", new List<OrderBy> { new OrderBy("TransactionDate", true) }, Filter("intforeignid", FilterOperator.Equal, "9"));
-            ERPDataList descending = Fetch("CustomerTransactionsDataView", new List<OrderBy> { new OrderBy("TransactionDate", false) }, Filter("intforeignid", FilterOperator.Equal, "9"));
+            ERPDataList ascending = Fetch(view, new List<OrderBy> { new OrderBy("TransactionDate", true) }, Filter("intforeignid", FilterOperator.Equal, "9"));
+            ERPDataList descending = Fetch(view, new List<OrderBy> { new OrderBy("TransactionDate", false) }, Filter("intforeignid", FilterOperator.Equal, "9"));
 
             Assert.Equal(new[] { "INV1", "INV2", "INV3" }, ascending.DataList.Select(r => (string)r.DataList["TransactionReference"]).ToArray());
             Assert.Equal(new[] { "INV3", "INV2", "INV1" }, descending.DataList.Select(r => (string)r.DataList["TransactionReference"]).ToArray());
