@@ -28,20 +28,48 @@ namespace IAEngine.Tests
             Assert.Equal(1, page.Count);
         }
 
-        [Fact]
-        public void J4_FilterWithAFractionalValueRunsUnderACommaCulture()
+        // Bikes by amount, with the rows filtered to an amount of 200.75 and above.
+        static IACommand BikesAbove200_75(IASession s)
         {
-            IASession s = Session();
             IACommand c = BikesByAmount(s);
             IAMemberSet amount = s.CreateMemberSet();
             amount.Add(s.LookupMember("[Measures].[Amount]"));
             c.Axes[IAAxisConstants.AXIS_ROWS].SetFilter1Info(IAFilterTypeConstants.FILTERTYPE_ABOVE_INCL, false, 200.75, 0, amount);
+            return c;
+        }
+
+        [Fact]
+        public void J4_FilterWithAFractionalValueRunsUnderACommaCulture()
+        {
+            IACommand c = BikesAbove200_75(Session());
             System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
             System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
             try
             {
                 Assert.True(c.Execute());
                 Assert.Equal(new[,] { { "Road" } }, c.Result.ResultGrid.GetRowHeaders(false));
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
+        [Fact]
+        public void J7_FilterValueSavedUnderOneCultureLoadsTheSameUnderAnother()
+        {
+            IACommand c = BikesAbove200_75(Session());
+            string file = Path.Combine(Root, "filter.xml");
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                foreach (string[] saveLoad in new[] { new[] { "en-US", "de-DE" }, new[] { "de-DE", "en-US" } })
+                {
+                    System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo(saveLoad[0]);
+                    c.SaveXML(file);
+                    System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo(saveLoad[1]);
+                    IACommand loaded = new IACommand();
+                    loaded.Session = c.Session;
+                    Assert.Null(loaded.LoadXML(file, true));
+                    Assert.Equal(200.75, loaded.Axes[IAAxisConstants.AXIS_ROWS].Filter1Val1);
+                }
             }
             finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
         }

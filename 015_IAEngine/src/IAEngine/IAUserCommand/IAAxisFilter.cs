@@ -67,10 +67,8 @@ namespace IAEngine.IAUserCommand
 			_xmlw._node("Filter");
 			_xmlw._attr("Type","istype",((int)_theType).ToString());
 			_xmlw._attr("Eliminate","isbool",_toEliminate.ToString());
-			// Value_1_string and Value_2_string use the invariant culture, while these attributes go
-			// through Convert.ToString, so the two text forms can differ.
-			_xmlw._attr("Value1","value",System.Convert.ToString(_value1));
-			_xmlw._attr("Value2","value",System.Convert.ToString(_value2));
+			_xmlw._attr("Value1","value",Value_1_string);
+			_xmlw._attr("Value2","value",Value_2_string);
 			if (_theMemberSet != null) 
 				_theMemberSet._xmlsave(_xmlw);
 			_xmlw._end();
@@ -86,9 +84,9 @@ namespace IAEngine.IAUserCommand
 			_xmlr._match("Eliminate","isbool",out _s);
 			Eliminate = System.Convert.ToBoolean(_s);
 			_xmlr._match("Value1","value",out _s);
-			Value_1 = System.Convert.ToDouble(_s);
+			Value_1 = System.Convert.ToDouble(_s, System.Globalization.CultureInfo.InvariantCulture);
 			_xmlr._match("Value2","value",out _s);
-			Value_2 = System.Convert.ToDouble(_s);
+			Value_2 = System.Convert.ToDouble(_s, System.Globalization.CultureInfo.InvariantCulture);
 			// A new member set always replaces the current one on load, even when the saved filter
 			// had none.
 			_theMemberSet = new IAMemberSet(this);
