@@ -255,9 +255,8 @@ namespace IAEngine
 		/// <returns>the previous parent</returns>
 		internal object Orphan()
 		{
-			// With a null target the cast succeeds and the call on it throws
-			// NullReferenceException.
-			return Adopt(null);
+			// Only the parent link is cleared; no parent collection is updated here.
+			return AdoptMe(null);
 		} //Orphan
 
 		/// <summary>
