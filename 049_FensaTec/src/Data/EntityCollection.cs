@@ -41,7 +41,7 @@ namespace FensaTec.Data
 		
 		public Entity Add(Entity NewEntity)
 		{
-			return new Entity((IeWareEntity)FEntityCollection.Add(NewEntity,""));
+			return new Entity((IeWareEntity)FEntityCollection.Add(NewEntity.iEntity,""));
 		}
 		
 		public Entity Add(string fieldName, string fieldValue)
