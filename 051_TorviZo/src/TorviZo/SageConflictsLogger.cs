@@ -254,8 +254,7 @@ namespace TorviZo
                 lSubject = aOTLTask.Subject;
             }
 
-            // The header is written with the appointment item type, the same as for appointments.
-            String lConflictID = CreateConflictHeader(SageIntegratedItemType.sitAppointment,
+            String lConflictID = CreateConflictHeader(SageIntegratedItemType.sitTask,
                 SageConflictType.sctModification, aSageTask.ModificationDate, 
                 aOTLTask.ModificationDate,
                 lModifiedBy, aSageTask.SageServerID.ToString(), aOTLTask.OutlookEntryID,
