@@ -256,6 +256,7 @@ namespace PriteVia
 
 			Stream PostData = HTTPRequest.GetRequestStream();
 			PostData.Write(bytes,0,bytes.Length) ; 
+			PostData.Close();
 			return GetResponse(HTTPRequest);
 		}
 
