@@ -114,10 +114,14 @@ namespace PriteVia
 		{
 			fStatusCode=-1;
 			fLastException=aException.Message;
-			// A reply with an error status (e.g. 401) keeps the server's status code.
+			// A reply with an error status (e.g. 401) keeps the server's status code, and is
+			// closed so that its connection is free for the next request.
 			WebException lWebException = aException as WebException;
 			if (lWebException != null && lWebException.Response is HttpWebResponse)
+			{
 				fStatusCode=(int)((HttpWebResponse)lWebException.Response).StatusCode;
+				lWebException.Response.Close();
+			}
 		}
 		/// <summary>
 		/// Milliseconds to wait after the reply arrives before its body is read.
