@@ -28,7 +28,7 @@ namespace ValmeVex.AdomdProxy
             _oADOMDCellCollectionObject = oADOMDCellCollection;
 
             // The V9 and Mondrian paths take the real cell count from the client collection.
-            if (AdomdTypeEnum.ADODBV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
+            if (AdomdTypeEnum.AdomdClientV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
             {
                 Count = ((Microsoft.AnalysisServices.AdomdClient.CellCollection)_oADOMDCellCollectionObject).Count;
             }
@@ -82,7 +82,7 @@ namespace ValmeVex.AdomdProxy
             {
                 oCell = ((ADOMD.Cellset)_oADOMDCellCollectionObject)[System.Array.ConvertAll(oIndexes, i => (object)i)];
             }
-            else if (AdomdTypeEnum.ADODBV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
+            else if (AdomdTypeEnum.AdomdClientV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
             {
                 Microsoft.AnalysisServices.AdomdClient.CellCollection oCells = (Microsoft.AnalysisServices.AdomdClient.CellCollection)_oADOMDCellCollectionObject;
                 oCell = oIndexes.Length == 1 ? oCells[oIndexes[0]] : oCells[oIndexes[0], oIndexes[1]];

@@ -30,7 +30,7 @@ namespace ValmeVex.AdomdProxy
                     IndexedCollection.Add(new BICellProperty(oADODBCellProperty, oParentBICell));
                 }
             }
-            else if (AdomdTypeEnum.ADODBV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
+            else if (AdomdTypeEnum.AdomdClientV9 == AdomdType || AdomdTypeEnum.Mondrian == AdomdType)
             {
                 foreach (Microsoft.AnalysisServices.AdomdClient.CellProperty oADOMDCellProperty in (Microsoft.AnalysisServices.AdomdClient.CellPropertyCollection)oADOMDCellPropertyCollection)
                 {

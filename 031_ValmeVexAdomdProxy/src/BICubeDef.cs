@@ -100,7 +100,7 @@ namespace ValmeVex.AdomdProxy
             {
                 base.ADOMDBaseObject = new ADOMDCubeDefProxy(this, oADOMDCubeDef, oBIConnection);
             }
-            else if ((AdomdTypeEnum.ADOMDClient9 == base.AdomdType ||
+            else if ((AdomdTypeEnum.AdomdClientV9 == base.AdomdType ||
                 AdomdTypeEnum.Mondrian == base.AdomdType))
             {
                 base.ADOMDBaseObject = new AdomdClientV9CubeDefProxy(this, oADOMDCubeDef, oBIConnection);

@@ -97,7 +97,7 @@ namespace ValmeVex.AdomdProxy
                         oRecordSet.Close();
                         oRecordSet = null;
                     }
-                    else if (AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
+                    else if (AdomdTypeEnum.AdomdClientV9 == this.AdomdType
                         || AdomdTypeEnum.Mondrian == this.AdomdType)
                     {
                         // The ADOMD.NET Cubes indexer throws when the name is unknown, unlike the
@@ -175,7 +175,7 @@ namespace ValmeVex.AdomdProxy
                 oRecordSet.Close();
                 oRecordSet = null;
             }
-            else if (AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
+            else if (AdomdTypeEnum.AdomdClientV9 == this.AdomdType
                 || AdomdTypeEnum.Mondrian == this.AdomdType)
             {
                 // The base returns -1 (unknown); counting starts from zero.

@@ -145,7 +145,7 @@ namespace ValmeVex.AdomdProxy
                 // proxy.
                 this.ADOMDBaseObject = new ADOMDHierarchyProxy(this, oADOMDHierarchy, oParentBIDimension);
             }
-            else if (AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
+            else if (AdomdTypeEnum.AdomdClientV9 == this.AdomdType
                 || AdomdTypeEnum.Mondrian == this.AdomdType)
             {
                 // Any other AdomdType leaves ADOMDBaseObject unset, and the property getters then

@@ -148,7 +148,7 @@ namespace ValmeVex.AdomdProxy
             {
                 base.ADOMDBaseObject = new ADOMDLevelProxy(this, oADOMDLevel, oParentBIHierarchy);
             }
-            else if (AdomdTypeEnum.ADOMDClient9 == base.AdomdType
+            else if (AdomdTypeEnum.AdomdClientV9 == base.AdomdType
                     || AdomdTypeEnum.Mondrian == base.AdomdType)
             {
                 base.ADOMDBaseObject = new AdomdClientV9LevelProxy(this, oADOMDLevel, oParentBIHierarchy);

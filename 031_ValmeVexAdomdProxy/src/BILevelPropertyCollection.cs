@@ -69,7 +69,7 @@ namespace ValmeVex.AdomdProxy
                         ((ADO.Recordset)oLevelPropertyRecordSet).Close();
                         oLevelPropertyRecordSet = null;
                     }
-                    else if ((AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
+                    else if ((AdomdTypeEnum.AdomdClientV9 == this.AdomdType
                         || AdomdTypeEnum.Mondrian == this.AdomdType)
                         && 0 < ((DataRowCollection)oLevelPropertyRecordSet).Count)
                     {
@@ -152,7 +152,7 @@ namespace ValmeVex.AdomdProxy
                 ((ADO.Recordset)oLevelPropertyRecordSet).Close();
                 oLevelPropertyRecordSet = null;
             }
-            else if (AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
+            else if (AdomdTypeEnum.AdomdClientV9 == this.AdomdType
                     || AdomdTypeEnum.Mondrian == this.AdomdType)
             {
                 if (!bCountOnly)
@@ -216,7 +216,7 @@ namespace ValmeVex.AdomdProxy
             {
                 oGetSchemaResult = ((ADODBConnectionProxy)this._oBILevel.BIConnectionObject.ADOMDBaseObject).GetSchemaRecordSet(ADODB.SchemaEnum.adSchemaProperties, podRestrictions);
             }
-            else if (AdomdTypeEnum.ADOMDclientV9 == this.AdomdType
+            else if (AdomdTypeEnum.AdomdClientV9 == this.AdomdType
                 || AdomdTypeEnum.Mondrian == this.AdomdType)
             {
                 AdomdConnection oConnection = (AdomdConnection)((AdomdClientV9ConnectionProxy)this._oBILevel.BIConnectionObject.ADOMDBaseObject).ADOMDObject;

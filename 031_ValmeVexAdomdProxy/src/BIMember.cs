@@ -135,7 +135,7 @@ namespace ValmeVex.AdomdProxy
                                                             oADOMDMember,
                                                             oBIMemberParent);
             }
-            else if (AdomdTypeEnum.ADOMDClient9 == base.AdomdType
+            else if (AdomdTypeEnum.AdomdClientV9 == base.AdomdType
                     || AdomdTypeEnum.Mondrian == base.AdomdType)
             {
                 base.ADOMDBaseObject = new AdomdClientV9MemberProxy(this,

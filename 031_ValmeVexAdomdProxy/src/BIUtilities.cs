@@ -139,12 +139,7 @@ namespace ValmeVex.AdomdProxy
         /// Member order sets the numeric values (AdomdClientV9 is 0), so reordering changes any
         /// value stored as a number.
         /// </summary>
-        Mondrian, // added so all property and method info that was similar to the V9 Connection and Cube could reside in 1 class
-        // Other spellings of AdomdClientV9 used across the proxies; placed after Mondrian so the
-        // numbers above stay as they are.
-        ADODBV9 = AdomdClientV9,
-        ADOMDClient9 = AdomdClientV9,
-        ADOMDclientV9 = AdomdClientV9
+        Mondrian // added so all property and method info that was similar to the V9 Connection and Cube could reside in 1 class
     }
 
     #endregion
