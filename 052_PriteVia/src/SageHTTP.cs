@@ -177,6 +177,7 @@ namespace PriteVia
 		/// </summary>
 		public string SendRequest()
 		{
+			fLastException=string.Empty;
 			try
 			{
 				if(fFileName!=null && fFileName!="" && fData!=null && fData!="")

@@ -72,5 +72,39 @@ namespace PriteVia.Tests
             Assert.Equal(-1, refused.StatusCode);
             Assert.NotEqual("", refused.LastException);
         }
+
+        [Fact]
+        public void ASuccessAfterAFailureOnTheSameInstanceClearsLastException()
+        {
+            string server = "http://127.0.0.1:" + FreePort();
+            using (HttpListener listener = new HttpListener())
+            {
+                listener.Prefixes.Add(server + "/");
+                listener.Start();
+
+                // The first pass is refused with 401, as the CRM answers an anonymous request.
+                Task refuse = Task.Run(() =>
+                {
+                    HttpListenerContext context = listener.GetContext();
+                    context.Response.StatusCode = 401;
+                    context.Response.Close();
+                });
+                SageHTTP http = new SageHTTP(server, "/crm/list.asp", "", false, "", "");
+                Assert.Equal("", http.SendRequest());
+                Assert.Equal(401, http.StatusCode);
+                Assert.NotEqual("", http.LastException);
+                refuse.Wait();
+
+                // The same instance is sent again with authentication, and this time succeeds.
+                Task<string> served = ServeOnce(listener);
+                http.Authenticate = true;
+                http.User = "crm";
+                http.Password = "secret";
+                Assert.Equal("GET /crm/list.asp ", http.SendRequest());
+                Assert.Equal(200, http.StatusCode);
+                Assert.Equal("", http.LastException);
+                served.Wait();
+            }
+        }
     }
 }
