@@ -117,6 +117,41 @@ namespace Sage.MMSAdmin.WebService.Tests
         }
 
         [Fact]
+        public void AddOnWithABrokenObjectStoreScriptFailsAndSavesNoPartialMerge()
+        {
+            Service admin = AdminSession.Open();
+            string common = Path.Combine(ServerConfigHelper.CyraliaSite, "Customisations", "Common");
+            Directory.CreateDirectory(common);
+            string merged = Path.Combine(common, "SageObjectStoreMerged.AddIn");
+            var manifest = new Manifest
+            {
+                Guid = Guid.NewGuid().ToString(), Name = "Object store add-on", Version = "1.0.0", CreationDate = "2024-01-31",
+                Files = new List<Sage.MMSAdmin.ManifestSchema.File>
+                {
+                    new Sage.MMSAdmin.ManifestSchema.File { Path = "good.AddIn", Type = FileType.ObjectStore },
+                    new Sage.MMSAdmin.ManifestSchema.File { Path = "broken.AddIn", Type = FileType.ObjectStore },
+                },
+            };
+            byte[] package = AddOnTools.CreatePackage(manifest, new Dictionary<string, byte[]>
+            {
+                { "good.AddIn", Encoding.UTF8.GetBytes("<ObjectStore><Entity Name=\"Good\"/></ObjectStore>") },
+                { "broken.AddIn", Encoding.UTF8.GetBytes("<ObjectStore><Entity Name=\"Broken\">") },
+            });
+
+            Guid task = Guid.NewGuid();
+            admin.AddOnInstall(task.ToString(), package, null);
+            var status = AdminSession.WaitForTask(admin, null, task);
+            Assert.Equal(AsyncTaskStatus.Failed, status.TaskStatus);
+            Assert.Contains("AddOnInstallationError", status.TaskMessage);
+            Assert.False(System.IO.File.Exists(merged));
+
+            int id = AddOn.NewMerged(admin.AddOnGetList()).tblAddOn.First(a => a.AddOnGuid == manifest.Guid).AddOnID;
+            Guid removal = Guid.NewGuid();
+            admin.AddOnUninstall(removal.ToString(), id, null);
+            Assert.Equal(AsyncTaskStatus.Succeeded, AdminSession.WaitForTask(admin, null, removal).TaskStatus);
+        }
+
+        [Fact]
         public void DependencyOnAnInstalledAddOnIsMetByAWildcardVersion()
         {
             Service admin = AdminSession.Open();

@@ -377,6 +377,10 @@ namespace Sage.MMSAdmin.AddOns
 			catch(Exception ex)
 			{
 				Trace.WriteLine(ex.ToString());
+				// A script that fails to load or merge leaves no merged file, and the caller gets
+				// the error.
+				File.Delete(toMergeFileName);
+				throw;
 			}
 
 			if(merge != null)
