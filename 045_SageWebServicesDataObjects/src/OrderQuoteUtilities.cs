@@ -838,9 +838,7 @@ namespace Sage.Web.Services.DataObjects
 
                 if (namedValue != null)
                 {
-                    // When supplied, the show-on-customer-documents value is written into
-                    // ItemDescription and replaces the description set just above.
-                    oLine.ItemDescription = namedValue.ToString();
+                    oLine.ShowOnCustomerDocs = Convert.ToBoolean(namedValue);
                 }
 
                 Logger.Debug(string.Format("{0} complete.", _methodName));

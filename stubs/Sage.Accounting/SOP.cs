@@ -359,6 +359,7 @@ namespace Sage.Accounting.SOP
         public string ItemCode { get { return Get<string>(); } set { Set(value); } }
         public string ItemDescription { get { return Get<string>(); } set { Set(value); } }
         public string LineDescription { get { return ItemDescription; } }
+        public bool ShowOnCustomerDocs { get { return Get<bool>(); } set { Set(value); } }
         public decimal LineQuantity { get { return Get<decimal>(); } set { Set(value); } }
         public decimal UnitSellingPrice { get { return Get<decimal>(); } set { Set(value); } }
         public decimal UnitDiscountPercent { get { return Get<decimal>(); } set { Set(value); } }

@@ -6,6 +6,7 @@ using Mono.Data.Sqlite;
 using Sage.Accounting.Integration.CRM;
 using Sage.Accounting.OrderProcessing;
 using Sage.Accounting.PriceBook;
+using Sage.Accounting.SystemManager;
 using Sage.Accounting.TaxModule;
 using Sage.Accounting.TradeLedger;
 using Sage.ObjectStore;
@@ -137,6 +138,34 @@ namespace Sage.Web.Services.DataObjects.Tests
                 ((List<ERPData>)header.DataList[PriceServiceUtilities.FIELD_LINEITEMS]).Select(l => l.DataList[OrderHeaderUtilities.VALUE_LINETYPE]).ToArray());
             Assert.Equal(30m, header.GetDecimal(OrderHeaderUtilities.VALUE_TOTALNETVALUE));
             Assert.Equal(36m, header.GetDecimal(OrderHeaderUtilities.VALUE_TOTALGROSSVALUE));
+        }
+
+        [Fact]
+        public void AQuoteLineSentToShowOnCustomerDocumentsKeepsItsDescription()
+        {
+            FinancialCurrency currency = new FinancialCurrency { CurrencyISOCode = new CurrencyISOCode { Code = "GBP" }, CoreCurrencyRate = 1 };
+            currency.Update();
+            Sage.Accounting.SalesLedger.Customer customer = new Sage.Accounting.SalesLedger.Customer { Reference = "TRA001", Name = "Trade Ltd", Currency = currency };
+            customer.Update();
+            DataChange line = new DataChange(OrderQuote.CHANGE_QUOTEITEMS, ERPTransactionActionEnum.Created);
+            line.ChangeList.Add(SOPOrderQuoteLine.CHANGE_LINETYPE, LineTypeEnum.Comment);
+            line.ChangeList.Add(SOPOrderQuoteLine.VALUE_DESCRIPTION, "Deliver to the rear door");
+            line.ChangeList.Add(SOPOrderQuoteLine.CHANGE_SHOWONCUSTOMERDOCS, "true");
+            DataChange items = new DataChange(OrderQuote.CHANGE_QUOTEITEMS, ERPTransactionActionEnum.Created);
+            items.ChangeList.Add(OrderQuote.CHANGE_QUOTEITEMS, new List<DataChange> { line });
+            DataChange quote = new DataChange("quotes", ERPTransactionActionEnum.Created);
+            quote.ChangeList.Add(SOPOrderQuote.CHANGE_CUSTOMERDBKEY, customer.PrimaryKey.GetInt64());
+            quote.ChangeList.Add(SOPOrderQuote.CHANGE_CURRENCY, "GBP");
+            quote.ChangeList.Add(SOPOrderQuote.CHANGE_BILLADDRESS, new[] { "1 High Street" });
+            quote.ChangeList.Add(SOPOrderQuote.CHANGE_SOPDOCDELADDRESS, new[] { "1 High Street" });
+            quote.ChangeList.Add(OrderQuote.CHANGE_QUOTEITEMS, new List<DataChange> { items });
+
+            ERPTransactionResult result = new SOPQuote().Create(quote, "9001");
+
+            Assert.True(result.Status == ERPTransactionStatusEnum.Success, result.Message);
+            Sage.Accounting.SOP.SOPOrderReturnLine saved = new Sage.Accounting.SOP.SOPOrderReturns().First.Lines[0];
+            Assert.Equal("Deliver to the rear door", saved.ItemDescription);
+            Assert.True(saved.ShowOnCustomerDocs);
         }
 
         [Fact]
