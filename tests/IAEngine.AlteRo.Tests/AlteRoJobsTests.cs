@@ -174,6 +174,20 @@ namespace IAEngine.AlteRo.Tests
         }
 
         [Fact]
+        public void J10_APlainPairGivesItsValueOnlyToItsOwnMember()
+        {
+            IASQLRS rs = Published();
+            RSLinking link = rs.CreateLinkToParameter("Shop", "Sales", "[Product]", Regions, "Region");
+            link.LinkListPairFromText("ROAD,S\nMOUNTAIN,N\n");
+            link.IgnoreCase = true;
+            IASession s = Session();
+            Assert.Equal("S", rs.GetParameterValueFromMember(link, s.LookupMember("[Product].[Bikes].[Road]")));
+            Assert.Equal("N", rs.GetParameterValueFromMember(link, s.LookupMember("[Product].[Bikes].[Mountain]")));
+            Assert.Null(rs.GetParameterValueFromMember(link, s.LookupMember("[Product].[Parts].[Chain]")));
+            RSLinking.DeleteLinkToRS(link);
+        }
+
+        [Fact]
         public void J10_AWorkbookWrittenAnewStillFindsItsSheet()
         {
             IASQLRS rs = Published();

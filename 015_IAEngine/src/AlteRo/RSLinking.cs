@@ -849,7 +849,7 @@ namespace AlteRo
 
 		/// <summary>
 		/// Sets _wild to the text the wildcards covered, taken from the original value so case is
-		/// kept. A pattern without '*' matches anything and yields the whole value.
+		/// kept. A pattern without '*' matches only a value equal to it and yields the whole value.
 		/// </summary>
 		internal bool WillMatch(String aPattern, String from)
 		{
@@ -873,6 +873,7 @@ namespace AlteRo
 
 			if (parts.Length == 1)
 			{
+				if (ufrom != upatt) return false;
 				this._wild = new String[]{ from };
 				return true;
 			}
