@@ -908,7 +908,7 @@ namespace AlteRo
 
 		/// <summary>
 		/// Same ordered-part test as WillMatch without recording captures; a pattern with no '*'
-		/// always matches.
+		/// matches only a value equal to it.
 		/// </summary>
 		internal static bool WildMatch(String aPattern, String from, bool _not_cased)
 		{
@@ -928,7 +928,7 @@ namespace AlteRo
 
 			String[] parts = upatt.Split('*');
 
-			if (parts.Length == 1) return true;
+			if (parts.Length == 1) return ufrom == upatt;
 			else
 			{
 				int si = 0;
