@@ -242,12 +242,12 @@ Partial Public NotInheritable Class Report
                                     Exit Sub
                                 End If
                                 Dim tCounter As Integer
-                                ' Every column-axis selection that takes part in the query may
-                                ' hold at most one member. Two or more members in any of them stop
+                                ' Every page (filter) axis selection that takes part in the query
+                                ' may hold at most one member. Two or more members in any of them stop
                                 ' the drill.
-                                For tCounter = 0 To theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Count - 1
-                                    If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(tCounter).isInQuery = True Then
-                                        If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_COLUMNS).DimSelections.Item(tCounter).MemberSet.Count > 1 Then
+                                For tCounter = 0 To theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Count - 1
+                                    If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(tCounter).isInQuery = True Then
+                                        If theReport.Command_Renamed.Axes.Item(IAEngineEnum.IAAxisConstants.AXIS_FILTER).DimSelections.Item(tCounter).MemberSet.Count > 1 Then
                                             MessageBox.Show(_MSG_(TerminologyManager.TextType.errors, "Drilling to detail is not possible when multiple members are selected in a page dimension"), _MSG_(TerminologyManager.TextType.captions, "Drill Through"), _
                                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                             Exit Sub

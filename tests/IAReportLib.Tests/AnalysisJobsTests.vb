@@ -50,6 +50,25 @@ Public Class AnalysisJobsTests
     End Sub
 
     <Fact>
+    Public Sub DrillThroughIsNotRefusedForSeveralMembersAcrossTheColumns()
+        ReportJobsTests.WithNewReport(
+            Sub(addIn, excel)
+                ' The year goes to the columns in the layout pane: 2023 and 2024 across them.
+                Dim pane As frmLayout = IAReporterClass.TheAdHocForm
+                pane.lstFilter.SelectedItem = "[Year]"
+                pane.butToColumns.PerformClick()
+                Dim rows As New List(Of String)
+                Click(excel, addIn.pumDrillToDetail, "B4",
+                    Sub(d)
+                        For Each row As DataGridViewRow In d.Controls.OfType(Of DataGridView)().Single().Rows
+                            If Not row.IsNewRow Then rows.Add(String.Join(" ", row.Cells.Cast(Of DataGridViewCell)().Select(Function(c) Convert.ToString(c.Value))))
+                        Next
+                    End Sub)
+                Assert.Equal(New String() {"Road 2023 100 1"}, rows.ToArray())
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DrillAcrossShowsTheMemberWithItsChildren()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
