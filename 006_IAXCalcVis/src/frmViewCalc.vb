@@ -920,6 +920,7 @@ Friend Class frmViewCalc
         Dim theParser As IAEngine.IAEngineMDX.IA_MDX_Expression_Engine
         Dim tNod As TreeNode
 
+        If Me.trvTuple.SelectedNode.Tag Is Nothing Then Exit Sub
         theParser = CType(Me.trvTuple.SelectedNode.Tag, Object).Parser
         If Not theParser Is Nothing Then
             theParser = theParser.TopParent

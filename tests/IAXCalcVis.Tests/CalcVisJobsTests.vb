@@ -269,6 +269,17 @@ Public Class CalcVisJobsTests
     End Sub
 
     <Fact>
+    Public Sub ResetWithTheColumnRootSelectedLeavesTheViewerAsItIs()
+        ViewCalculatedMember(
+            Sub(f, tree)
+                tree.SelectedNode = tree.Nodes(1)
+                Press(f, "butReset")
+                Assert.Same(tree.Nodes(1), tree.SelectedNode)
+                Assert.Equal("", Find(Of RichTextBox)(f, "txtValues").Text)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SingleStepShowsEachInstructionInTheDebugWindow()
         ViewCalculatedMember(
             Sub(f, tree)
