@@ -103,7 +103,8 @@ namespace IADimensionTree
 				{
 					// treePagingSize is the page size for the tree and the find list. It defaults
 					// to 100 when the value or key is missing and when the read fails. A registry
-					// 0 becomes Int32.MaxValue below, which means no paging.
+					// 0 becomes Int32.MaxValue - 1 below, which means no paging and leaves room for
+					// the one extra member each fetch asks for.
 					this.maxDisplay = (int)theKey.GetValue("treePagingSize",100);
 					theKey.Close();
 				}
@@ -115,7 +116,7 @@ namespace IADimensionTree
 
 			if (this.maxDisplay == 0)
 			{
-				this.maxDisplay = Int32.MaxValue;
+				this.maxDisplay = Int32.MaxValue - 1;
 			}
 
 			// The "more" text is built once here, so it uses the page size read above.

@@ -80,6 +80,24 @@ namespace IADimensionTree.Tests
             Assert.Equal(new[] { "[Product].[Bikes].[Road]", "[Product].[Bikes].[Mountain]" }, AxisMembers());
         }
 
+        // A page size of 0 under the key the tree reads (spelt as it does) turns paging off.
+        [Fact]
+        public void APagingSizeOfNoneListsEveryMember()
+        {
+            Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\BridaTix\\Excel Edition\\4.0");
+            object old = key.GetValue("treePagingSize");
+            key.SetValue("treePagingSize", 0);
+            IADimensionTree unpaged;
+            try { unpaged = new IADimensionTree(); }
+            finally { if (old == null) key.DeleteValue("treePagingSize", false); else key.SetValue("treePagingSize", old); }
+            form.Controls.Add(unpaged);
+            Assert.True(unpaged.connect(h.Command.Axes[IAAxisConstants.AXIS_ROWS], h.Rows.Name));
+            TreeNode all = ControlHost.Find<IATreeView.IATreeView>(unpaged).Nodes.Cast<TreeNode>().Single();
+            Assert.Equal("All Product", all.Text);
+            all.Expand();
+            Assert.Equal(new[] { "Bikes", "Parts" }, all.Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
+        }
+
         [Fact]
         public void MdxEnteredInTheEditorBecomesTheRule()
         {
