@@ -3552,8 +3552,8 @@ namespace IADimensionTree
 						}
 						
 						// Regular members are counted as the total fetched minus the calculated
-						// ones. With 101 fetched and 3 calculated, cnt is 98, which fits in one
-						// page of 100, so no "more" node is added.
+						// ones, which GetMembers adds ahead of the fetched page. With 101 regular
+						// and 3 calculated, cnt is 101, more than a page of 100, so a "more" node is added.
 						int cnt = aMemSet.Count - aMemSet.CalculatedMembers.Count;
 						moreVisible = false;
 						if (cnt > maxDisplay)
