@@ -34,18 +34,23 @@ Public Class AnalysisJobsTests
         End Using
     End Function
 
+    ''' <summary>The rows that drill to detail on the cell lists.</summary>
+    Private Shared Function DrillToDetailRows(ByVal addIn As IAReportLib.Report, ByVal excel As Excel.Application, ByVal cell As String) As String()
+        Dim rows As New List(Of String)
+        Click(excel, addIn.pumDrillToDetail, cell,
+            Sub(d)
+                For Each row As DataGridViewRow In d.Controls.OfType(Of DataGridView)().Single().Rows
+                    If Not row.IsNewRow Then rows.Add(String.Join(" ", row.Cells.Cast(Of DataGridViewCell)().Select(Function(c) Convert.ToString(c.Value))))
+                Next
+            End Sub)
+        Return rows.ToArray()
+    End Function
+
     <Fact>
     Public Sub DrillThroughListsTheCubeRowsBehindTheDataCell()
         ReportJobsTests.WithNewReport(
             Sub(addIn, excel)
-                Dim rows As New List(Of String)
-                Click(excel, addIn.pumDrillToDetail, "B3",
-                    Sub(d)
-                        For Each row As DataGridViewRow In d.Controls.OfType(Of DataGridView)().Single().Rows
-                            If Not row.IsNewRow Then rows.Add(String.Join(" ", row.Cells.Cast(Of DataGridViewCell)().Select(Function(c) Convert.ToString(c.Value))))
-                        Next
-                    End Sub)
-                Assert.Equal(New String() {"Road 2023 100 1", "Road 2024 150 2", "Mountain 2024 200.5 1"}, rows.ToArray())
+                Assert.Equal(New String() {"Road 2023 100 1", "Road 2024 150 2", "Mountain 2024 200.5 1"}, DrillToDetailRows(addIn, excel, "B3"))
             End Sub)
     End Sub
 
@@ -57,14 +62,7 @@ Public Class AnalysisJobsTests
                 Dim pane As frmLayout = IAReporterClass.TheAdHocForm
                 pane.lstFilter.SelectedItem = "[Year]"
                 pane.butToColumns.PerformClick()
-                Dim rows As New List(Of String)
-                Click(excel, addIn.pumDrillToDetail, "B4",
-                    Sub(d)
-                        For Each row As DataGridViewRow In d.Controls.OfType(Of DataGridView)().Single().Rows
-                            If Not row.IsNewRow Then rows.Add(String.Join(" ", row.Cells.Cast(Of DataGridViewCell)().Select(Function(c) Convert.ToString(c.Value))))
-                        Next
-                    End Sub)
-                Assert.Equal(New String() {"Road 2023 100 1"}, rows.ToArray())
+                Assert.Equal(New String() {"Road 2023 100 1"}, DrillToDetailRows(addIn, excel, "B4"))
             End Sub)
     End Sub
 
